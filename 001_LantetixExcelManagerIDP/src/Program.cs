@@ -1,0 +1,220 @@
+using Lantetix.Excel.Common.Business;
+using Lantetix.Excel.Common.IDP;
+using Lantetix.IDP.Wrapper;
+using log4net;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Net;
+using System.Net.Sockets;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using System.Text;
+using System.Threading;
+using static Lantetix.IDP.Wrapper.SymbolSearch;
+
+namespace Lantetix.Excel.Manager.IDP
+{
+    class Program
+    {
+        // Import the necessary DLL functions
+        [DllImport("kernel32.dll", CharSet = CharSet.Auto, SetLastError = true)]
+        private static extern IntPtr GetConsoleWindow();
+
+        [DllImport("user32.dll", CharSet = CharSet.Auto)]
+        private static extern bool ShowWindow(IntPtr hWnd, int nCmdShow);
+
+        // Constants for showing/hiding the window
+        const int SW_HIDE = 0;
+        const int SW_SHOW = 5;
+
+        private static readonly ILog log = LogManager.GetLogger("file");
+
+        private static byte[] _buffer = new byte[65536];
+        const int BUFFER_SIZE = 65536;
+        public static byte[] msgSeparator = new byte[] { 0x80, 0x81 };
+
+        const string errMsg1 = "The TCP socket '{0}' is either already used, either blocked by the the firewall or Windows! \n"; 
+
+        static Socket _serverSocket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
+        static List<Socket> _clientsSockets = new List<Socket>();
+
+        static bool SetupServer()
+        {
+          
+            log.Debug("Setting up server ...");
+
+            SelfMonitor selfMonitor = new SelfMonitor().Instance;
+
+            try
+            {
+                _serverSocket.NoDelay = true;
+                _serverSocket.Bind(new IPEndPoint(IPAddress.Parse("127.0.0.1"), RegEfFull.GetIDPSocketPort(true)));
+                _serverSocket.Listen(5);
+            }
+            catch (SocketException se)
+            {
+                return false;
+            }
+
+            
+            _serverSocket.BeginAccept(new AsyncCallback(AcceptCallBack), BUFFER_SIZE);
+
+            return true;
+        }
+
+    
+        private static void AcceptCallBack(IAsyncResult AR)
+        {
+            Socket socket = _serverSocket.EndAccept(AR);
+            _clientsSockets.Add(socket);
+            socket.BeginReceive(_buffer, 0, BUFFER_SIZE, SocketFlags.None, new AsyncCallback(ReceiveCallBack), socket);
+            _serverSocket.BeginAccept(new AsyncCallback(AcceptCallBack), BUFFER_SIZE);
+        }
+
+        private static void ReceiveCallBack(IAsyncResult AR)
+        {
+            int received;
+            Socket socket = (Socket)AR.AsyncState;
+            
+            try
+            {
+                received = socket.EndReceive(AR);
+            }
+            catch (SocketException se)
+            {
+                log.Debug("AcceptCallBack", se);
+                
+                return;
+            }
+
+            if (received == 0 || _buffer[received-1] != 125)
+                return;
+
+            byte[] dataBuff = new byte[received];
+            Array.Copy(_buffer, dataBuff, received);
+
+            string text = Encoding.UTF8.GetString(dataBuff);
+            string text2;
+            JObject userInfo;
+
+            while (text.Length>0)
+            {
+                int i = text.IndexOf("}{");
+                if (i>0 )
+                {
+                    text2 = text.Substring(0, i + 1);
+                }
+                else
+                {
+                    text2 = text;                    
+                }
+
+                try
+                {
+                    userInfo = new JObject();
+                    userInfo = JObject.Parse(text2);
+                    userInfo["created_at"] = DateTime.Now;
+
+                    string.Format("from [{1}]'{0}'      query_type:'{2}' query_id:{3}.", userInfo["host"], userInfo["client_id"], userInfo["query_type"], userInfo["query_id"]);
+                    Console.Write(".");
+                    new IdpRequest(userInfo, socket);
+
+                }
+                catch(Exception ex) { }
+                if (i > 0)
+                {
+                    text = text.Substring(i + 1);
+                    i = 0;
+                }
+                else
+                    break;
+            }
+            socket.BeginReceive(_buffer, 0, _buffer.Length, SocketFlags.None, new AsyncCallback(ReceiveCallBack), socket); 
+        }
+
+
+        private static void SendCallBack(IAsyncResult AR)
+        {
+
+            Socket socket = (Socket)AR.AsyncState;
+            socket.EndSend(AR);
+        }
+
+        public static void SendText(string text, Socket socket)
+        {
+            byte[] data = Encoding.UTF8.GetBytes(text);
+            try
+            {
+                socket.BeginSend(data, 0, data.Length, SocketFlags.None, new AsyncCallback(SendCallBack), socket);
+
+            }
+            catch (SocketException se)
+            {
+                log.Error(se.StackTrace);
+            }
+            
+        }
+
+        static void Main(string[] args)
+        {
+             
+            Console.Title = "Lantetix.Excel.Manager IDP";
+            Thread.CurrentThread.Name = "Socket Server main thread";
+            log.Info("Starting IPD Manager");
+            // Get the handle of the console window
+            IntPtr consoleWindow = GetConsoleWindow();
+            if (args!=null && args.Length>0)
+            {
+                bool b;
+                if (bool.TryParse(args[0], out b) )
+                {
+                    if (b == false)
+                        // Hide the window
+                        ShowWindow(consoleWindow, SW_HIDE);
+                    else
+                        // Show the window
+                        ShowWindow(consoleWindow, SW_SHOW);
+                }
+            }
+
+            LantetixLink.StartLantetixThread();
+
+            Process[] excelProcesses;
+
+            try
+            {
+                Lantetix.Excel.Common.IDP.LantetixIDP.login("");
+            }
+            catch (Exception e)
+            {
+                log.Error(e);
+            }
+            if (!SetupServer())
+            {
+                log.Error("\n\nERROR : Could not start the server ! \n");
+                Console.WriteLine(errMsg1, RegEfFull.GetIDPSocketPort(false));
+                return;
+            }
+            
+            ProcessInfo.ProcessClosed += new EventHandler((object s, EventArgs e) =>
+            {
+                log.Debug("Process Closed");
+                Environment.Exit(0);
+                return;
+            });
+            excelProcesses = ProcessInfo.GetProcessesList("excel");
+            if (excelProcesses.Length > 0)
+                ProcessInfo.MonitorForExit(excelProcesses[0]);
+            else
+                log.Debug("Process not running");
+
+            Console.ReadKey(true);
+
+        }
+
+       
+    }
+}

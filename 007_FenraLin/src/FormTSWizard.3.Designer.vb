@@ -1,0 +1,51 @@
+Partial Class FormTSWizard
+    Inherits System.Windows.Forms.Form
+
+    Private WithEvents FlagList As System.Windows.Forms.ImageList
+    Private WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Private WithEvents lblSeparetor As System.Windows.Forms.Label
+    Private WithEvents Label1 As System.Windows.Forms.Label
+    Private WithEvents GroupBoxStepOne As System.Windows.Forms.Panel
+    Private WithEvents btnRemoveAll As System.Windows.Forms.Button
+    Private WithEvents chkExcludeInactive As System.Windows.Forms.CheckBox
+    Private WithEvents lblWarningNoComp As System.Windows.Forms.Label
+    Private WithEvents txtCompanySearch As System.Windows.Forms.TextBox
+    Private WithEvents btnSearch As System.Windows.Forms.Button
+    Private WithEvents gifWait As System.Windows.Forms.PictureBox
+    Private WithEvents btnGoToStepTwo As System.Windows.Forms.Button
+    Private WithEvents AutoCompleteListView As System.Windows.Forms.ListView
+    Private WithEvents colName As System.Windows.Forms.ColumnHeader
+    Private WithEvents colType As System.Windows.Forms.ColumnHeader
+    Private WithEvents UniverseSelection As System.Windows.Forms.ListView
+    Private WithEvents colCompanyName As System.Windows.Forms.ColumnHeader
+    Private WithEvents colTypeInstrument As System.Windows.Forms.ColumnHeader
+    Private WithEvents lblUniverseSelection As System.Windows.Forms.Label
+    Private WithEvents GroupBoxStepTwo As System.Windows.Forms.Panel
+    Private WithEvents pnlPeriod As System.Windows.Forms.Panel
+    Private WithEvents dtEndPeriod As Engine.DateTimeLantetix
+    Private WithEvents dtStartPeriod As Engine.DateTimeLantetix
+    Private WithEvents cmbDateEnd As System.Windows.Forms.ComboBox
+    Private WithEvents Label7 As System.Windows.Forms.Label
+    Private WithEvents rbPeriodFullHistory As System.Windows.Forms.RadioButton
+    Private WithEvents CMBPeriod As System.Windows.Forms.ComboBox
+    Private WithEvents CMBNb As System.Windows.Forms.ComboBox
+    Private WithEvents Label11 As System.Windows.Forms.Label
+    Private WithEvents rbPeriodLast As System.Windows.Forms.RadioButton
+    Private WithEvents rbPeriodRange As System.Windows.Forms.RadioButton
+    Private WithEvents pnlIntervalIntraday As System.Windows.Forms.Panel
+    Private WithEvents lblInterval As System.Windows.Forms.Label
+    Private WithEvents lblRange As System.Windows.Forms.Label
+    Private WithEvents cmbRangeIntraday As System.Windows.Forms.ComboBox
+    Private WithEvents cmbIntervalIntraday As System.Windows.Forms.ComboBox
+    Private WithEvents pnlDataFields As System.Windows.Forms.Panel
+    Private WithEvents ChkAdjusteDividend As System.Windows.Forms.CheckBox
+    Private WithEvents rbBasicNonAdjustedData As System.Windows.Forms.RadioButton
+    Private WithEvents rbBasicAdjustedData As System.Windows.Forms.RadioButton
+    Private WithEvents rbFullAdjustedData As System.Windows.Forms.RadioButton
+    Private WithEvents Label6 As System.Windows.Forms.Label
+    Private WithEvents pnlDataType As System.Windows.Forms.Panel
+    Private WithEvents rbIntradayQuotes As System.Windows.Forms.RadioButton
+    Private WithEvents rbDividend As System.Windows.Forms.RadioButton
+    Private WithEvents rbQuotes As System.Windows.Forms.RadioButton
+    Private WithEvents rbMarketCapitalisation As System.Windows.Forms.RadioButton
+End Class

@@ -1,0 +1,9 @@
+Module ModExtensions
+
+    ''' <summary>
+    ''' Negated IsNothing, so conditions read without Not.
+    ''' </summary>
+    Public Function IsNotNothing(obj As Object) As Boolean
+        Return Not IsNothing(obj)
+    End Function
+End Module
