@@ -95,6 +95,8 @@ namespace Lantetix
                 {
                     case IDS_DATA_IDSINT:
                         return (int)GetIds(buf, item.datapos, ref datalen);
+                    case IDS_DATA_INT:
+                        return ToInt32(buf, item.datapos);
                     case IDS_DATA_FLOAT:
                         return (int)GetDouble(item);
                     case IDS_DATA_DOUBLE:

@@ -38,6 +38,12 @@ namespace Lantetix
 
 		#region Public Declarations
 
+		/// <summary>The request codes that IntradayData sends.</summary>
+		public enum Requests
+		{
+			GetIntraday = (int)Lantetix.Realtime.Request.INTRADAY
+		}
+
 		public LantetixDSDll ids;
 		public bool loginOk;
 		public bool errorLogin;
@@ -364,7 +370,7 @@ namespace Lantetix
 		{
 			if (type == LantetixDSDll.Enums.EndLogin)
 				loginOk = true;
-			if ( type== LantetixDSDll.Enums.ProviderServices)
+			if ( type== LantetixDSDll.Enums.Providers)
 			{
 				LantetixDSDll.EnumProviderService eps = (LantetixDSDll.EnumProviderService)Marshal.PtrToStructure(data, typeof(LantetixDSDll.EnumProviderService));
 				string k = eps.pid.ToString()+":"+eps.sid.ToString();

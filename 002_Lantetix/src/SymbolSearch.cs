@@ -246,7 +246,7 @@ namespace Lantetix
 							{
 								// The feed name and code are looked up locally from the feed
 								// number in the reply.
-								LantetixComms.Feed feed = ids.GetFeedByFeednu((uint)symbolItem.feed);
+								LantetixComms.Feed feed = ids.GetFeedByFeednu(symbolItem.feed);
 								symbolItem.feed_code = feed.feedcode;
 								symbolItem.feed_description = feed.description;
 

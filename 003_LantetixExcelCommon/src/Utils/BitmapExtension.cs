@@ -11,7 +11,7 @@ namespace Lantetix.Excel.Common.Utils
 {
     public static class BitmapExtension
     {
-        public static BitmapImage ToBitmapImage(Image image)
+        public static BitmapImage ToBitmapImage(this Image image)
         {
             try
             {
