@@ -1,0 +1,63 @@
+using System;
+using System.Diagnostics;
+using System.Linq;
+using System.Threading;
+
+namespace Lantetix.Excel.Common.Business
+{
+    /// <summary>
+    /// Finds the running processes of a program by its name, given with or without ".exe" in any
+    /// case, and tells when they end: the static ProcessClosed event for one process, and an
+    /// instance's Terminated handler each time one process of its name ends.
+    /// </summary>
+    public class ProcessInfo
+    {
+        public static event EventHandler ProcessClosed;
+
+        public EventHandler Terminated { get; set; }
+
+        private readonly string processName;
+        private readonly Timer watch;
+        private int lastCount;
+
+        public ProcessInfo(string processName)
+        {
+            this.processName = processName;
+            lastCount = GetProcessCount(processName);
+            watch = new Timer(_ => CheckTerminated(), null, 1000, 1000);
+        }
+
+        private void CheckTerminated()
+        {
+            int count = GetProcessCount(processName);
+            if (count < lastCount)
+                Terminated?.Invoke(this, EventArgs.Empty);
+            lastCount = count;
+        }
+
+        public static Process[] GetProcessesList(string processName)
+        {
+            string name = processName.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) ? processName.Substring(0, processName.Length - 4) : processName;
+            return Process.GetProcesses().Where(p => string.Equals(p.ProcessName, name, StringComparison.OrdinalIgnoreCase)).ToArray();
+        }
+
+        public static int GetProcessCount(string processName)
+        {
+            return GetProcessesList(processName).Length;
+        }
+
+        public static bool IsAlreadyRunning(string processName)
+        {
+            return GetProcessCount(processName) > 0;
+        }
+
+        public static void MonitorForExit(Process process)
+        {
+            new Thread(() =>
+            {
+                process.WaitForExit();
+                ProcessClosed?.Invoke(process, EventArgs.Empty);
+            }) { IsBackground = true }.Start();
+        }
+    }
+}
