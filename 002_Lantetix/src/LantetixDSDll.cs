@@ -229,13 +229,20 @@ namespace Lantetix
 			SetClientServer(LocalClientServer, IntPtr.Zero);
 			SetClientServerEx(LocalClientServerEx, IntPtr.Zero);
 			userData = 0;
+			registered = this;
 		}
+
+		/// <summary>The instance whose delegates the native library holds: the last one created.</summary>
+		private static LantetixDSDll registered;
 		/// <summary>
 		/// Native callbacks are cleared before IDSDone, so the library holds no pointers into this
-		/// object's delegates once it is finalized.
+		/// object's delegates once it is finalized. An older instance, replaced by a newer one,
+		/// leaves the newer one's session alone.
 		/// </summary>
 		~LantetixDSDll()
 		{
+			if (!ReferenceEquals(registered, this))
+				return;
 			IDSSetConnected(null, IntPtr.Zero);
 			IDSSetError(null, IntPtr.Zero);
 			IDSSetDisconnected(null, IntPtr.Zero);

@@ -3,6 +3,7 @@ using Xunit;
 
 namespace Lantetix.Libraries.Tests
 {
+	[Collection("IDS session")]
 	public class IdsEncodingTests
 	{
 		[Fact]
