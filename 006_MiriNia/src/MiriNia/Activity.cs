@@ -7,8 +7,6 @@ using Lantetix.Excel.Functions;
 using Lantetix.Excel.Common.Business;
 using Lantetix.Excel.Common.Utils;
 using System.IO;
-using Lantetix.Excel.Common.Model.ServerParameters;
-using Lantetix.Excel.Functions.Business;
 
 namespace MiriNia
 {

@@ -10,8 +10,6 @@ namespace MiriNia {
     using WelnoFen;
     using log4net;
     using Lantetix.Excel.Common.Business;
-    using Lantetix.Excel.Common.IDP.Model;
-    using Lantetix.Excel.Common.Log;
     using Lantetix.Excel.Common.Model;
     using Lantetix.Excel.Common.Utils;
     using Lantetix.Excel.Common.IDP;
@@ -105,7 +103,7 @@ namespace MiriNia {
                     custom_field = custom_field.ToUpper().Replace(real_field, field.FieldId);
                 }
             }
-            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, fromExcel : true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, ConvertDoubleToInt : true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(companyCode.Trim(), period.Trim(), field, CacheItemCaller.INFGET, custom_field);
             if (myParamValidation.IsNotValid) {
                 return Error.displayError(myParamValidation.Text);
@@ -400,7 +398,7 @@ namespace MiriNia {
                 custom_field = custom_field.ToUpper().Replace(real_field, field.FieldId);
             }
 
-            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, fromExcel: true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, ConvertDoubleToInt: true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(companyCode.Trim(), datesList.First().Trim(), field, CacheItemCaller.INFGETHIST,
                                                                                   custom_field, datesList);
             if (myParamValidation.IsNotValid) {
@@ -702,7 +700,7 @@ namespace MiriNia {
                 return setErrorResponse(Error.displayError("#Err 1010 - IDP Communication Error - Wait, Retry or check your credentials."));
             }
 
-            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, fromExcel : true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, ConvertDoubleToInt : true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(search_string.Trim(), string.Empty, null, CacheItemCaller.INFINSTRUMENTSEARCH);
             if (myParamValidation.IsNotValid) {
                 return Error.displayError(myParamValidation.Text);
@@ -734,7 +732,7 @@ namespace MiriNia {
                 return setErrorResponse(Error.displayError("#Err 1010 - IDP Communication Error - Wait, Retry or check your credentials."));
             }
 
-            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, fromExcel: true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, ConvertDoubleToInt: true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(input_code.Trim(), string.Empty, null, CacheItemCaller.INFALLLISTINGS);
             if (myParamValidation.IsNotValid) {
                 return Error.displayError(myParamValidation.Text);
@@ -828,7 +826,7 @@ namespace MiriNia {
                 return setErrorResponse(Error.displayError("#Err 1010 - IDP Communication Error - Wait, Retry or check your credentials."));
             }
 
-            AdvancedParameters myAdvParam = new AdvancedParameters(settings, fromExcel: true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(settings, ConvertDoubleToInt: true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(instrument_code.Trim(), string.Empty, null, CacheItemCaller.INFCONTRIBUTE);
             if (myParamValidation.IsNotValid) {
                 return setErrorResponse(Error.displayError(myParamValidation.Text));
@@ -1069,7 +1067,7 @@ namespace MiriNia {
 
             Field field = (Field)validation;
 
-            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, fromExcel: true);
+            AdvancedParameters myAdvParam = new AdvancedParameters(advParam, ConvertDoubleToInt: true);
             ResultValidation myParamValidation = myAdvParam.ValidateAllParameters(companyCode.Trim(), string.Empty, field, CacheItemCaller.INFGETTABLE);
             if (myParamValidation.IsNotValid) {
                 return Error.displayError(myParamValidation.Text);
@@ -1748,7 +1746,7 @@ namespace MiriNia {
                 } else {
                     return Error.displayError("#Err 3011 - Unauthorized field [" + fieldId + "]");
                 }
-                fieldFullName = ViewController.GetCustomDefinition(footic_description,field.Name);
+                fieldFullName = ViewController.GetCustomDefinition(footic_description,field.Name, null, null, false);
             } else {
                 fieldFullName = field.FullName;
             }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using ExcelDna.Integration;
 using Microsoft.Office.Interop.Excel;
-using Lantetix.Excel.Functions.Analysis.Xml;
 using System.IO;
 
 

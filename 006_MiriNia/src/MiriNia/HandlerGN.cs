@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using ExcelDna.Integration;
 using Microsoft.Office.Interop.Excel;
-using Lantetix.Excel.Functions.Analysis.Xml;
 
 
 namespace MiriNia

@@ -3,10 +3,8 @@ using System;
 using System.Collections.Generic;
 using Excel = Microsoft.Office.Interop.Excel;
 using Microsoft.Office.Interop.Excel;
-using MiriNia.Common;
 using Newtonsoft.Json;
 using MiriNia.Model;
-using IDP;
 using ExcelDna.IntelliSense;
 
 namespace MiriNia
@@ -33,7 +31,7 @@ namespace MiriNia
             CornerRangeReset();
             // Reserves two rows beyond NbLines for the header, so the cleared and filled block
             // covers the title rows as well as the data.
-            SetReturnRange(rowAdditional: 2, NbLines, NbCols, false);
+            SetReturnRange(Lineref: 2, NbLines, NbCols, false);
             // Contents and formats are both cleared so a shorter or untitled result leaves no
             // stale values or header styling from an earlier, larger fill.
             rData.ClearContents();
@@ -62,10 +60,10 @@ namespace MiriNia
         {
             rData.Font.Name = "Calibri Light";
             rData.Font.Size = 10;
-            Console.Write(rData[Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing]);
+            Console.Write(rData.get_Address(Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing));
             // Spans only the first row of the data block, from column 1 to NbCols.
             Range excelrange = rData.Parent.Range[rData.Cells[1, 1], rData.Cells[1, NbCols]];
-            Console.Write(excelrange[Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing]);
+            Console.Write(excelrange.get_Address(Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing));
             excelrange.Font.Name = "Calibri Light";
             excelrange.Font.Size = 10;
             excelrange.Font.ColorIndex = XlColorIndex.xlColorIndexAutomatic;
@@ -97,10 +95,10 @@ namespace MiriNia
         {
             rData.Font.Name = "Calibri Light";
             rData.Font.Size = 10;
-            Console.Write(rData[Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing]);
+            Console.Write(rData.get_Address(Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing));
             // The header block is the first three rows of the data block.
             Range excelrange = rData.Parent.Range[rData.Cells[1, 1], rData.Cells[3, NbCols]];
-            Console.Write(excelrange[Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing]);
+            Console.Write(excelrange.get_Address(Type.Missing, Type.Missing, XlReferenceStyle.xlA1, Type.Missing, Type.Missing));
             excelrange.Font.Name = "Calibri Light";
             excelrange.Font.Size = 10;
             excelrange.Font.ColorIndex = XlColorIndex.xlColorIndexAutomatic;

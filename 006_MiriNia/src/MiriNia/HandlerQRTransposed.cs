@@ -73,12 +73,12 @@ namespace MiriNia
             // table is taken as one row tall.
             if (!string.IsNullOrWhiteSpace(end.Offset[1, 0].Text))
             {
-                end = end.End(XlDirection.xlDown);
+                end = end.End[XlDirection.xlDown];
             }
             Range rightCell = _RefreshCell.Offset[2, 0];
             if (!string.IsNullOrWhiteSpace(rightCell.Offset[0, 1].Text))
             {
-                rightCell = rightCell.End(XlDirection.xlToRight);
+                rightCell = rightCell.End[XlDirection.xlToRight];
             }
             Range newEnd = Sheet.Cells[end.Row, rightCell.Column];
             return Sheet.Range[TopLefCell, newEnd];
@@ -90,13 +90,13 @@ namespace MiriNia
             _PreviousLastRow = TopLefCell.Offset[3, 0].Row;
             if (!string.IsNullOrWhiteSpace(TopLefCell.Offset[4, 0].Text))
             {
-                _PreviousLastRow = TopLefCell.Offset[3, 0].End(XlDirection.xlDown).Row;
+                _PreviousLastRow = TopLefCell.Offset[3, 0].End[XlDirection.xlDown].Row;
             }
 
             _PreviousLastColumn = TopLefCell.Offset[2, 2].Column;
             if (!string.IsNullOrWhiteSpace(TopLefCell.Offset[2, 3].Text))
             {
-                _PreviousLastColumn = TopLefCell.Offset[2, 2].End(XlDirection.xlToRight).Column;
+                _PreviousLastColumn = TopLefCell.Offset[2, 2].End[XlDirection.xlToRight].Column;
             }
 
             // Example: with the top row at 5 and 4 fields, data fills rows 8 to 11, and 5 + 4 + 2

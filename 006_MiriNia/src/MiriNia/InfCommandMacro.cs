@@ -1,11 +1,9 @@
 using ExcelDna.Integration;
 using Lantetix.Excel.Common.Business;
-using Lantetix.Excel.Common.Trace;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.View;
-using Lantetix.Excel.Functions.Constants;
+using static Lantetix.Excel.Functions.Constants;
 using Lantetix.Excel.Functions.View;
-using Lantetix.IDP.Wrapper.Wrapper.EntityFramework;
 using MiriNia.Model;
 using log4net;
 using Microsoft.Office.Interop.Excel;

@@ -14,7 +14,6 @@ using ExcelDna.Integration.CustomUI;
 using Lantetix.Excel.Common.Business;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.View;
-using Lantetix.Excel.Common.View.Manager;
 using Lantetix.Excel.Common.View.Notification;
 using Lantetix.Excel.Functions;
 using Lantetix.Excel.Functions.Model.UserLists;
@@ -141,7 +140,7 @@ namespace MiriNia
 
 		public Bitmap GetImage(IRibbonControl ribbonControl)
 		{
-			return new Bitmap(BitmapExtension.getResourcesImage("Functions_icon.png"));
+			return new Bitmap(BitmapExtension.getResourcesImage("Functions_icon"));
 		}
 
 		public Bitmap ImgAddIn(IRibbonControl ribbonControl)
@@ -961,7 +960,7 @@ namespace MiriNia
 				{
 					if (item.GetChild() is InfGetHistPanel infGetHistPanel)
 					{
-						infGetHistPanel.myPanel.RefreshPanel(newPanel: true);
+						infGetHistPanel.myPanel.RefreshPanel(resetErrors: true);
 					}
 				}
 				else if (_TaskPane.Title.ContainsIgnoreCase("INFGET"))
@@ -981,14 +980,14 @@ namespace MiriNia
 					}
 					if (infGetPanel != null)
 					{
-						infGetPanel.myPanel.RefreshPanel(newPanel: true);
+						infGetPanel.myPanel.RefreshPanel(resetErrors: true);
 					}
 				}
 				else if (_TaskPane.Title.ContainsIgnoreCase("RTD"))
 				{
 					if (item.GetChild() is RTDPanel rTDPanel)
 					{
-						rTDPanel.myPanel.RefreshPanel(newPanel: true);
+						rTDPanel.myPanel.RefreshPanel(resetErrors: true);
 					}
 				}
 			}
@@ -1033,7 +1032,7 @@ namespace MiriNia
 			}
 			try
 			{
-				return FunctionsAddin.XLapp[rangeName] != null;
+				return FunctionsAddin.XLapp.Range[rangeName] != null;
 			}
 			catch
 			{
@@ -1135,22 +1134,22 @@ namespace MiriNia
 
 		public void ShowQuickReportWizardFromRibbon(IRibbonControl ribbonControl)
 		{
-			XmlCreator.ShowNewWizard("NEW_QR", deleteContent: true, "QR21");
+			XmlCreator.ShowNewWizard("NEW_QR", fromRibbon: true, "QR21");
 		}
 
 		public void ShowTimeSeriesWizardFromRibbon(IRibbonControl ribbonControl)
 		{
-			XmlCreator.ShowNewWizard("NEW_TS", deleteContent: true, "TS21");
+			XmlCreator.ShowNewWizard("NEW_TS", fromRibbon: true, "TS21");
 		}
 
 		public void ShowQuickReportWizard(IRibbonControl ribbonControl)
 		{
-			XmlCreator.ShowNewWizard("NEW_QR", deleteContent: false, "QR21");
+			XmlCreator.ShowNewWizard("NEW_QR", fromRibbon: false, "QR21");
 		}
 
 		public void ShowTimeSeriesWizard(IRibbonControl ribbonControl)
 		{
-			XmlCreator.ShowNewWizard("NEW_TS", deleteContent: false, "TS21");
+			XmlCreator.ShowNewWizard("NEW_TS", fromRibbon: false, "TS21");
 		}
 
 		public void DownloadMyList(IRibbonControl ribbonControl)
@@ -1258,12 +1257,12 @@ namespace MiriNia
 
 		public void UploadList(IRibbonControl ribbonControl)
 		{
-			XmlCreator.ShowNewWizard("UploadList", deleteContent: false, "");
+			XmlCreator.ShowNewWizard("UploadList", fromRibbon: false, "");
 		}
 
 		public void QuickLookup(IRibbonControl ribbonControl)
 		{
-			XmlCreator.QuickLookup(FunctionsAddin.GetActiveCell(), deleteContent: false, isCompanyCode: true);
+			XmlCreator.QuickLookup(FunctionsAddin.GetActiveCell(), sync: false, interactiveCL: true);
 		}
 
 		public void AdvancedLookup(IRibbonControl ribbonControl)

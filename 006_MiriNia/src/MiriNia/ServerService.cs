@@ -261,7 +261,7 @@ namespace MiriNia
             string url = GetURLFromField(myField, companyCode);
             // This builds the POST body and doubles as validation. An error string in place of a
             // body stops the request.
-            AdvancedParameters advProp = new AdvancedParameters(advParam, fromFormula: true);
+            AdvancedParameters advProp = new AdvancedParameters(advParam, ConvertDoubleToInt: true);
             // this validation is for parameter validation
             string postData = advProp.ValidateAllParameters(companyCode, "", myField, CacheItemCaller.INFGET, customField, null, fromPanel).Text;
 
@@ -741,7 +741,7 @@ namespace MiriNia
                 if (result.IsNotEmpty())
                 {
                     IExcelObserver nullObs = null;
-                    CacheItem myCachedResult = new CacheItem(CacheItemStatus.TERMINATED, new string[] { }, nullObs, result);
+                    CacheItem myCachedResult = new CacheItem(CacheItemStatus.TERMINATED, new string[] { }, nullObs, result, null);
                     // The stored item is already TERMINATED, so later subscriptions push it
                     // immediately.
                     FunctionsAddin.cacheCodeConvert[key.ToUpper()] = myCachedResult;

@@ -5,14 +5,11 @@ using System.Collections.Generic;
 using System.Linq;
 using ExcelDna.Integration;
 using MiriNia.Model;
-using Lantetix.Excel.Common.Settings;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.IDP;
 using Excel = Microsoft.Office.Interop.Excel;
 using Lantetix.Excel.Common.Model;
 using Lantetix.Excel.Common;
-using Lantetix.Excel.Common.SettingsManager;
-using Lantetix.Excel.Common.Cache;
 using System.Globalization;
 using log4net;
 using static Lantetix.Excel.Functions.Constants;
@@ -124,7 +121,7 @@ namespace MiriNia
             // Fields and values are paired by index, so both lists must have the same length.
             if (fields.Count != data.Count)
             {
-                return Error.displayError("#Err 2004 - Contribution fields and value are not coherent", formula: true);
+                return Error.displayError("#Err 2004 - Contribution fields and value are not coherent", displayExcelNA: true);
             }
 
             Dictionary<string, dynamic> correctedData = new Dictionary<string, dynamic>();
@@ -135,13 +132,13 @@ namespace MiriNia
                 RTDFields RtdField = RTDFieldManager.GetField(fields[i].ToString(), FunctionsAddin.XLapp);
                 if (RtdField == null)
                 {
-                    return Error.displayError("#Err 3010 - Invalid field_name" + string.Format(" [{0}]", fields[i]), formula: true);
+                    return Error.displayError("#Err 3010 - Invalid field_name" + string.Format(" [{0}]", fields[i]), displayExcelNA: true);
                 }
                 object correctedValue = data[i];
                 // Is value correct type
                 if (correctedValue.IsNotA<System.Double>() && correctedValue.IsNotA<System.Int64>() && correctedValue.IsNotA<int>() && correctedValue.IsNotA<string>())
                 {
-                    return Error.displayError("#Err 2002 - Invalid contribution value" + string.Format(" [{0}]", correctedValue), formula: true);
+                    return Error.displayError("#Err 2002 - Invalid contribution value" + string.Format(" [{0}]", correctedValue), displayExcelNA: true);
                 }
 
                 // Dictionary.Add throws on a duplicate key, so the same RTD field given twice,
@@ -152,7 +149,7 @@ namespace MiriNia
             // empty.
             if (correctedData.Count < 1)
             {
-                return Error.displayError("#Err 2007 - no data to contribute", formula: true);
+                return Error.displayError("#Err 2007 - no data to contribute", displayExcelNA: true);
             }
             return correctedData;
         }

@@ -24,8 +24,6 @@ using System.Windows.Controls.Primitives;
 using System.Diagnostics;
 using Field = MiriNia.Model.Field;
 using WelnoFen;
-using Lantetix.Excel.Common.Settings;
-using ControlLibrary.LantetixCore.WindowsTools;
 using Constants = Lantetix.Excel.Functions.Constants;
 
 namespace MiriNia.View
@@ -1656,7 +1654,7 @@ namespace MiriNia.View
                         // be stored in upper case.
                         if (index.Key.StartsWith(inputText.ToUpper()))
                         {
-                            var instrument = new Instrument(index.Value.IndexName, index.Value.IndexId, index.Value.IndexCountry, "", "", "", "", "", "", "", "", "", "", Constants.InstrumentType.INDEX);
+                            var instrument = new Instrument(index.Value.IndexName, index.Value.IndexId, index.Value.IndexCountry, "", "", "", "", "", "", "", "", "", "", (int)Constants.InstrumentType.INDEX);
                             listCat.Add(instrument);
                         }
                     }

@@ -7,18 +7,11 @@ using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using System.Windows.Media;
-using MiriNia.Exceptions;
 using MiriNia.Model;
-using MiriNia.Properties;
-using Lantetix.Excel.Common.WebServices.API;
-using MiriNia.WebServices.API;
 using Lantetix.Excel.Common.Business;
-using MiriNia.View.Tooltip;
-using MiriNia.Core;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.View.Notification;
 using System.Text.RegularExpressions;
-using Lantetix.Excel.Common.WebServices;
 
 #pragma warning disable 0105
 #pragma warning restore 0105
@@ -407,7 +400,7 @@ namespace MiriNia.View
             myPanel.SetActiveControl(null);
             // The full reset runs before the pane closes, so the next opening starts from an empty
             // form.
-            myPanel.RefreshPanel(fullReset: true);
+            myPanel.RefreshPanel(resetErrors: true);
             if (newField)
             {
                 applyNewField = false;
@@ -670,7 +663,7 @@ namespace MiriNia.View
             txtCompanyName.BorderBrush = ContextView.BorderColor;
             if (_refCompany != null && !txtCompanyName.Text.StartsWith("="))
             {
-                txtCompanyName.SetError(isError: true, _refCompany);
+                txtCompanyName.SetError(isAnError: true, _refCompany);
             }
             // Fewer than 2 non-blank characters start no search. The empty-value error is held
             // back while the form is loading.
@@ -703,13 +696,13 @@ namespace MiriNia.View
 
                     if (txtCompanyName.Text.StartsWith("=") && txtCompanyName.Text.ContainsIgnoreCase(":"))
                     {
-                        txtCompanyName.SetError(isError: true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + txtCompanyName.Text + "]");
+                        txtCompanyName.SetError(isAnError: true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + txtCompanyName.Text + "]");
                         myPanel.RefreshControl(txtCompanyName);
                         return;
                     }
                     ValidateParameters();
                 }
-                txtCompanyName.SetError(isError: false, null, "");
+                txtCompanyName.SetError(isAnError: false, null, "");
                 // An address with "$" is taken as a fixed cell reference and is not sent to the
                 // company search.
                 if (!txtCompanyName.Text.ContainsIgnoreCase("$"))
@@ -777,7 +770,7 @@ namespace MiriNia.View
         /// </summary>
         internal void SetRetrievedCompany(string companyCode)
         {
-            AddToListParameters("company", companyCode, ListMainParameters, removeIfExist: true);
+            AddToListParameters("company", companyCode, ListMainParameters, isDisplayResultOk: true);
             lblElementCompany.Text = "\"" + companyCode + "\", ";
             lblElementCompany.Foreground = ContextView.TitleColor;
             paramDetails.Visibility = Visibility.Visible;
@@ -849,7 +842,7 @@ namespace MiriNia.View
                     }
                     if (cmbField.Text.StartsWith("=") && cmbField.Text.ContainsIgnoreCase(":"))
                     {
-                        cmbField.SetError(isError: true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + cmbField.Text + "]");
+                        cmbField.SetError(isAnError: true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + cmbField.Text + "]");
                         Field_Display();
                         myPanel.RefreshControl(cmbField);
                         return;
@@ -875,12 +868,12 @@ namespace MiriNia.View
                     Field_Display(data2, displayCustom);
                 }
             }
-            cmbField.SetError(isError: false, null, "");
+            cmbField.SetError(isAnError: false, null, "");
             // The reference-field error is shown again after the reset unless the text is a cell
             // reference or the custom keyword is unchanged.
             if (_refField != null && !cmbField.Text.StartsWith("=") && !_refCustom.EqualsIgnoreCase(_customField))
             {
-                cmbField.SetError(isError: true, _refField);
+                cmbField.SetError(isAnError: true, _refField);
             }
             myPanel.RefreshControl(cmbField);
         }
@@ -910,14 +903,14 @@ namespace MiriNia.View
                 // Fields with service 8 are company-information fields. They have no period, so
                 // the period is cleared and its validator forced to true.
                 isCompInfo = myField.Services.Any((int s) => s == 8);
-                AddToListParameters("field", myField.FieldId, ListMainParameters, removeIfExist: true);
+                AddToListParameters("field", myField.FieldId, ListMainParameters, isDisplayResultOk: true);
                 cmbCalculation.ItemsSource = ViewController.GetCalculationFields(myField);
                 cmbCalculationDurationIndex.ItemsSource = ViewController.GetCalculationDurationIndex();
                 cmbCalculationDurationPeriod.ItemsSource = ViewController.GetCalculationDurationPeriod(FieldManager.isCalculationField(myField));
                 // Service 30 selects the source list for beta and volatility.
                 if (myField.Services.Contains(30))
                 {
-                    cmbSource.ItemsSource = ViewController.GetSources(isBetaVolat: true);
+                    cmbSource.ItemsSource = ViewController.GetSources(isEsgField: true);
                 }
                 else
                 {
@@ -948,7 +941,7 @@ namespace MiriNia.View
                 else
                 {
                     cmbPeriod.Text = string.Empty;
-                    RemoveFromListParameters("period", ListMainParameters, fromPeriod: true);
+                    RemoveFromListParameters("period", ListMainParameters, isDisplayResultOk: true);
                     errorPeriod.Visibility = Visibility.Hidden;
                     SetValidators(new Dictionary<string, bool>
                 {

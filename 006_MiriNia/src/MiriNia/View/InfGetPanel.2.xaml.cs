@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Controls;
 using Lantetix;
-using Lantetix.Excel.Common.DataProvider;
 using Lantetix.Excel.Functions;
 using Lantetix.Excel.Common.Utils;
 using System.Linq;
@@ -11,7 +10,6 @@ using Lantetix.Excel.Common.Business;
 using Newtonsoft.Json.Linq;
 using Lantetix.Excel.Common;
 using MiriNia.Model;
-using Lantetix.Excel.Common.Controller;
 using System.Windows.Input;
 
 namespace MiriNia.View

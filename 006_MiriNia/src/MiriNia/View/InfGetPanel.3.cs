@@ -15,7 +15,6 @@ using System.Windows.Input;
 using System.Windows.Threading;
 using System.Threading;
 using System.Windows.Media;
-using Lantetix.Excel.Common.ContextUpdate.Model;
 
 namespace MiriNia.View {
     /// <summary>

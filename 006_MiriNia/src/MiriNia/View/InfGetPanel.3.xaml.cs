@@ -13,7 +13,7 @@ using Newtonsoft.Json;
 using Lantetix.Excel.Common.Business;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Functions;
-using Lantetix.Excel.Functions.Constants;
+using static Lantetix.Excel.Functions.Constants;
 using Microsoft.Win32;
 
 namespace MiriNia.View

@@ -1,11 +1,6 @@
 using Lantetix.Excel.Common;
-using Lantetix.Excel.Common.PresentationLayer;
-using Lantetix.Excel.Common.Tools;
 using Lantetix.Excel.Common.Utils;
-using Lantetix.Excel.CommonView.Pieces;
-using Lantetix.Excel.CommonView.ViewModel;
 using MiriNia.Model;
-using MiriNia.Service;
 using System;
 using System.Collections.Generic;
 using System.Windows;

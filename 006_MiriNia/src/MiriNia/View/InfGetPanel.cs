@@ -8,23 +8,13 @@ using System.Windows;
 using System.Windows.Input;
 using System.Windows.Media.Animation;
 using ExcelDna.Integration;
-using Lantetix.Crypto;
-using Lantetix.Excel.Business;
-using Lantetix.Excel.Business.Http;
 using Lantetix.Excel.Common.Business;
-using Lantetix.Excel.Common.Business.Utils;
-using Lantetix.Excel.Common.Indexes;
 using Lantetix.Excel.Common.Model;
-using Lantetix.Excel.Common.Net;
-using Lantetix.Excel.Common.UserCommunication;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.View.Notification;
-using Lantetix.Excel.Common.Wrappers.Input;
 using Lantetix.Excel.Functions;
 using static Lantetix.Excel.Functions.Constants;
 using Lantetix.Excel.Functions.Utils;
-using Lantetix.Excel.WorkspaceManager;
-using Lantetix.ExcelPluggin;
 using MiriNia.Model;
 using Microsoft.Win32;
 using Newtonsoft.Json;
@@ -36,7 +26,6 @@ using ComboBoxItem = System.Windows.Controls.ComboBoxItem;
 using Control = System.Windows.Controls.Control;
 using Expander = System.Windows.Controls.Expander;
 using ListView = System.Windows.Controls.ListView;
-using Point = Microsoft.Office.Interop.Excel.Point;
 using TextBox = System.Windows.Controls.TextBox;
 using UserControl = System.Windows.Controls.UserControl;
 using Clipboard = System.Windows.Clipboard;
@@ -114,7 +103,7 @@ namespace MiriNia.View
                 Name = item.name,
                 Code = item.id,
                 Country = item.country_code,
-                InstrumentType = Enum.GetName(typeof(InstrumentType), InstrumentType.Instrument)
+                InstrumentType = Enum.GetName(typeof(InstrumentType), InstrumentType.LANTETIX_INSTRUMENT)
             });
         }
 
@@ -132,7 +121,7 @@ namespace MiriNia.View
                         // keys are expected to be upper case.
                         if (index.Key.StartsWith(inputText.ToUpper()))
                         {
-                            var instrument = new Instrument(index.Value.IndexName, index.Value.IndexId, index.Value.IndexCountry, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, (int)InstrumentType.Index);
+                            var instrument = new Instrument(index.Value.IndexName, index.Value.IndexId, index.Value.IndexCountry, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty, (int)InstrumentType.INDEX);
                             lookupIndexResult.Add(instrument);
                         }
                     }
@@ -202,7 +191,7 @@ namespace MiriNia.View
                     
                     // User click the text field and configured a custom field
                     if (cmbField.Text.StartsWith("=") && field.EqualsIgnoreCase(cmbField.Text.Substring(1)))
-                        excelCellField = ((Application) FunctionsAddin.XLapp)[field].Text.Trim();
+                        excelCellField = ((Application) FunctionsAddin.XLapp).Range[field].Text.Trim();
                     // When the cell text equals the stored custom field the reference is kept, so
                     // the formula follows the cell; otherwise the custom field is written as a
                     // literal.

@@ -2,7 +2,6 @@ using Lantetix.Excel.Common;
 using Lantetix.Excel.Common.Utils;
 using Lantetix.Excel.Common.View.Notification;
 using ExcelDna.Integration;
-using Lantetix.Excel.Functions.Main.View;
 using MiriNia.Model;
 using Microsoft.Office.Interop.Excel;
 using Newtonsoft.Json;
@@ -16,8 +15,6 @@ using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Reflection;
 using Lantetix.Excel.Common.View;
-using Lantetix.Excel.Common.View.Controls;
-using Lantetix.Excel.Common.View.Windows;
 using System.Windows.Media;
 using Newtonsoft.Json.Linq;
 

@@ -629,7 +629,7 @@ namespace MiriNia.View
             DateTime date;
             // Runs on every focus loss, so a typed date syncs the picker, which then raises
             // datePicker_SelectionChanged.
-            if (cmbPeriod.Text.ParseMultiFormat(out date))
+            if (DateTimeWrapper.ParseMultiFormat(cmbPeriod.Text, out date))
             {
                 lblDescription.Visibility = Visibility.Collapsed;
                 lblDate.Visibility = Visibility.Visible;

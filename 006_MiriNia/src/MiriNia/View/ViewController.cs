@@ -1,6 +1,6 @@
 using Lantetix.Excel.Common.Business;
 using Lantetix.Excel.Common.Utils;
-using Lantetix.Excel.Functions.Constants;
+using static Lantetix.Excel.Functions.Constants;
 using MiriNia.Model;
 using log4net;
 using Microsoft.Win32;

@@ -17,6 +17,8 @@ using System.Windows;
 using System.Web;
 using System.Linq;
 using Lantetix.Excel.Common.Utils;
+using MiriNia;
+using JwtSecurityToken = System.IdentityModel.Tokens.Jwt.JwtSecurityToken;
 
 namespace Lantetix.Excel.Functions
 {
@@ -48,9 +50,8 @@ namespace Lantetix.Excel.Functions
                 if (!CheckTokenLifeTime())
                     RequestToken();
 
-                // If every branch of RequestToken ends without setting a token, jwtSecurityToken
-                // is still null here.
-                return jwtSecurityToken.RawData;
+                // Null when RequestToken ends without a token.
+                return jwtSecurityToken?.RawData;
             }
         }
 
@@ -154,7 +155,7 @@ namespace Lantetix.Excel.Functions
         {
             username = string.Empty;
             dynamic app = null;
-            if (!ProcessInfo.IsAlreadyRunning("ontrade"))
+            if (!Lantetix.Excel.Common.Business.ProcessInfo.IsAlreadyRunning("ontrade"))
             {
                 MessageReport messageBox;
                 try
@@ -362,9 +363,7 @@ namespace Lantetix.Excel.Functions
             if (jwtSecurityToken == null)
                 return false;
 
-            // Uses local time. ValidTo on standard JWT types is in UTC, so this margin can shift
-            // by the machine's UTC offset.
-            return (jwtSecurityToken.ValidTo - DateTime.Now).TotalSeconds > 30;
+            return (jwtSecurityToken.ValidTo - DateTime.UtcNow).TotalSeconds > 30;
         }
     }
 }

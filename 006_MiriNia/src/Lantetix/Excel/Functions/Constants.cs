@@ -431,6 +431,25 @@ namespace Lantetix.Excel.Functions
         public const string TRUE = "TRUE";
         public const string FALSE = "FALSE";
 
+        // Keys of the INFGETHIST panel's parameter lists, the same as the request's.
+        public const string INFPARM_COMPANY = JSON_PARAM_REF_COMPANY;
+        public const string INFPARM_FIELD = JSON_PARAM_REF_FIELD;
+        public const string INFPARM_FROM_DATE = JSON_PARAM_REF_FROM_DATE;
+        public const string INFPARM_TO_DATE = JSON_PARAM_REF_TO_DATE;
+        public const string REFERENCE_DATE = JSON_PARAM_REF_DATE;
+        public const string DURATION = JSON_PARAM_DURATION;
+        public const string FREQUENCY = JSON_PARAM_FREQUENCY;
+        public const string SORT = JSON_PARAM_SORT;
+        public const string CURRENCY = JSON_PARAM_CURR;
+        public const string ADJUSTMENT = JSON_PARAM_ADJUSTED;
+        public const string SCALEFACTOR = JSON_PARAM_SCALE_FACTOR;
+        public const string BACKPADDING = JSON_PARAM_BACKD;
+        public const string ROUNDINGDECIMALS = JSON_PARAM_ROUNDING_DECIMALS;
+        public const string ORIENTATION = JSON_PARAM_ORIENTATION;
+        public const string HEADER = JSON_PARAM_HEADER;
+        public const string PROPERTY = JSON_PARAM_PROPERTY;
+        public const string EQUALS_OP = "=";
+
         public const string JSON_PARAM_VALUE_NAME = "valuename";
 
         public const string JSON_PARAM_STATISTICS = "statistics";
@@ -571,7 +590,9 @@ namespace Lantetix.Excel.Functions
             RECEIVED = 2,
             TERMINATED = 3,
             FULL = 4,
-            STOPPED = 5
+            STOPPED = 5,
+            // From a received result on, the caches answer with the stored result.
+            CALCULATING = RECEIVED
         }
 
         public enum InstrumentType
@@ -837,7 +858,7 @@ namespace Lantetix.Excel.Functions
         /// Uppercases the key, parses it once into calculatedFieldDico and returns the plain field
         /// part. For "SALES" that is "SALES" itself. A null key throws on ToUpper.
         /// </summary>
-        public static string GetFieldByCustomField(string key)
+        public static string GetFieldByCustomField(this string key)
         {
             ParseCalculatedField(key.ToUpper());
             calculatedFieldDico.TryGetValue(key.ToUpper(), out string value);
