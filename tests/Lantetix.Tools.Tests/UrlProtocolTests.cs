@@ -19,7 +19,7 @@ namespace Lantetix.Tools.Tests
 
 		public UrlProtocolTests()
 		{
-			string fake = Path.Combine(Path.GetTempPath(), "fake-engine", "FenraLin");
+			string fake = Path.Combine(Path.GetTempPath(), "fake-engine-" + Guid.NewGuid().ToString("N"), "FenraLin");
 			Directory.CreateDirectory(Path.GetDirectoryName(fake));
 			File.Copy("/bin/sleep", fake, true);
 			engine = Process.Start(fake, "60");
@@ -28,6 +28,7 @@ namespace Lantetix.Tools.Tests
 		public void Dispose()
 		{
 			engine.Kill();
+			engine.WaitForExit();
 		}
 
 		private string Run(string link)

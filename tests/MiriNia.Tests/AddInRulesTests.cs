@@ -1,0 +1,76 @@
+using System.Collections.Generic;
+using ExcelDna.Integration;
+using Lantetix.Excel.Functions;
+using MiriNia;
+using Xunit;
+using Excel = Microsoft.Office.Interop.Excel;
+
+namespace MiriNia.Tests
+{
+	// The add-in's own rules that need no server, on the in-memory Excel as the add-in sees it.
+	public class AddInRulesTests
+	{
+		static AddInRulesTests()
+		{
+			var excel = new Excel.Application();
+			excel.Workbooks.Add();
+			ExcelDnaUtil.Application = excel;
+			new FunctionsAddin().InitializeTasks();
+		}
+
+		private static string Validate(string json, Constants.CacheItemCaller caller = Constants.CacheItemCaller.INFGET)
+		{
+			var result = new AdvancedParameters(json).ValidateAdvancedParameters(caller, false);
+			return result.IsValid ? "OK " + result.Text : result.Text;
+		}
+
+		[Fact]
+		public void AdvancedParametersAreCheckedAndNormalised()
+		{
+			Assert.StartsWith("#Err 3030", Validate("{\"backpadding\":\"two\"}"));
+			Assert.StartsWith("#Err 3035", Validate("{\"property\":9}"));
+			Assert.StartsWith("#Err 3034", Validate("{\"frequency\":\"Y\"}"));
+			Assert.Contains("FDS", Validate("{\"source\":\"FactSet\"}"));
+			Assert.Contains("20240301", Validate("{\"referencedate\":\"2024-03-01\"}"));
+		}
+
+		[Fact]
+		public void InfGetAnswersFromTheCacheOnceAResultIsReceived()
+		{
+			var cache = FunctionsAddin.cacheInfGet;
+			cache[CacheInfGet.GetKey("A1234BC", "PRICE", "{}")] = new CacheItem(Constants.CacheItemStatus.RECEIVED, new string[0], null, "42", Constants.CacheItemCaller.INFGET);
+			cache[CacheInfGet.GetKey("B1234BC", "PRICE", "{}")] = new CacheItem(Constants.CacheItemStatus.PENDING, new string[0], null, "41", Constants.CacheItemCaller.INFGET);
+			Assert.Equal("42", cache.GetInfGetValue("A1234BC", "PRICE", "{}", ""));
+			Assert.NotEqual("41", cache.GetInfGetValue("B1234BC", "PRICE", "{}", ""));
+		}
+
+		[Fact]
+		public void AnArrayLargerThanItsCallerIsReEnteredOverItsOwnSize()
+		{
+			var sheet = (Excel.Worksheet)FunctionsAddin.XLapp.ActiveWorkbook.Worksheets[1];
+			FunctionsAddin.XLapp.Calculation = Excel.XlCalculation.xlCalculationManual;
+			sheet.Range["D1"].Formula = "=MAKEARRAY()";
+			var sheetId = ((ExcelReference)XlCall.Excel(XlCall.xlSheetId, "[" + FunctionsAddin.XLapp.ActiveWorkbook.Name + "]" + sheet.Name)).SheetId;
+			XlCall.Caller = new ExcelReference(0, 0, 3, 3, sheetId);
+			var array = new object[3, 2] { { 1.0, 2.0 }, { 3.0, 4.0 }, { 5.0, 6.0 } };
+			Assert.Same(array, ArrayResizer.Resize(array));
+			ExcelAsyncUtil.RunQueuedMacros();
+			Assert.Equal("=MAKEARRAY()", sheet.Range["D1:E3"].FormulaArray);
+
+			XlCall.Caller = new ExcelReference(0, 2, 3, 4, sheetId);   // already D1:E3
+			ArrayResizer.Resize(array);
+			sheet.Range["D1:E3"].ClearContents();
+			ExcelAsyncUtil.RunQueuedMacros();
+			Assert.Null(sheet.Range["D1"].Value2);   // nothing was queued for a caller of the right size
+			XlCall.Caller = null;
+		}
+
+		[Fact]
+		public void SymbolTypeTellsCompanyCodesAndRejectsNone()
+		{
+			Assert.Equal("CompanyCode", Functions.InfGetSymbolType("A1234BC", false));
+			Assert.Equal("1", Functions.InfGetSymbolType("A1234BC", true));
+			Assert.Equal("#Err 3004 - Invalid code", Functions.InfGetSymbolType(null, false));
+		}
+	}
+}
