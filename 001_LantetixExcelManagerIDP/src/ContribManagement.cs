@@ -22,7 +22,7 @@ namespace Lantetix.Excel.Manager.IDP
 
         public static DateTime LastContributionSendTime;
 
-        public static IDPUtils.IDPserverMode contributionStatus = IDPUtils.IDPserverMode.OPERATIONAL;
+        public static IDPUtils.IDPserverMode contributionStatus = IDPUtils.IDPserverMode.ONPLAY;
 
         public static int getContributeQueueSize()
         {
@@ -88,7 +88,7 @@ namespace Lantetix.Excel.Manager.IDP
                 {
                     count = ContribQueue.Count;
                 }
-                if (count == 0 || contributionStatus != IDPUtils.IDPserverMode.OPERATIONAL)
+                if (count == 0 || contributionStatus != IDPUtils.IDPserverMode.ONPLAY)
                 {
                     Thread.Sleep(50);
                     continue;
@@ -150,7 +150,7 @@ namespace Lantetix.Excel.Manager.IDP
             string tmpFile = tmpDir + System.Guid.NewGuid().ToString() + ".json";
 
             JArray contrList = Contribution.ContributionDetails;
-            if (contrList.Count>0 && contributionStatus == IDPUtils.IDPserverMode.OPERATIONAL)
+            if (contrList.Count>0 && contributionStatus == IDPUtils.IDPserverMode.ONPLAY)
             {
                 try
                 {

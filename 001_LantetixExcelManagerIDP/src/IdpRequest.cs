@@ -7,7 +7,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net.Sockets;
-using static Lantetix.IDP.Wrapper.SymbolSearch;
+using static Lantetix.SymbolSearch;
 
 namespace Lantetix.Excel.Manager.IDP
 {

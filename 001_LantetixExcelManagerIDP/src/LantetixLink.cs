@@ -5,7 +5,7 @@ using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Threading;
-using static Lantetix.IDP.Wrapper.SymbolSearch;
+using static Lantetix.SymbolSearch;
 
 namespace Lantetix.Excel.Manager.IDP
 {

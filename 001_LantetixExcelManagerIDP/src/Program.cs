@@ -13,7 +13,7 @@ using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Threading;
-using static Lantetix.IDP.Wrapper.SymbolSearch;
+using static Lantetix.SymbolSearch;
 
 namespace Lantetix.Excel.Manager.IDP
 {
@@ -165,6 +165,7 @@ namespace Lantetix.Excel.Manager.IDP
             Thread.CurrentThread.Name = "Socket Server main thread";
             log.Info("Starting IPD Manager");
             // Get the handle of the console window
+            try {
             IntPtr consoleWindow = GetConsoleWindow();
             if (args!=null && args.Length>0)
             {
@@ -179,6 +180,7 @@ namespace Lantetix.Excel.Manager.IDP
                         ShowWindow(consoleWindow, SW_SHOW);
                 }
             }
+            } catch (TypeLoadException e) { log.Warn("No Windows console window to show or hide: " + e.Message); }
 
             LantetixLink.StartLantetixThread();
 
@@ -196,7 +198,7 @@ namespace Lantetix.Excel.Manager.IDP
             {
                 log.Error("\n\nERROR : Could not start the server ! \n");
                 Console.WriteLine(errMsg1, RegEfFull.GetIDPSocketPort(false));
-                return;
+                Environment.Exit(0);
             }
             
             ProcessInfo.ProcessClosed += new EventHandler((object s, EventArgs e) =>
@@ -212,6 +214,9 @@ namespace Lantetix.Excel.Manager.IDP
                 log.Debug("Process not running");
 
             Console.ReadKey(true);
+            // A key ends the program; without a console (input redirected) Mono returns at once, and the server runs on.
+            if (!Console.IsInputRedirected)
+                Environment.Exit(0);
 
         }
 

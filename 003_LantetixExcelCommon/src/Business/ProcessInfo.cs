@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.IO;
 using System.Linq;
 using System.Threading;
 
@@ -38,7 +39,26 @@ namespace Lantetix.Excel.Common.Business
         public static Process[] GetProcessesList(string processName)
         {
             string name = processName.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) ? processName.Substring(0, processName.Length - 4) : processName;
-            return Process.GetProcesses().Where(p => string.Equals(p.ProcessName, name, StringComparison.OrdinalIgnoreCase)).ToArray();
+            return Process.GetProcesses().Where(p => string.Equals(NameOf(p), name, StringComparison.OrdinalIgnoreCase)).ToArray();
+        }
+
+        /// <summary>
+        /// A managed program that Mono starts through Process.Start is listed under Mono's own name
+        /// (mono-sgen); its own name is that of the first .exe on its command line.
+        /// </summary>
+        private static string NameOf(Process process)
+        {
+            if (!process.ProcessName.StartsWith("mono", StringComparison.OrdinalIgnoreCase))
+                return process.ProcessName;
+            try
+            {
+                string exe = File.ReadAllText("/proc/" + process.Id + "/cmdline").Split('\0').FirstOrDefault(a => a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase));
+                return exe == null ? process.ProcessName : Path.GetFileNameWithoutExtension(exe.Replace('\\', '/'));
+            }
+            catch (Exception)
+            {
+                return process.ProcessName;
+            }
         }
 
         public static int GetProcessCount(string processName)

@@ -16,10 +16,10 @@ namespace Lantetix.Excel.Common.Utils
         }
 
         /// <summary>
-        /// Adds to the first object the keys of the second that it lacks (keys compared without
-        /// regard to case), so the first keeps its values. An empty side gives the other side
-        /// unchanged; a side that is not a JSON object gives null. fromPanel does not change the
-        /// merge.
+        /// Merges the second object into the first (keys compared without regard to case): the
+        /// second's values win, as an explicit period wins over the defaults, or the panel's
+        /// parameters over the linked cell's. An empty side gives the other side unchanged; a side
+        /// that is not a JSON object gives null. fromPanel does not change the merge.
         /// </summary>
         public static string MergeJson(string json, string other, bool fromPanel = false)
         {
@@ -35,8 +35,8 @@ namespace Lantetix.Excel.Common.Utils
 
             foreach (JProperty property in added.Properties())
             {
-                if (merged.Property(property.Name, StringComparison.OrdinalIgnoreCase) == null)
-                    merged.Add(property.Name, property.Value);
+                merged.Property(property.Name, StringComparison.OrdinalIgnoreCase)?.Remove();
+                merged.Add(property.Name, property.Value);
             }
             return merged.ToString(Formatting.None);
         }

@@ -44,7 +44,7 @@ namespace Lantetix.Excel.Common.Utils
 
         private readonly Dictionary<int, Action<JObject>> callbacks = new Dictionary<int, Action<JObject>>();
         private int lastQueryId;
-        private TcpClient client;
+        private volatile TcpClient client;
 
         public SocketClient()
         {
@@ -160,6 +160,9 @@ namespace Lantetix.Excel.Common.Utils
                 }
                 catch (Exception e) when (e is IOException || e is ObjectDisposedException)
                 {
+                    // Mono ends a background thread at exit by aborting its read, which arrives here
+                    if (Environment.HasShutdownStarted)
+                        return;
                     log.Warn("IDP manager link lost", e);
                 }
                 client.Close();
