@@ -27,10 +27,10 @@ namespace Lantetix.Libraries.Tests
 		[Fact]
 		public void FlagsAndDefaultsFollowTheStoredText()
 		{
-			RegEfFull.SetSettingValue("EfPartner", "NO");
-			Assert.False(RegEfFull.isLantetixPartner());
 			RegEfFull.SetSettingValue("EfPartner", "Lantetix");
 			Assert.True(RegEfFull.isLantetixPartner());
+			RegEfFull.SetSettingValue("EfPartner", "NO");
+			Assert.False(RegEfFull.isLantetixPartner());
 
 			RegEfFull.SetSettingValue("EfDisableRTDPanel", "yes");
 			Assert.True(RegEfFull.DisableIDPManager());

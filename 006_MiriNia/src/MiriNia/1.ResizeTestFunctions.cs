@@ -195,7 +195,7 @@ namespace MiriNia
             IsHidden = true,
             HelpTopic = "")]
         public static object MakeArrayAndResize(
-                [ExcelArgument(AllowReference = false, 
+                [ExcelArgument(AllowReference = true, 
                                 Name = "periodReference", 
                                 Description = "Excel references cells")] object periodsReference,
                 [ExcelArgument(Name = "Matrix_result", 
