@@ -12,10 +12,7 @@ namespace MiriNia.Tests
 	{
 		static AddInRulesTests()
 		{
-			var excel = new Excel.Application();
-			excel.Workbooks.Add();
-			ExcelDnaUtil.Application = excel;
-			new FunctionsAddin().InitializeTasks();
+			AddIn.Start();
 		}
 
 		private static string Validate(string json, Constants.CacheItemCaller caller = Constants.CacheItemCaller.INFGET)
