@@ -8,6 +8,8 @@ Imports System.Net.NetworkInformation
 Imports System.Web
 Imports System.Runtime.CompilerServices
 Imports Lantetix.Excel.Common.Model.UserLists
+Imports Lantetix.Excel.Functions.Model.UserLists
+Imports MiriNia
 
 ''' <summary>
 ''' Wraps backend calls for indexes, watchlists, peers, company lookup and FX rates. Each call reads
@@ -94,13 +96,14 @@ Public Class AdapterService
         Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of T)(respMsg)
     End Function
 
-    Public Function searchCompany(search As String, Optional limit As Integer? = Nothing) As AutocompleteResponse
+    Public Function searchCompany(search As String, Optional limit As Integer? = Nothing, Optional activeOnly As Boolean = True) As AutocompleteResponse
         Try
             Dim url As String = Mod_Constants.ENGINE_ROOT_URL & "/api/v1/lookup/company"
             Dim request As New AutocompleteRequest
             request.search = search
-            ' The lookup is limited to active companies. A Nothing limit is serialized as is.
-            request.activeOnly = True
+            ' The lookup is limited to active companies unless activeOnly is False. A Nothing limit
+            ' is serialized as is.
+            request.activeOnly = activeOnly
             request.limit = limit
             Dim advParamsJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(request)
             Return DownloadDataWithoutErrorHandling(Of AutocompleteResponse)(url, advParamsJson)

@@ -82,7 +82,7 @@ Public Class ClsAuthenticate
                         Exit While
                     End If
 
-                    Threading.Thread.Sleep(1000)
+                    System.Threading.Thread.Sleep(1000)
                 End While
             Else
                 Dim urlAuth = String.Empty
@@ -107,7 +107,7 @@ Public Class ClsAuthenticate
                         Exit While
                     End If
 
-                    Threading.Thread.Sleep(500)
+                    System.Threading.Thread.Sleep(500)
 
                     countTerminal += 1
                     If countTerminal > 10 Then
@@ -131,7 +131,7 @@ Public Class ClsAuthenticate
             isSaved = CheckSavedLogin(userNameRealm)
 
             If Not isSaved Then
-                connection = Login.GetContentInfo(AddressOf SetContent, userNameRealm)
+                connection = Common.View.Login.GetContentInfo(AddressOf SetContent, userNameRealm)
                 If connection = False Then
                     log.Info("CONNECTION ADS: failed not connected")
                     Throw New Exception("#Err 1008 - Connection Error")
@@ -158,7 +158,7 @@ Public Class ClsAuthenticate
             If result = MessageReport.Yes Then
                 Dim ontradeProvider As Type = Type.GetTypeFromProgID("Ontrade.LantetixApplication")
                 terminal = Activator.CreateInstance(ontradeProvider)
-                Threading.Thread.Sleep(2000)
+                System.Threading.Thread.Sleep(2000)
             ElseIf result = MessageReport.Cancel Then
                 'EFAI requires IPT to be running by default
                 Return "#Err 1008 - Connection Error"
@@ -318,7 +318,7 @@ Public Class ClsAuthenticate
     Private Shared Sub EnsureHttpClientInitialized()
         If Client Is Nothing Then
             If proxy Is Nothing Then
-                proxy = Proxy.getWebProxy()
+                proxy = Common.Business.Proxy.getWebProxy()
             End If
             If _CookieContainer Is Nothing Then
                 _CookieContainer = New System.Net.CookieContainer

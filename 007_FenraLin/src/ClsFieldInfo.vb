@@ -12,6 +12,16 @@ Public Class ClsFieldInfo
 
 #Region "Variables Declarations"
 
+    ' Status values. Positive is a valid field: 1 a plain id, 2 an id with a frequency (a time
+    ' series, read as historical data), 3 an id with frequency and years. 0 is a status never set.
+    Public Const FieldInfoNotOk As Integer = -1
+    Public Const FieldInfoOk As Integer = 1
+    Public Const FieldInfoFieldIdOnly As Integer = 1
+    Public Const FieldInfoFieldIdPlusFrequency As Integer = 2
+    Public Const FieldInfoFieldIdPlusFrequencyAndYears As Integer = 3
+    ' Ends the field id in a time-series id, as in "11251/CYS".
+    Public Const _TYEAR_SEP As String = "/"
+
     Public InFieldIdStr As String
     Public FieldId As Integer
     Public FieldName As String
@@ -200,7 +210,7 @@ Public Class ClsFieldInfo
                 QrOptions.RequestedFieldReuters = True
 
             ElseIf DicoEntry.CurrencyConvSource = "BNP" Then
-                QrOptions.RequestedFieldALVONOR = True
+                QrOptions.RequestedFieldBNPP = True
 
             ElseIf DicoEntry.CurrencyConvSource = "BNL" Then
                 QrOptions.RequestedFieldBNL = True

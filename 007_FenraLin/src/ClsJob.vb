@@ -21,6 +21,11 @@ Public Class ClsJob
         Code
         Name
         All
+        ' Names of the download jobs' defaults: codes alone in one column, or every column.
+        RowBased = Code
+        ColBased = All
+        Narrow = Code
+        Wide = All
     End Enum
 
     'Commun

@@ -3,7 +3,7 @@ Imports System.Text
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports System.Threading
-Imports Lantetix.Excel.Lantetix
+Imports Lantetix
 Imports FenraLin.ModPeerGroup
 Imports Lantetix.Excel.Common.IDP
 Imports Lantetix.Excel.Common.Business

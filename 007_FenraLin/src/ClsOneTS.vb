@@ -187,7 +187,7 @@ Public MustInherit Class ClsOneTS
 
         ' FXH is rejected here, after the intraday branch, so intraday FXH still loads intraday
         ' fields.
-        If TSOptions.QuotesModel = "FXH" Then Throw New Common.ClsSydatixException(False, "Invalid TS Mode")
+        If TSOptions.QuotesModel = "FXH" Then Throw New ClsSydatixException(False, "Invalid TS Mode")
         ' This is set before the loaders below, so IsVertical returns True for all of these
         ' models.
         TSOptions.QuotesMultiTable = 2
@@ -203,7 +203,7 @@ Public MustInherit Class ClsOneTS
         If TSOptions.QuotesModel = "EFA" Then parent.loadEFAFields(Me) : Exit Sub
         If TSOptions.QuotesModel = "REFA" Then parent.loadREFAFields(Me) : Exit Sub
 
-        Throw New Common.ClsSydatixException(False, "Invalid TS Mode")
+        Throw New ClsSydatixException(False, "Invalid TS Mode")
 
     End Sub
 

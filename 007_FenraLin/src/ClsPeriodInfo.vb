@@ -261,7 +261,7 @@ Public Class ClsPeriodInfo
         ElseIf UCase(UpdateMode).Contains("CWS") Then
             updFreqBase = Today.AddDays(1 - Weekday(Now, 2))
         ElseIf UCase(UpdateMode).Contains("TODAY") Then
-            updFreqBase = DateSerial(Year(Now), Month(Now), Day(Now))
+            updFreqBase = DateSerial(Year(Now), Month(Now), DateAndTime.Day(Now))
         ElseIf UCase(UpdateMode).Contains("LCD") Then
             OutPeriodCode = "Time Series"
         ElseIf UCase(UpdateMode).Contains("LFYE") Then

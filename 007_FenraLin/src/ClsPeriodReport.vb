@@ -160,4 +160,33 @@ Public Class ClsPeriodReport
         mydate = DateSerial(Year, MonthNum, 28)
         If mydate >= PStart And mydate <= PEnd Then isInPeriodStr = True
     End Function
+
+    ''' <summary>
+    ''' First and last day of a user period: "2023-Q2" gives 1 Apr to 30 Jun 2023, "2023-S2" 1 Jul
+    ''' to 31 Dec, and a year alone ("2023", or any other letter) the whole year. A code that does
+    ''' not parse gives an empty range (start after end).
+    ''' </summary>
+    Private Sub GetPeriodBound(ByVal sPeriod As String, ByRef PStart As Date, ByRef PEnd As Date)
+        PStart = Date.MaxValue
+        PEnd = Date.MinValue
+        Try
+            sPeriod = UCase(Trim(sPeriod))
+            Dim PYear As Integer = CInt(Left(sPeriod, 4))
+            Dim NbMonths As Integer = 12
+            Dim PNum As Integer = 1
+            If Mid(sPeriod, 6, 1) = "Q" Then
+                NbMonths = 3
+                PNum = CInt(Mid(sPeriod, 7))
+            ElseIf Mid(sPeriod, 6, 1) = "S" Then
+                NbMonths = 6
+                PNum = CInt(Mid(sPeriod, 7))
+            End If
+            If PYear <= 1900 Or PYear >= 3000 Or PNum < 1 Or PNum * NbMonths > 12 Then Exit Sub
+            PStart = DateSerial(PYear, (PNum - 1) * NbMonths + 1, 1)
+            PEnd = PStart.AddMonths(NbMonths).AddDays(-1)
+        Catch ex As Exception
+            PStart = Date.MaxValue
+            PEnd = Date.MinValue
+        End Try
+    End Sub
 End Class

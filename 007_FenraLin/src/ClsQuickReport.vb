@@ -1110,7 +1110,7 @@ Public Class ClsQuickReport
             ' A missing Excel instance is only reported, and writing goes on. The sheet check
             ' below is skipped when xlApp is Nothing.
             If IsNothing(xlApp) Then
-                If IsNotNothing(myJob.hWnd) Or IsNotNothing(myJob.File) Then
+                If ModExtensions.IsNotNothing(myJob.hWnd) Or ModExtensions.IsNotNothing(myJob.File) Then
                     FormMain.InvoqueIfMessageBox("ERROR: Cannot found the correct Excel Application" & vbCrLf &
                                                  "Multiple Excel instances.")
                     EfInternalError(ClsSydatixException.ErrId.AssignExcelHandle, "Automation error : Cannot find proper Excel Handle !", True)

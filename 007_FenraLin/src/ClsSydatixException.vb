@@ -46,6 +46,7 @@ Friend Class ClsSydatixException
         JobTooMany
         JobUnkownRequest
         DefaultValue
+        AssignExcelHandle
     End Enum
 
     Public Sub New(ByVal errnum As ErrId)

@@ -602,7 +602,7 @@ Public Class ClsTSOPtion
 
     End Function
 
-    Private Function GetStringDataType() As String
+    Friend Function GetStringDataType() As String
         'Option des donnees.
         If UCase(QuotesModel) = "MSNA" Then
             GetStringDataType = ":<MSNA> Basic Market Capitalisation data Non Adjusted" & vbCrLf

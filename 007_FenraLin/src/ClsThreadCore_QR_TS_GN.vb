@@ -88,7 +88,7 @@ Public Class ClsThreadCore_QR_TS_GN
 
 				End If
 
-				If IsNotNothing(MyJob) AndAlso MyJob.Outputfile = "" Then EfInternalError(3221, "Writing Outfile, second chance", False)
+				If MyJob.IsNotNothing AndAlso MyJob.Outputfile = "" Then EfInternalError(3221, "Writing Outfile, second chance", False)
 
 				If Not myEx.DisplayError Then
 					myEx = New ClsSydatixException(ClsSydatixException.ErrId.DefaultValue)

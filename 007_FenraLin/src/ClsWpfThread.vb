@@ -6,7 +6,7 @@ Public Class ClsWpfThread
     Private Shared Invoke_Activated As Boolean
     Private Shared Invoke_myFormName As String
     Private Shared Invoke_myParameter As String
-    Private Shared TheGlobalSettings As GlobalSettingsWindow
+    Private Shared TheGlobalSettings As GlobalSettings
     Private Shared TheLaunchTerminalPopup As Lantetix.Excel.Common.View.LaunchTerminalMessageBox
     Public Shared Sub ManageWPF()
         Invoke_Activated = False
@@ -52,7 +52,7 @@ Public Class ClsWpfThread
         ElseIf myFormName = "GlobalSettings" Then
             ' A single settings window is created once and reused on later requests.
             If IsNothing(TheGlobalSettings) Then
-                TheGlobalSettings = New GlobalSettingsWindow
+                TheGlobalSettings = New GlobalSettings
                 MapOpenWpfWindows("GlobalSettings") = TheGlobalSettings
             End If
             MapOpenWpfWindows("GlobalSettings") = TheGlobalSettings

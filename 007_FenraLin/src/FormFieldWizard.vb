@@ -763,7 +763,7 @@ Nexti:
     ''' are hidden from the user.
     ''' </summary>
     Private Sub createLstSelectField()
-        Me.lstSelectField.View = View.Details
+        Me.lstSelectField.View = System.Windows.Forms.View.Details
         Me.lstSelectField.LabelEdit = False
         Me.lstSelectField.AllowColumnReorder = False
         Me.lstSelectField.CheckBoxes = False

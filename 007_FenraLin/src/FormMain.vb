@@ -90,7 +90,7 @@ Public Class FormMain
     ''' Returns Nothing for non-Excel users and when showing fails. The UI thread is recognised only
     ''' by the name "Main Thread". Any other caller blocks until the user closes the box.
     ''' </summary>
-    Public Function InvoqueIfMessageBox(msg As String, buttonStyle As MessageBoxButton, Optional linkHelp As String = "", Optional buttonContent As String = Nothing, Optional showErrorLog As Boolean = False) As MessageReport
+    Public Function InvoqueIfMessageBox(msg As String, Optional buttonStyle As MessageBoxButton = MessageBoxButton.OK, Optional linkHelp As String = "", Optional buttonContent As String = Nothing, Optional showErrorLog As Boolean = False) As MessageReport
 
         Dim res As MessageReport
         If UserProfile.IsExcelUser = False Then
@@ -98,7 +98,7 @@ Public Class FormMain
         End If
 
         Try
-            If EqualsIgnoreCase(System.Threading.Thread.CurrentThread.Name, "Main Thread") = True Then
+            If StringExtension.EqualsIgnoreCase(System.Threading.Thread.CurrentThread.Name, "Main Thread") = True Then
                 res = New IfMessageBox().ShowMessage(msg, buttonStyle, linkHelp, buttonContent, showErrorLog, False)
             Else
                 Dim res1 As IAsyncResult = myMainForm.BeginInvoke(New myDelegate(AddressOf DelegateIfMessageBox), msg, buttonStyle, linkHelp, buttonContent, showErrorLog)

@@ -310,7 +310,7 @@ Partial Public Class FormQuickReportWizard
     End Sub
 
     Private Sub createLstSelectField()
-        ItemsSelection.View = View.Details
+        ItemsSelection.View = System.Windows.Forms.View.Details
         ItemsSelection.LabelEdit = False
         ItemsSelection.AllowColumnReorder = False
         ItemsSelection.CheckBoxes = False

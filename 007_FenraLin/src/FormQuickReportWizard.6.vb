@@ -157,6 +157,7 @@ Partial Public Class FormQuickReportWizard
             End If
             qr.FillCollection(myJob)
             qr.FillQrLists(myJob.EfCodeList, TempFields)
+            generatedQR = qr
 
             ' The report is finished on a background thread, and the form closes without waiting
             ' for it.
@@ -168,6 +169,36 @@ Partial Public Class FormQuickReportWizard
             Me.Close()
         End If
 
+    End Sub
+
+    ' The report built by GenerateQuickReport, finished by EndofQR once the form has closed.
+    Private generatedQR As ClsQuickReport
+
+    ''' <summary>
+    ''' Ends the report on its own thread as a QR job from Excel ends: the data is loaded, the table
+    ''' written to the job's output file and Excel triggered to read it. A failure writes the job's
+    ''' cancel file instead.
+    ''' </summary>
+    Private Sub EndofQR()
+        Dim qr As ClsQuickReport = generatedQR
+        StartProgressBar(myJob)
+        Try
+            qr.GetData()
+            qr.OutputWrite2(myJob)
+            SendLogToServer("EXCEL_QuickReport_2.0",
+                            qr.QrFieldListAll.Count & " fields",
+                            qr.QrCompanyListAll.Count & " companies")
+        Catch ex As ClsSydatixException
+            Log.Error("EndofQR", ex)
+            If Not ex.DisplayError Then
+                ex = New ClsSydatixException(ClsSydatixException.ErrId.DefaultValue)
+            End If
+            myJob.OutputCancel(ex.Message, True)
+        Catch ex As Exception
+            Log.Error("EndofQR", ex)
+            myJob.OutputCancel(ex.Message, True)
+        End Try
+        StopProgressBar(Nothing)
     End Sub
 
     Private Sub FormQuickReportWizard_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed

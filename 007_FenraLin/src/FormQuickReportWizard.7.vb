@@ -71,6 +71,13 @@ Partial Public Class FormQuickReportWizard
         NameCode = 3
     End Enum
 
+    ''' <summary>
+    ''' MONO is the single-company format (QrFormat 2, "Company table 1"), whose rows hold the fields.
+    ''' </summary>
+    Private Enum OutputFormat
+        MONO = 2
+    End Enum
+
     'menu filter
     Private Sub createFilters(sender As Button)
 

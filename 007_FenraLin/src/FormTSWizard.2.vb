@@ -55,6 +55,8 @@ Partial Public Class FormTSWizard
     ''' </summary>
     Private ReadOnly mapNextControl As New Dictionary(Of String, Control)
 
+    Private Shared ReadOnly Log As ILog = LogManager.GetLogger("FormTSWizard")
+
     Public Sub New(job As ClsJob)
         myJob = job
         ' This call is required by the designer.
@@ -123,6 +125,200 @@ Partial Public Class FormTSWizard
     Private Sub FormTSWizard_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         ' The progress bar is stopped on every activation, not only on the first load.
         ModCircleBar.StopProgressBar(Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Resets the search of step one, fills the lists of steps two and three, and shows the options
+    ''' of the request: those of the edited report, or the last saved ones for a new report.
+    ''' </summary>
+    Private Sub InitializeControls()
+        AutoCompleteListView.Visible = False
+        txtCompanySearch.Text = "Enter a Company Name, Code, ISIN or Ticker"
+        UniverseSelection.Items.Clear()
+        lblWarningNoComp.Visible = False
+
+        If IsNothing(myTsOption) Then myTsOption = New ClsTSOPtion
+        If IsNothing(myJob) OrElse Not myJob.OnEdit Then myTsOption.RecoverLastOptions()
+
+        FillEnumCombo(Of ModEnumHelper.FrequencyEnum)(cmbFrequency)
+        FillEnumCombo(Of ModEnumHelper.RangeIntradayEnum)(cmbRangeIntraday)
+        FillEnumCombo(Of ModEnumHelper.IntervalIntradayEnum)(cmbIntervalIntraday)
+        FillEnumCombo(Of DateEnd)(cmbDateEnd)
+        FillEnumCombo(Of ModEnumHelper.TableLabel)(cmbTableHeader)
+        FillComboOutputLocation()
+        ' As in FormTS: counts 1 to 30 and units whose first letters are the saved period codes.
+        CMBNb.Items.Clear()
+        For i As Integer = 1 To 30
+            CMBNb.Items.Add(i)
+        Next
+        CMBPeriod.Items.Clear()
+        CMBPeriod.Items.AddRange(New Object() {"Year", "Month", "Week"})
+        FillCurrencyComboBox()
+
+        ShowOptions()
+    End Sub
+
+    Private Sub FillEnumCombo(Of TEnum)(ByVal combo As ComboBox)
+        combo.DataBindings.Clear()
+        Dim myBind As Binding = ModEnumHelper.GetBinding(Of TEnum)()
+        combo.DataBindings.Add(myBind)
+        combo.DataSource = myBind.DataSource
+        combo.DisplayMember = "Text"
+        combo.ValueMember = "Value"
+    End Sub
+
+    Private Sub FillComboOutputLocation()
+        Dim outputLocations As New Collection
+        outputLocations.Add(New With {.Value = ModEnumHelper.OutputLocation.NewWorkbook,
+                            .Text = GetEnumDescription(ModEnumHelper.OutputLocation.NewWorkbook)})
+        outputLocations.Add(New With {.Value = ModEnumHelper.OutputLocation.NewWorkSheet,
+                            .Text = GetEnumDescription(ModEnumHelper.OutputLocation.NewWorkSheet)})
+        outputLocations.Add(New With {.Value = ModEnumHelper.OutputLocation.ActiveWorkSheet,
+                            .Text = GetEnumDescription(ModEnumHelper.OutputLocation.ActiveWorkSheet) &
+                            If(IsNothing(myJob), "", " (Cell: " & myJob.Cell & ")")})
+
+        Dim b As New Binding("SelectedValue", outputLocations, "Value", True)
+        cmbOutputLocation.DataBindings.Clear()
+        cmbOutputLocation.DataBindings.Add(b)
+        cmbOutputLocation.DataSource = b.DataSource
+        cmbOutputLocation.DisplayMember = "Text"
+        cmbOutputLocation.ValueMember = "Value"
+    End Sub
+
+    ''' <summary>
+    ''' The items are the CurrencyItem objects themselves, which cmbCurrency_Leave selects; "LOC"
+    ''' is not offered, as in the Quick Report wizard.
+    ''' </summary>
+    Private Sub FillCurrencyComboBox()
+        Try
+            If IsNothing(currencies) Then currencies = GetListCurrency()
+            cmbCurrency.DataSource = currencies.Where(Function(entry) Not entry.Key.Equals("LOC", StringComparison.OrdinalIgnoreCase)).
+                                                Select(Function(entry) entry.Value).ToList()
+            cmbCurrency.DisplayMember = "Name"
+            cmbCurrency.ValueMember = "Code"
+        Catch ex As Exception
+            Log.Error("FillCurrencyComboBox", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows myTsOption in the controls. The model code is read as in FormTS.LoadData: its first
+    ''' letter is the data type and the rest the adjustment (from position 3 for the R models).
+    ''' </summary>
+    Private Sub ShowOptions()
+        Dim model As String = myTsOption.QuotesModel
+        Dim suffix As String = Mid(model, 2)
+        Select Case myTsOption.DataType
+            Case ModEnumHelper.DataTypeEnum.MarketCapitalisation
+                rbMarketCapitalisation.Checked = True
+            Case ModEnumHelper.DataTypeEnum.Dividend
+                rbDividend.Checked = True
+            Case ModEnumHelper.DataTypeEnum.EstimatesSNP
+                rbEstimatesSP.Checked = True
+            Case ModEnumHelper.DataTypeEnum.TargetPrice
+                rbTargetPrice.Checked = True
+            Case ModEnumHelper.DataTypeEnum.QuotesIntraday
+                rbIntradayQuotes.Checked = True
+            Case ModEnumHelper.DataTypeEnum.ETA
+                rbETA.Checked = True
+            Case Else
+                If model.StartsWith("R") Then
+                    rbETA.Checked = True
+                    suffix = Mid(model, 3)
+                Else
+                    rbQuotes.Checked = True
+                End If
+        End Select
+        If suffix = "FA" Then
+            rbFullAdjustedData.Checked = True
+        ElseIf suffix = "SNA" AndAlso Not rbMarketCapitalisation.Checked Then
+            rbBasicNonAdjustedData.Checked = True
+        Else
+            rbBasicAdjustedData.Checked = True
+        End If
+        ChkAdjusteDividend.Checked = myTsOption.isDividendAdj
+
+        rbVertical.Checked = myTsOption.QuotesMultiTable = 2
+        rbHorizontal.Checked = Not rbVertical.Checked
+        cmbFrequency.SelectedValue = myTsOption.Frequency
+        rbEndOfPeriod.Checked = myTsOption.IsEndOfPeriod
+        rbRolling.Checked = Not myTsOption.IsEndOfPeriod
+        cmbRangeIntraday.SelectedValue = myTsOption.IntradayRange
+        cmbIntervalIntraday.SelectedValue = myTsOption.IntradayInterval
+        txtBackPadding.Text = CStr(myTsOption.MaxDaysBackPadding)
+
+        CMBNb.SelectedItem = Math.Max(myTsOption.QuotesLastPeriodN, 1)
+        CMBPeriod.SelectedIndex = Math.Max(CMBPeriod.FindString(myTsOption.QuotesLastPeriod), 0)
+        If myTsOption.QuotesLast Then
+            rbPeriodLast.Checked = True
+        ElseIf myTsOption.QuotesAll Then
+            rbPeriodFullHistory.Checked = True
+        Else
+            rbPeriodRange.Checked = True
+            If myTsOption.QuotesMinDate >= DateTimePicker.MinimumDateTime Then dtStartPeriod.Value = myTsOption.QuotesMinDate
+        End If
+        ' A date is a manual end; the keywords are those of ClsTSOPtion.MaxDate.
+        Dim dateEndValue As DateEnd = DateEnd.Yesterday
+        If TypeOf myTsOption.QuotesMaxDate Is Date Then
+            dateEndValue = DateEnd.ManualDate
+            If CDate(myTsOption.QuotesMaxDate) >= DateTimePicker.MinimumDateTime Then dtEndPeriod.Value = CDate(myTsOption.QuotesMaxDate)
+        ElseIf Not IsNothing(myTsOption.QuotesMaxDate) Then
+            Select Case LCase(CStr(myTsOption.QuotesMaxDate))
+                Case "today"
+                    dateEndValue = DateEnd.Today
+                Case "cys"
+                    dateEndValue = DateEnd.CurrentYear
+                Case "cms"
+                    dateEndValue = DateEnd.CurrentMonth
+                Case "cws"
+                    dateEndValue = DateEnd.CurrentWeek
+            End Select
+        End If
+        cmbDateEnd.SelectedValue = dateEndValue
+        dtEndPeriod.Visible = dateEndValue = DateEnd.ManualDate
+
+        Dim currency As Business.CurrencyItem = Business.CurrencyItem.getCurrencyItemBycode(myTsOption.CurrencyToDisplay)
+        If IsNothing(currency) Then currency = Business.CurrencyItem.getCurrencyItemBycode("LOCAL")
+        If Not IsNothing(currency) Then cmbCurrency.SelectedItem = currency
+        cmbSorting.SelectedIndex = If(myTsOption.QuotesSortAscending, 1, 0)
+        txtNAValue.Text = myTsOption.DefaultValue
+        If [Enum].IsDefined(GetType(ModEnumHelper.TableLabel), myTsOption.TsDisplayName) Then
+            cmbTableHeader.SelectedValue = CType(myTsOption.TsDisplayName, ModEnumHelper.TableLabel)
+        End If
+        If [Enum].IsDefined(GetType(ModEnumHelper.OutputLocation), myTsOption.TsDisplay) Then
+            cmbOutputLocation.SelectedValue = CType(myTsOption.TsDisplay, ModEnumHelper.OutputLocation)
+        End If
+        ChkConvertGBXGBP.Checked = myTsOption.ConvertCentsToDevise
+    End Sub
+
+    Private Sub GotoStepOne()
+        FlpStepOne.Visible = True
+        FlpStepTwo.Visible = False
+        FlpStepThree.Visible = False
+        lblWarningNoComp.Visible = False
+        Me.Size = New Size(FlpStepOne.Width + PADDING_SIZE, Me.Height)
+        LinkTitleOne.LinkColor = Color.White
+        LinkTitleTwo.LinkColor = Color.LightGray
+        LinkTitleThree.LinkColor = Color.LightGray
+        GroupBoxStepOne.Select()
+        _wizardStep = ModEnumHelper.WizardStep.One
+    End Sub
+
+    ''' <summary>
+    ''' Puts the codes of the job (the series of the edited report) in the selection of step one.
+    ''' </summary>
+    Private Sub IncludeEfCodeList()
+        If IsNothing(myJob) OrElse myJob.EfCodeList.Count = 0 Then Return
+        UniverseSelection.BeginUpdate()
+        Try
+            For Each code As Object In myJob.EfCodeList
+                If Not String.IsNullOrWhiteSpace(CStr(code)) Then AddIntrumentToSelection(UniverseSelection, Trim(CStr(code)), 0, Nothing)
+            Next
+        Catch ex As Exception
+            Log.Error("IncludeEfCodeList", ex)
+        Finally
+            UniverseSelection.EndUpdate()
+        End Try
     End Sub
 
     Private Sub AdjustedLayout()

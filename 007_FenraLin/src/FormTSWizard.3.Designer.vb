@@ -22,8 +22,8 @@ Partial Class FormTSWizard
     Private WithEvents lblUniverseSelection As System.Windows.Forms.Label
     Private WithEvents GroupBoxStepTwo As System.Windows.Forms.Panel
     Private WithEvents pnlPeriod As System.Windows.Forms.Panel
-    Private WithEvents dtEndPeriod As Engine.DateTimeLantetix
-    Private WithEvents dtStartPeriod As Engine.DateTimeLantetix
+    Private WithEvents dtEndPeriod As DateTimeLantetix
+    Private WithEvents dtStartPeriod As DateTimeLantetix
     Private WithEvents cmbDateEnd As System.Windows.Forms.ComboBox
     Private WithEvents Label7 As System.Windows.Forms.Label
     Private WithEvents rbPeriodFullHistory As System.Windows.Forms.RadioButton

@@ -34,7 +34,7 @@ Public Class GlobalSettings
     ''' <summary>
     ''' Shared, so at most one background status check runs across all instances of this window.
     ''' </summary>
-    Private Shared connexionThread As Threading.Thread = Nothing
+    Private Shared connexionThread As System.Threading.Thread = Nothing
     Private dispatcherTimer As New DispatcherTimer
     Private _DefaultCurrency As String
     Private _DefaultScaleFactor As String
@@ -767,6 +767,10 @@ Public Class GlobalSettings
         Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyPort", proxyPort)
         Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyUsername", lblFirewallUserName.Text)
         Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyPwd", Crypto.Encrypt(lblFirewallPassword.Password))
+        Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("HTTPProxyIP", lblProxyHTTPIPAdress.Text)
+        Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("HTTPProxyPort", lblHTTPProxyPort.Text)
+        Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("HTTPProxyUsername", lblHTTPProxyUsername.Text)
+        Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("HTTPProxyPassword", lblHTTPProxyPassword.Password)
         'CreateHttpClient will force the client creation
         Dim forceReset = True
         ' Rebuilds the HTTP client so later requests use the proxy values just written.

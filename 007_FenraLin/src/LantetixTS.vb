@@ -1,7 +1,7 @@
 Imports System.Text
 Imports Newtonsoft
 Imports FenraLin.Model.TimeSeries
-Imports FenraLin.SymbolSearch
+Imports Lantetix.SymbolSearch
 Imports FenraLin.LantetixData
 Imports FenraLin.LantetixData.CallHistoQuotes
 
@@ -15,6 +15,20 @@ Public Class LantetixTS
     Private Shared ReadOnly Log As log4net.ILog = _
         log4net.LogManager.GetLogger("LantetixTS")
     Public Shared globalID As Integer = 1
+
+    ''' <summary>
+    ''' Status steps of a terminal series in ClsManageLantetixTS. OnGoing, NoData and Timeout share
+    ''' the values of ModEnumHelper.TimeSeriesStatus (Loading, Error, Timeout), so getPoint reports
+    ''' them the same way. TimeoutNoResponse is a final state too (1 to 4 count as finished in
+    ''' ClsOneTS.Status); Retry lies above that range, so the retry step leaves the task open.
+    ''' </summary>
+    Public Enum Errors
+        OnGoing = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusLoading
+        NoData = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusError
+        Timeout = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusTimeout
+        TimeoutNoResponse = 4
+        Retry = 5
+    End Enum
 
     Private PriceItems As List(Of PriceLantetix)
     Public dividend As List(Of DividendLantetix)
@@ -645,6 +659,52 @@ Public Class LantetixTS
         End If
 
         Return res
+    End Function
+
+    ''' <summary>
+    ''' Price cells of one line: Open, High, Low, Close and Volume in QFA mode, Close only
+    ''' otherwise, in invariant culture, with the prices multiplied by factor. With isLastIntraday
+    ''' the values come from the last intraday point, converted with rate; otherwise from
+    ''' PriceItems(idx), which SetCurrencyConvertion has already converted. Padding blanks every
+    ''' cell but Close, and a rate that is not a Double gives "#Err Rate" cells, as in getPoint.
+    ''' </summary>
+    Private Function GetBasicLine(ByVal idx As Integer, ByVal factor As Double, ByVal hasPadding As Boolean,
+                                  ByVal isLastIntraday As Boolean, ByVal rate As Object) As String
+        Dim isFull As Boolean = "QFA".Equals(TsMode)
+        If Not TypeOf rate Is Double Then
+            If isFull Then Return String.Join(Divider, Enumerable.Repeat("#Err Rate", 5))
+            Return "#Err Rate"
+        End If
+
+        Dim dblOpen, dblHigh, dblLow, dblClose, dblVolume As Double?
+        If isLastIntraday Then
+            Dim lastPoint As PriceIntraday = IntradayItems.Last
+            dblOpen = lastPoint.Open * CDbl(rate)
+            dblHigh = lastPoint.High * CDbl(rate)
+            dblLow = lastPoint.Low * CDbl(rate)
+            dblClose = lastPoint.Last * CDbl(rate)
+            dblVolume = lastPoint.Volume
+        Else
+            dblOpen = PriceItems(idx).Open
+            dblHigh = PriceItems(idx).High
+            dblLow = PriceItems(idx).Low
+            dblClose = PriceItems(idx).Close
+            dblVolume = PriceItems(idx).Volume
+        End If
+
+        Dim strClose As String = FormatPrice(dblClose, factor)
+        If Not isFull Then Return strClose
+
+        Return If(hasPadding OrElse IsNothing(dblOpen), DefValue, FormatPrice(dblOpen, factor)) & Divider &
+               If(hasPadding OrElse IsNothing(dblHigh), DefValue, FormatPrice(dblHigh, factor)) & Divider &
+               If(hasPadding OrElse IsNothing(dblLow), DefValue, FormatPrice(dblLow, factor)) & Divider &
+               strClose & Divider &
+               If(hasPadding OrElse IsNothing(dblVolume), DefValue, CDbl(dblVolume).ToString(Globalization.CultureInfo.InvariantCulture))
+    End Function
+
+    Private Function FormatPrice(ByVal value As Double?, ByVal factor As Double) As String
+        If IsNothing(value) Then Return ""
+        Return (CDbl(value) * factor).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>

@@ -142,6 +142,29 @@ L0:
         Exit Sub
     End Sub
 
+    ''' <summary>
+    ''' Posts a crash report (its text as the body) to URL_CRASH_REPORT for the current user. A
+    ''' failure is only logged, so reporting never stops the program.
+    ''' </summary>
+    Public Sub WebrequestCall(ByVal report As String)
+        Try
+            Dim userName As String = If(UserProfile Is Nothing, "", UserProfile.UserName)
+            Dim request As Net.WebRequest = Net.WebRequest.Create(URL_CRASH_REPORT & HttpUtility.UrlEncode(userName))
+            request.Method = "POST"
+            request.ContentType = "text/plain; charset=utf-8"
+            request.Timeout = 5000
+            request.Proxy = Business.Proxy.getWebProxy()
+            Dim body As Byte() = Text.Encoding.UTF8.GetBytes(report)
+            request.ContentLength = body.Length
+            Using stream As Stream = request.GetRequestStream()
+                stream.Write(body, 0, body.Length)
+            End Using
+            request.GetResponse().Close()
+        Catch ex As Exception
+            Log.Warn("WebrequestCall", ex)
+        End Try
+    End Sub
+
     Public Function GetVersions(Optional fromFormAbout As Boolean = False) As Dictionary(Of String, String)
         Dim versionExcelEngine = My.Application.Info.Version.ToString()
         Dim versionPackage = ModSettings.getPackageVersion()
@@ -300,7 +323,7 @@ L0:
             Dim ext = CDate(inText)
             Dim yy = Year(ext)
             Dim mm = Month(ext)
-            Dim dd = Day(ext)
+            Dim dd = DateAndTime.Day(ext)
 
             Return DateSerial(yy, mm, dd)
         Catch ex As Exception

@@ -421,12 +421,12 @@ Module ModCompany
     ''' Returns Nothing on a missing response or any exception, and an empty collection when there
     ''' are no results. Only the first ISIN is kept.
     ''' </summary>
-    Public Function SearchJaltarelInstrument(search As String, Optional firstResult As Boolean = False) As Collection
+    Public Function SearchJaltarelInstrument(search As String, Optional firstResult As Boolean = False, Optional excludeInactive As Boolean = True) As Collection
         Try
             Dim tmpCompanyList As New Collection
 
             Dim adapter As New AdapterService
-            Dim response = adapter.searchCompany(search, Nothing)
+            Dim response = adapter.searchCompany(search, Nothing, excludeInactive)
             If IsNothing(response) OrElse IsNothing(response.data) OrElse IsNothing(response.data.results) Then
                 Return Nothing
             End If

@@ -173,4 +173,38 @@ Public Module ModEnumHelper
         <Description("Active WorkSheet")> ActiveWorkSheet = 3
     End Enum
 
+    ''' <summary>
+    ''' Status of one terminal series. Values 1 to 3 are final states and count as a finished task
+    ''' in ClsOneTS.Status; Loading does not.
+    ''' </summary>
+    Public Enum TimeSeriesStatus
+        TimeSeriesStatusLoading = 0
+        TimeSeriesStatusSuccess = 1
+        TimeSeriesStatusError = 2
+        TimeSeriesStatusTimeout = 3
+    End Enum
+
+    ''' <summary>
+    ''' Connection states returned by ClsUserProfile.GetIaConnectionStatus, with the codes that
+    ''' Mod_WebQuery.GetQueryError describes.
+    ''' </summary>
+    Public Enum WebQueryError
+        OK = 0
+        NotFound = -1
+        FunctionalError = -2
+        VersionMismatch = -13
+    End Enum
+
+    ''' <summary>
+    ''' Kinds of Quick Report, as report format ids (QrFormatReport), in the order the wizard names them.
+    ''' </summary>
+    Public Enum OptionFormat
+        FunctionBlock = 1
+        TimeSeries = 2
+        ActivSheet = 3
+        MultipleBlocks = 4
+        MultipleSheets = 5
+        CustomTemplate = 6
+    End Enum
+
 End Module

@@ -73,7 +73,7 @@ Module ModMain
 
     Private _QrForm As FormQuickReportWizard
     Private _TsForm As FormTSWizard
-    Private _GlobalSettings As FormGlobalSettings
+    Private _GlobalSettings As GlobalSettings
 
     ''' <summary>
     ''' Each form property builds its form on first read. Setting it to Nothing makes the next
@@ -99,12 +99,12 @@ Module ModMain
         End Set
     End Property
 
-    Public Property myGlobalSettings As FormGlobalSettings
+    Public Property myGlobalSettings As GlobalSettings
         Get
-            If IsNothing(_GlobalSettings) Then _GlobalSettings = New FormGlobalSettings()
+            If IsNothing(_GlobalSettings) Then _GlobalSettings = New GlobalSettings()
             Return _GlobalSettings
         End Get
-        Set(value As FormGlobalSettings)
+        Set(value As GlobalSettings)
             _GlobalSettings = value
         End Set
     End Property
@@ -600,7 +600,7 @@ Module ModMain
                 Case FormListIndex.Name
                     TheFormListIndex = Nothing
                 Case FormMyPortfolios.Name
-                    TheFormMyLists = Nothing
+                    TheFormMyPortfolios = Nothing
             End Select
             ModInit.myMainForm.InvoqueActivateOrOpenForm(myForm.Name, myJob, False)
         End If
@@ -835,5 +835,18 @@ Module ModMain
     ''' InvariantCulture itself is read-only; the clone can be changed.
     ''' </summary>
     Public ciClone As CultureInfo = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
+
+    ''' <summary>
+    ''' The Quick Report formats 1 to 6 (ClsQrOption.QrFormatReport); ClsQuickReport.FillQrLists
+    ''' builds the rows and columns of each.
+    ''' </summary>
+    Public Enum QR_FORMAT
+        QR_B_Column = 1
+        QR_B_Row = 2
+        QR_Q_column = 3
+        QR_Q_Row = 4
+        QR_F_Column = 5
+        QR_F_Row = 6
+    End Enum
 
 End Module

@@ -743,7 +743,7 @@ Module ModPeerGroup
 
         End If
 
-        Return GetCompanyList(myResource)
+        Return GetCompanyListOld(myResource)
 
     End Function
 
@@ -776,7 +776,7 @@ Module ModPeerGroup
 
         End If
 
-        Return GetCompanyList(myResource)
+        Return GetCompanyListOld(myResource)
 
     End Function
 

@@ -44,7 +44,7 @@ Module ModSettings
     End Property
 
     Private Function GetEngineLogPath() As String
-        Return Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Logs), Constants.removeExe("FenraLin.exe") & ".log")
+        Return Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Logs), Constant.removeExe("FenraLin.exe") & ".log")
     End Function
 
 
@@ -354,7 +354,7 @@ Module ModSettings
         End If
     End Function
 
-    Public Function YearEstimates(ByRef FY As Integer)
+    Public Function YearEstimates(Optional ByRef FY As Integer = 0)
         Dim YearBackend As Integer
         Dim YearFrontOne As Integer
         Dim YearFrontTwo As Integer

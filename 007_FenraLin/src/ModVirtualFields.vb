@@ -488,7 +488,7 @@ Module ModVirtualFields
                 On Error GoTo ErrorExit
                 ' An unparsable year value returns Nothing instead of raising. From here on, any
                 ' error jumps to ErrorExit and skips the uppercasing and link steps.
-                If Date.TryParse(ItemCC.GetYearValue(MyYear), MyDate) = False Then Exit Function
+                If Date.TryParse(ItemCC.ClsFieldData_GetYearValue(MyYear), MyDate) = False Then Exit Function
 
 
                 ' Dates up to July 3 belong to the previous fiscal year, and dates from July 4 on
@@ -526,7 +526,7 @@ Module ModVirtualFields
 
                 ' Unlike 11617, this converts without TryParse. A value that cannot convert to a
                 ' Date jumps to ErrorExit, and the function returns Nothing.
-                MyDate = ItemCC.GetYearValue(MyYear)
+                MyDate = ItemCC.ClsFieldData_GetYearValue(MyYear)
 
                 If MyDate.Month < 7 Then
 

@@ -68,6 +68,21 @@ Friend Module ModWB
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' The progress bar of a whole workbook refresh: started with the workbook's first job, stopped once
+    ''' its last job has ended, when the time the workbook took since startTime is logged.
+    ''' </summary>
+    Public Sub ProgressBarWB(start As Boolean, startTime As DateTime, myJob As ClsJob)
+        If start Then
+            StartProgressBar(myJob)
+        Else
+            StopProgressBar(Nothing)
+            If startTime <> NULL_DATE Then
+                ModInit.PrintDebug("Workbook refreshed in " & DateDiff(DateInterval.Second, startTime, DateTime.Now) & " s")
+            End If
+        End If
+    End Sub
+
     Public Sub WB_FLush()                                       'Clean the list of workbooks. It should be enabled only when the close process for every workbook has finished. Maybe, this will be never enabled
         SyncLock (ListWB)
             ListWB = New Collection

@@ -328,6 +328,42 @@ Module ModXlPush
 
         End Try
     End Sub
+    ''' <summary>
+    ''' rtdPush job: a new workbook of live RTD formulas, one per instrument and field. The job holds
+    ''' "instruments" (codes) and "fields" (RTD field ids), and may name the RTD "server" (the
+    ''' terminal's "Ontrade.RTD" by default): the fields run across the first row, the instruments down
+    ''' the first column. Excel is started if none runs, and shown in front.
+    ''' </summary>
+    Private Sub WriteExcelfile(ByRef jRtd As JObject)
+        Dim rtdServer As String = If(jRtd.Value(Of String)("server"), "Ontrade.RTD")
+        Dim instruments As List(Of String) = jRtd.GetValue("instruments").Select(Function(x) x.ToString).ToList()
+        Dim fields As List(Of String) = jRtd.GetValue("fields").Select(Function(x) x.ToString).ToList()
+        Dim xlapp As Microsoft.Office.Interop.Excel.Application = Nothing
+        Try
+            xlapp = ExcelWrapper.OpenExcel(True)
+            If IsNothing(xlapp) Then
+                Exit Sub
+            End If
+            Dim xlWb As Microsoft.Office.Interop.Excel.Workbook = xlapp.Workbooks.Add()
+            Dim xlSheet As Microsoft.Office.Interop.Excel.Worksheet = xlWb.Worksheets(1)
+            For c As Integer = 0 To fields.Count - 1
+                xlSheet.Cells(1, c + 2).Value = fields(c)
+            Next
+            For r As Integer = 0 To instruments.Count - 1
+                xlSheet.Cells(r + 2, 1).Value = instruments(r)
+                For c As Integer = 0 To fields.Count - 1
+                    xlSheet.Cells(r + 2, c + 2).Formula = $"=RTD(""{rtdServer}"","""",""{instruments(r)}"",""{fields(c)}"")"
+                Next
+            Next
+            ExcelWrapper.ShowExcelInstance(xlapp)
+            BringExcelWindowToFront(xlapp)
+        Catch ex As Exception
+            Log.Error("Error WriteExcelfile : ", ex)
+        Finally
+            ExcelWrapper.ExcelRCO(xlapp)
+        End Try
+    End Sub
+
     Private Function checkVersion(ByRef str As String) As Boolean
         Dim AddinVersion As Version = Nothing
 

@@ -13,6 +13,19 @@ Module Mod_WebQuery
 
     Private ReadOnly Log As ILog = log4net.LogManager.GetLogger("Mod_WebQuery")
     Private MaxRetryCount As Integer = 2
+    Private ReadOnly BrowserLock As New Object
+
+    ''' <summary>
+    ''' UserProfile.ConnectionMode: how the server is reached. IE drives the browser (the
+    ''' "Standard" mode, "IE Protected" with ConnectionUseIeMedium); CookieJsonTCB ("Advanced") goes
+    ''' through the HTTP client of ModCookieWebClientOld and is the only one that allows several
+    ''' threads.
+    ''' </summary>
+    Public Enum eConnectionMode
+        IE = 1
+        SOCKET_IE_SKYPE = 2
+        CookieJsonTCB = 4
+    End Enum
 
 #Region "GestionIE"
 
@@ -80,6 +93,52 @@ Module Mod_WebQuery
         End If
     End Sub
 
+    ''' <summary>
+    ''' Sends a query to the Analytics server and puts its reply in DataOut as a two-dimensional
+    ''' array of cell texts: the rows and cells of the reply's table, or one row holding the reply's
+    ''' text when it has no table. Returns 0, or a negative code that GetQueryError explains (-1 no
+    ''' connection, -2 not logged in, -6 browser error, -11 empty answer).
+    ''' </summary>
+    Public Function GetDataFromServer(ByVal QueryString As String, ByRef DataOut As Object) As Integer
+        Log.Info("    -> GetDataFromServer")
+        Dim res As Integer
+        If UserProfile.ConnectionMode = eConnectionMode.CookieJsonTCB Then
+            res = ModCookieWebClientOld.WebGetHtml(QueryString, DataOut)
+        Else
+            res = GetDataFromBrowser(QueryString, DataOut)
+        End If
+        If res = 0 AndAlso IsNothing(DataOut) Then res = -11
+        If res <> 0 Then Log.Warn("GetDataFromServer (" & res & ") " & QueryString)
+        Return res
+    End Function
+
+    ''' <summary>
+    ''' The browser modes: one browser, shared by all callers, loads the query and its page is read
+    ''' as ParseResponse reads the HTTP client's replies.
+    ''' </summary>
+    Private Function GetDataFromBrowser(ByVal QueryString As String, ByRef DataOut As Object) As Integer
+        QueryString = EncodeURL(QueryString, False) & "&Random=" & Int(1000000 * Rnd())
+        Log.Debug("-> Sending Query [" & QueryString & "]")
+        SyncLock BrowserLock
+            LastIEActivity = DateTime.Now
+            TestAndSetBrowser()
+            If IsNothing(_wbBrowser) Then Return -6
+            _wbBrowser.Visible = UserProfile.IEVisible
+            Dim res As Integer = callURL(_wbBrowser, QueryString)
+            If res <> 0 Then Return res
+            Dim table As Array = GetHtmlTableFromBrowser2(_wbBrowser)
+            If UBound(table, 2) >= 1 AndAlso CStr(table(0, 0)) = "-1" AndAlso CStr(table(0, 1)) = "Not connected" Then Return -2
+            DataOut = table
+        End SyncLock
+        If InternetStatus = INTERNET_OFF Then
+            InternetStatus = INTERNET_ON
+            RefreshNotifyIconStatus()
+        ElseIf InternetStatus = INTERNET_NONE Then
+            InternetStatus = INTERNET_ON
+        End If
+        Return 0
+    End Function
+
     Sub GetDataCallBack(ByVal QueryString As String, myTSQ As TSQuotes)
         Log.Info("    -> GetDataFromServer")
         QueryString = EncodeURL(QueryString, False)
@@ -89,7 +148,7 @@ Module Mod_WebQuery
         Log.Debug("-> Sending Query [" & QueryString & "]")
         ' Only the CookieJsonTCB mode sends anything here. In other modes myTSQ is never called
         ' back.
-        If UserProfile.ConnectionMode = ConnectionModeEnum.CookieJsonTCB Then
+        If UserProfile.ConnectionMode = eConnectionMode.CookieJsonTCB Then
             Dim res As Integer
             Dim ResDataOut As Object = Nothing
             Dim response As String = ModCookieWebClientOld.GetSyncStringData(QueryString, True)

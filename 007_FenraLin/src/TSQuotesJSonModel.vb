@@ -155,7 +155,7 @@ Public Class TSQuotes
         ' With no price on or before dtPoint, the cell is empty. The exception is a USD code
         ' requested in USD output, which returns the rate "1".
         If idx < 0 Then
-            If IsNotNothing(myTsCode) AndAlso IsNotNothing(TSOutputCurrency) AndAlso TSOutputCurrency.Equals(myTsCode) AndAlso myTsCode.Equals("USD") Then
+            If ModExtensions.IsNotNothing(myTsCode) AndAlso ModExtensions.IsNotNothing(TSOutputCurrency) AndAlso TSOutputCurrency.Equals(myTsCode) AndAlso myTsCode.Equals("USD") Then
                 Return "1"
             Else
                 Return GetEmptyLine()
@@ -218,17 +218,17 @@ Public Class TSQuotes
             Dim dblOpen As Double? = GetCentsAdjust(Prices(idx).Open)
             Dim dblHigh As Double? = GetCentsAdjust(Prices(idx).High)
             Dim dblLow As Double? = GetCentsAdjust(Prices(idx).Low)
-            Return (If(Not hasPadding AndAlso Not IsNothing(dblOpen), If(IsNotNothing(dblOpen), Convert.ToDouble(dblOpen, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblOpen), DefValue)) & _
+            Return (If(Not hasPadding AndAlso Not IsNothing(dblOpen), If(ModExtensions.IsNotNothing(dblOpen), Convert.ToDouble(dblOpen, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblOpen), DefValue)) & _
                    Divider & _
-                   (If(Not hasPadding AndAlso Not IsNothing(dblHigh), If(IsNotNothing(dblHigh), Convert.ToDouble(dblHigh, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblHigh), DefValue)) & _
+                   (If(Not hasPadding AndAlso Not IsNothing(dblHigh), If(ModExtensions.IsNotNothing(dblHigh), Convert.ToDouble(dblHigh, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblHigh), DefValue)) & _
                    Divider & _
-                   (If(Not hasPadding AndAlso Not IsNothing(dblLow), If(IsNotNothing(dblLow), Convert.ToDouble(dblLow, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblLow), DefValue)) & _
+                   (If(Not hasPadding AndAlso Not IsNothing(dblLow), If(ModExtensions.IsNotNothing(dblLow), Convert.ToDouble(dblLow, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), dblLow), DefValue)) & _
                    Divider & _
-                   (If(IsNotNothing(close), Convert.ToDouble(close, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), close)) & _
+                   (If(ModExtensions.IsNotNothing(close), Convert.ToDouble(close, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), close)) & _
                    Divider & _
                    (If(hasPadding OrElse IsNothing(Prices(idx).Volume), DefValue, Prices(idx).Volume))
         End If
-        Return If(IsNotNothing(close), Convert.ToDouble(close, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), close)
+        Return If(ModExtensions.IsNotNothing(close), Convert.ToDouble(close, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture), close)
     End Function
 
     Private Function GetIndexItem(dtPoint As Date) As Integer

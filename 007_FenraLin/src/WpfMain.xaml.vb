@@ -6,7 +6,7 @@ Partial Public Class WpfMain
     ''' This instance is shared and declared As Object, so Open is resolved at run time. It is
     ''' recreated only after being set to Nothing.
     ''' </summary>
-    Public Shared TheGlobalSettings As Object = New wpfGlobalSettings
+    Public Shared TheGlobalSettings As Object = New GlobalSettings
 
     Private Sub Button_Click(sender As Object, e As RoutedEventArgs)
         ' The window is hidden, not closed, so it stays available for later dispatches.
@@ -38,7 +38,7 @@ Partial Public Class WpfMain
         ' Only "GlobalSettings" is handled; any other name does nothing.
         Select Case myFormName
             Case "GlobalSettings"
-                If IsNothing(TheGlobalSettings) Then TheGlobalSettings = New wpfGlobalSettings
+                If IsNothing(TheGlobalSettings) Then TheGlobalSettings = New GlobalSettings
                 'arret du message d'attente
                 StopProgressBar(Nothing)
                 TheGlobalSettings.Open(myParameter)

@@ -1,5 +1,5 @@
 Imports System.Threading
-Imports Lantetix.Excel.Lantetix
+Imports Lantetix
 Imports Lantetix.Excel.Common.IDP
 
 ''' <summary>

@@ -141,7 +141,7 @@ Public Class clsOneTsJaltarel
 
                 If Not IsNothing(Me.parent.ColumnIndex) Then
                     For j As Integer = 0 To UBound(Me.parent.ColumnIndex)
-                        If TypeName(Me.DataTable(i, j)) = "Date" Then Me.DataTable(i, j) = Me.ConvertDate(Me.DataTable(i, j))
+                        If TypeName(Me.DataTable(i, Me.parent.ColumnIndex(j))) = "Date" Then Me.DataTable(i, Me.parent.ColumnIndex(j)) = Me.ConvertDate(Me.DataTable(i, Me.parent.ColumnIndex(j)))
                         Dim colValue As Double
                         Dim tmp As String
                         If TypeOf (Me.DataTable(i, Me.parent.ColumnIndex(j))) Is Double Then
@@ -254,7 +254,7 @@ Public Class clsOneTsJaltarel
         End If
         Return tmp
     End Function
-    Function BuildQueryString(ByVal mySerieType As Integer, ByVal myCode As String, ByVal startDate) As String
+    Function BuildQueryString(ByVal mySerieType As Integer, ByVal myCode As String, ByVal startDate As Object) As String
         If mySerieType = EserieType.eSyntheticCurve OrElse mySerieType = EserieType.estNotUsed Then
             Return ""
         End If
@@ -591,6 +591,54 @@ Public Class clsOneTsJaltarel
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' One horizontal cell group for dtLine, one cell per TSmy1Title. The row of DataTable dated on
+    ''' or before dtLine, at most MaxDaysBackPadding days back, gives its value columns in order
+    ''' after the date column; without such a row the cells take the default value. Without a
+    ''' DataTable the JSON prices are read through getPoint.
+    ''' </summary>
+    Friend Overrides Function GetHorizontalLine(dtLine As Date, Optional myTsCode As String = Nothing) As String
+        Dim nbCells As Integer = If(IsNothing(TSmy1Title), 1, TSmy1Title.Length)
+        Dim cells As New List(Of String)
+        If IsDataComError OrElse Status = EStatus.NoData Then Return String.Join(Divider, Enumerable.Repeat(DefValue, nbCells))
+
+        If IsNothing(DataTable) Then
+            Dim point As Object = getPoint(dtLine, TSOptions.MaxDaysBackPadding, tsFormat.tsfmtLast)
+            Return If(IsNothing(point), DefValue, GetCellText(point))
+        End If
+
+        ' Linear scan, since the server rows may come in either date order; rows whose first cell
+        ' is not a date (the "20000" marker row) are skipped.
+        Dim idx As Integer = -1
+        Dim rowDate As Date = Date.MinValue
+        For i As Integer = 0 To UBound(DataTable, 1)
+            If Not TypeOf DataTable(i, 0) Is Date Then Continue For
+            Dim d As Date = DataTable(i, 0)
+            If d <= dtLine AndAlso (idx < 0 OrElse d > rowDate) Then
+                idx = i
+                rowDate = d
+            End If
+        Next
+        If idx < 0 OrElse dtLine.Subtract(rowDate).Days > TSOptions.MaxDaysBackPadding Then
+            Return String.Join(Divider, Enumerable.Repeat(DefValue, nbCells))
+        End If
+
+        For j As Integer = 1 To nbCells
+            If j > UBound(DataTable, 2) Then
+                cells.Add(DefValue)
+            Else
+                cells.Add(GetCellText(DataTable(idx, j)))
+            End If
+        Next
+        Return String.Join(Divider, cells)
+    End Function
+
+    Private Function GetCellText(ByVal value As Object) As String
+        If IsNothing(value) Then Return DefValue
+        If TypeOf value Is Double Then Return CDbl(value).ToString(CultureInfo.InvariantCulture)
+        Return CStr(value)
+    End Function
 
     ''' <summary>
     ''' loads the TSQuotes class to handle the assignment of JSON availability data cube 

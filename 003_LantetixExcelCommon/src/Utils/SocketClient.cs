@@ -39,6 +39,8 @@ namespace Lantetix.Excel.Common.Utils
 
         private const string MANAGER_EXE = "Lantetix.Excel.Manager.IDP.exe";
         private const int RETRY_DELAY = 3000;
+        private const int START_WAIT = 10000;
+        private const int START_RETRY_DELAY = 200;
 
         private static readonly ILog log = LogManager.GetLogger(MethodBase.GetCurrentMethod().DeclaringType);
 
@@ -118,24 +120,39 @@ namespace Lantetix.Excel.Common.Utils
             }
         }
 
+        /// <summary>
+        /// Connects to the manager; one just started listens only after its IDS login, so it is tried
+        /// again for a while (START_WAIT) before the link counts as lost.
+        /// </summary>
         private void Connect()
         {
+            int tries = 1;
             if (!RegEfFull.DisableIDPManager() && !ProcessInfo.IsAlreadyRunning(MANAGER_EXE))
             {
-                try { Process.Start(Path.Combine(AppFolder.getFolder(AppFolder.folderTags.bin), MANAGER_EXE), "false"); }
+                try
+                {
+                    Process.Start(Path.Combine(AppFolder.getFolder(AppFolder.folderTags.bin), MANAGER_EXE), "false");
+                    tries = START_WAIT / START_RETRY_DELAY;
+                }
                 catch (Exception e) { log.Error("Cannot start " + MANAGER_EXE, e); }
             }
-            try
+            while (tries-- > 0)
             {
-                TcpClient link = new TcpClient();
-                link.Connect("127.0.0.1", RegEfFull.GetIDPSocketPort(false));
-                client = link;
-                Status = IDPSocketserverStatus.RUNNING;
-            }
-            catch (SocketException e)
-            {
-                log.Debug("IDP manager not reachable: " + e.Message);
-                Status = IDPSocketserverStatus.ERR_CONNECTION;
+                try
+                {
+                    TcpClient link = new TcpClient();
+                    link.Connect("127.0.0.1", RegEfFull.GetIDPSocketPort(false));
+                    client = link;
+                    Status = IDPSocketserverStatus.RUNNING;
+                    return;
+                }
+                catch (SocketException e)
+                {
+                    log.Debug("IDP manager not reachable: " + e.Message);
+                    Status = IDPSocketserverStatus.ERR_CONNECTION;
+                }
+                if (tries > 0)
+                    Thread.Sleep(START_RETRY_DELAY);
             }
         }
 

@@ -1,4 +1,4 @@
-Imports FenraLin.HistoricalData
+Imports Lantetix.HistoricalData
 Imports System.Globalization
 Imports FenraLin.LantetixData
 Imports System.Xml.Serialization

@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.cloud.example/excel-engine/Setup.exe")> _
+        Public ReadOnly Property Setup() As String
+            Get
+                Return CType(Me("Setup"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -1,4 +1,4 @@
-Imports FenraLin.IntradayData
+Imports Lantetix.IntradayData
 
 Namespace Model.TimeSeries
 ''' <summary>

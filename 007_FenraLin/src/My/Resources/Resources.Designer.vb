@@ -2295,6 +2295,33 @@ Namespace My.Resources
         End Property
 
         '''<summary>
+        '''  Looks up a localized string similar to Every Excel instance will be closed: data not saved in Excel will be lost.
+        '''</summary>
+        Friend ReadOnly Property LBL_ExcelUnsaved_Data_Will_Be_lost() As String
+            Get
+                Return ResourceManager.GetString("LBL_ExcelUnsaved_Data_Will_Be_lost", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to IMPORTANT.
+        '''</summary>
+        Friend ReadOnly Property LBL_IMPORTANT() As String
+            Get
+                Return ResourceManager.GetString("LBL_IMPORTANT", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to Click OK to close Excel now, or Cancel to leave it open.
+        '''</summary>
+        Friend ReadOnly Property LBL_killMessage() As String
+            Get
+                Return ResourceManager.GetString("LBL_killMessage", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
         Friend ReadOnly Property loadingGIF() As System.Drawing.Bitmap
