@@ -152,35 +152,35 @@ namespace Lantetix.Excel.Manager.IDP
                     if (StandardContrib.Count > 0)
                     {
                         contrib_status = Lantetix.IDP.Wrapper.Contribution.Publish(feed.feedID, feed.Ticker, StandardContrib, out ret_msg, out log_msg, false);
-                    }
-                    
-                    if (contrib_status == false)
-                    {
-                        ContributionLog.Error(ret_msg);
-                        ContribManagement.NumberOfFailedContribution++;
-                    }
-                    else
-                    {
-                        ContributionLog.Info(log_msg);
-                        ContribManagement.LastContributionSendTime = System.DateTime.Now;
-                        ContribManagement.NumberOfInstrumentContribution++;
+
+                        if (contrib_status == false)
+                        {
+                            ContributionLog.Error(ret_msg);
+                            ContribManagement.NumberOfFailedContribution++;
+                        }
+                        else
+                        {
+                            ContributionLog.Info(log_msg);
+                            ContribManagement.LastContributionSendTime = System.DateTime.Now;
+                            ContribManagement.NumberOfInstrumentContribution++;
+                        }
                     }
 
                     if (StaticContrib.Count > 0)
                     {
                         contrib_status = Lantetix.IDP.Wrapper.Contribution.Publish(feed.feedID, feed.Ticker, StaticContrib, out ret_msg, out log_msg, true);
-                    }
 
-                    if (contrib_status == false)
-                    {
-                        ContributionLog.Error(ret_msg);
-                        ContribManagement.NumberOfFailedContribution++;
-                    }
-                    else
-                    {
-                        ContributionLog.Info(log_msg);
-                        ContribManagement.LastContributionSendTime = System.DateTime.Now;
-                        ContribManagement.NumberOfInstrumentContribution++;
+                        if (contrib_status == false)
+                        {
+                            ContributionLog.Error(ret_msg);
+                            ContribManagement.NumberOfFailedContribution++;
+                        }
+                        else
+                        {
+                            ContributionLog.Info(log_msg);
+                            ContribManagement.LastContributionSendTime = System.DateTime.Now;
+                            ContribManagement.NumberOfInstrumentContribution++;
+                        }
                     }
                 }
                 else

@@ -734,7 +734,8 @@ static void do_search(const Provider *p, const unsigned char *q, int qlen, Reply
         else if (it.tag == T_IN_DATA_BEGIN && nextra < 32) extra[nextra++] = (int)it.i;
         else if (it.tag == T_FEED && nfeeds < MAXLIST) feeds[nfeeds++] = (int)it.i;
     }
-    /* words of the query, each of which must occur in the ticker, the name or the ISIN */
+    /* words of the query, each of which must occur in the ticker, the name or the ISIN, or be the
+       instrument code FEEDCODE:TICKER */
     char words[16][64]; int nw = 0; char qc[256]; scopy(qc, sizeof qc, query);
     for (char *w = strtok(qc, " \t"); w && nw < 16; w = strtok(NULL, " \t")) scopy(words[nw++], 64, w);
     char whole[256]; scopy(whole, sizeof whole, trim(query));
@@ -743,9 +744,9 @@ static void do_search(const Provider *p, const unsigned char *q, int qlen, Reply
         Instr *x = &D->instr[i]; int inReq = nfeeds == 0;
         for (int k = 0; k < nfeeds; k++) if (feeds[k] == x->feed) inReq = 1;
         if (!inReq || !prov_serves(p, x->feed) || !user_has_feed(x->feed)) continue;
-        int all = 1;
+        int all = 1; char code[64]; snprintf(code, sizeof code, "%s:%s", find_feed(x->feed)->code, x->ticker);
         for (int k = 0; k < nw && all; k++)
-            if (!strcasestr(x->ticker, words[k]) && !strcasestr(x->name, words[k]) && !strcasestr(x->isin, words[k])) all = 0;
+            if (!strcasestr(x->ticker, words[k]) && !strcasestr(x->name, words[k]) && !strcasestr(x->isin, words[k]) && strcasecmp(code, words[k])) all = 0;
         if (!all) continue;
         int score;
         if (!strcasecmp(x->ticker, whole)) score = 900;

@@ -27,9 +27,8 @@ namespace Lantetix.Tools.Tests
 			RegEfFull.SetSettingValue("IDPSocketPort", "50611");
 			RegEfFull.SetSettingValue("EfDisableRTDPanel", "NO");
 			SocketClient.killIDPManager();
+			// a manager it has just started is waited for: connected on return
 			Client = new SocketClient();
-			for (int i = 0; i < 300 && SocketClient.Status != SocketClient.IDPSocketserverStatus.RUNNING; i++)
-				Thread.Sleep(100);
 		}
 
 		public void Dispose()
@@ -128,10 +127,16 @@ namespace Lantetix.Tools.Tests
 			JObject reply = null;
 			var done = new ManualResetEvent(false);
 			manager.Client.SendContribution("950:HELD", "{\"LAST\":5}", "", r => { reply = r; done.Set(); });
+			var unknown = new ManualResetEvent(false);
+			manager.Client.SendContribution("950:LOST", "{\"NOSUCHFIELD\":1}", "", r => unknown.Set());
 			Assert.False(done.WaitOne(1500), "held while paused");
 			Exchange("{\"query_type\":\"server_indicators\",\"server_mode\":\"ONPLAY\",\"query_id\":905}", 1);
-			Assert.True(done.WaitOne(20000));
+			Assert.True(done.WaitOne(20000) && unknown.WaitOne(20000));
 			Assert.Equal("", (string)reply["results"]);
+			// one publication and one unknown field: each counted once
+			JObject counted = Exchange("{\"query_type\":\"server_indicators\",\"query_id\":906}", 1)[0];
+			Assert.Equal((long)paused["NumberOfInstrumentContribution"] + 1, (long)counted["NumberOfInstrumentContribution"]);
+			Assert.Equal((long)paused["NumberOfFailedContribution"] + 1, (long)counted["NumberOfFailedContribution"]);
 		}
 	}
 }

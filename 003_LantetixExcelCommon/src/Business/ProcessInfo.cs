@@ -75,7 +75,9 @@ namespace Lantetix.Excel.Common.Business
         {
             new Thread(() =>
             {
-                process.WaitForExit();
+                // Mono's WaitForExit returns at once for a process that it did not start
+                while (!process.HasExited)
+                    Thread.Sleep(1000);
                 ProcessClosed?.Invoke(process, EventArgs.Empty);
             }) { IsBackground = true }.Start();
         }
