@@ -273,9 +273,10 @@ Module ModInit
         End If
         Nbperiod = Year * 12 + (NbTmp - 1) * Tmp + Tmp
 
-        ' Counts days from the first day after the period to 1 Jan 0001, minus one. For "2023-Q2",
-        ' Nbperiod is 24282, which gives DateSerial(2023, 7, 1).
-        Return DateDiff(DateInterval.Day, DateSerial(Int(Nbperiod / 12), Nbperiod Mod 12 + 1, 1), DateSerial(1, 1, 1)) - 1
+        ' Counts days from DateSerial(1, 1, 1) (which VB reads as 1 Jan 2001) to the first day after
+        ' the period, minus one, so later periods give larger numbers. For "2023-Q2", Nbperiod is
+        ' 24282, which gives DateSerial(2023, 7, 1).
+        Return DateDiff(DateInterval.Day, DateSerial(1, 1, 1), DateSerial(Int(Nbperiod / 12), Nbperiod Mod 12 + 1, 1)) - 1
 
 L0:
         Exit Function
