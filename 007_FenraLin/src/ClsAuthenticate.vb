@@ -57,8 +57,7 @@ Public Class ClsAuthenticate
         Dim userNameRealm As String
 
         If partner.IsNotEmpty() AndAlso Not partner.EqualsIgnoreCase("NO") Then
-            Dim ontradeProvider As Type = Type.GetTypeFromProgID("Ontrade.LantetixApplication")
-            Dim lantetixApplication As Object = Activator.CreateInstance(ontradeProvider)
+            Dim lantetixApplication As Object = CreateObject("Ontrade.LantetixApplication")
 
             Dim countTerminalapi As Integer = 0
             If lantetixApplication.FeatureEnabled("LantetixApplication.GetToken") Then
@@ -156,16 +155,14 @@ Public Class ClsAuthenticate
             End Try
 
             If result = MessageReport.Yes Then
-                Dim ontradeProvider As Type = Type.GetTypeFromProgID("Ontrade.LantetixApplication")
-                terminal = Activator.CreateInstance(ontradeProvider)
+                terminal = CreateObject("Ontrade.LantetixApplication")
                 System.Threading.Thread.Sleep(2000)
             ElseIf result = MessageReport.Cancel Then
                 'EFAI requires IPT to be running by default
                 Return "#Err 1008 - Connection Error"
             End If
         Else
-            Dim ontradeProvider As Type = Type.GetTypeFromProgID("Ontrade.LantetixApplication")
-            terminal = Activator.CreateInstance(ontradeProvider)
+            terminal = CreateObject("Ontrade.LantetixApplication")
         End If
 
         If terminal IsNot Nothing AndAlso (terminal.FeatureEnabled("JaltarelPlus") OrElse terminal.FeatureEnabled("Jaltarel")) Then

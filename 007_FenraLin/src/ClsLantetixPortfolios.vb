@@ -14,9 +14,13 @@ Imports Lantetix.Excel.Common.Business
 Public Class ClsLantetixPortfolios
     ''' <summary>
     ''' Listing, upload and update use this root; the single-portfolio get and the delete append
-    ''' "?list=" and the name.
+    ''' "?list=" and the name. It is the user profile's portfolio address (PORTFOLIO URL of EfConfig.dat).
     ''' </summary>
-    Const rootPortfolios As String = "https://portfolios.example/portfolio"
+    Shared ReadOnly Property rootPortfolios As String
+        Get
+            Return UserProfile.PortfolioUrl
+        End Get
+    End Property
 
     Private Shared ReadOnly Log As log4net.ILog = log4net.LogManager.GetLogger("ClsLantetixPortfolios")
 
@@ -102,7 +106,7 @@ Public Class ClsLantetixPortfolios
             _Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
             _Client.DefaultRequestHeaders.Authorization = GetAuthentificationHeader()
             ' The name is appended as passed, so callers must give it already URL-encoded.
-            Dim listResult = _Client.GetStringAsync("https://portfolios.example/portfolio" & "?list=" & myEncoder.GetString(inputBytes)).Result
+            Dim listResult = _Client.GetStringAsync(rootPortfolios & "?list=" & myEncoder.GetString(inputBytes)).Result
             Dim jsonParam As Newtonsoft.Json.Linq.JObject = New JObject
             ' The body must be a JSON object; anything else throws and Nothing is returned.
             Dim jsonListResult = Newtonsoft.Json.Linq.JObject.Parse(listResult)
@@ -367,7 +371,7 @@ Public Class ClsLantetixPortfolios
 
             ' The name is appended as passed, so the caller must URL-encode it, and the response
             ' is returned without a status check.
-            Dim listResult As Net.Http.HttpResponseMessage = _Client.DeleteAsync("https://portfolios.example/portfolio" & "?list=" & myEncoder.GetString(inputBytes)).Result
+            Dim listResult As Net.Http.HttpResponseMessage = _Client.DeleteAsync(rootPortfolios & "?list=" & myEncoder.GetString(inputBytes)).Result
 
             Return listResult
         Catch ex As Exception

@@ -71,6 +71,7 @@ Public Class ClsUserProfile
 
     Public QRMaxNbCompanies As Integer
     Public RootUrl As String
+    Public PortfolioUrl As String
 
     Public WebNbCompanies As Integer
 
@@ -157,6 +158,7 @@ Public Class ClsUserProfile
         ConnectionUseIeMedium = False
         QRMaxNbCompanies = -1
         RootUrl = UrlProtocol + "www.analyticsportal.example/app/"
+        PortfolioUrl = UrlProtocol + "portfolios.example/portfolio"
         WebNbCompanies = 100
         MaxUrlLength = 1000
         _MaxWorkThread = 3
@@ -236,6 +238,7 @@ Public Class ClsUserProfile
         LoadAtStartUp = False
         If strCurrState = "1" Then LoadAtStartUp = True
 
+        ReadCfgFile()
     End Sub
 
     Public Sub ProceedResetRegSetings()
@@ -344,7 +347,7 @@ Public Class ClsUserProfile
     End Function
 
     Public Function TryAutoLogin() As Integer
-        Dim Res As Integer = 0
+        Dim Res As Integer = LantetixAnalyticsLogin()
         HasAutologinFailed = Res <> 0
 
         If RegEfFull.isLantetixPartner() Then
@@ -375,7 +378,7 @@ Public Class ClsUserProfile
         If Not RegEfFull.isLantetixPartner() Then Return True
         Dim MyObj As Object = Nothing
         Try
-            MyObj = Activator.CreateInstance(Type.GetTypeFromProgID("Ontrade.LantetixApplication"))
+            MyObj = CreateObject("Ontrade.LantetixApplication")
             Return True
         Catch ex As Exception
             Log.Error(ex)
@@ -450,6 +453,10 @@ Public Class ClsUserProfile
 
         If ServerResponse = 0 Then
             LastSuccessConnectedTime = Now
+            ' The server's answer holds the user's profile and licence, a keyword and its value a row.
+            For row As Integer = 0 To UBound(MyResp, 1)
+                AssignKeywordLogin(CStr(MyResp(row, 0)), CStr(MyResp(row, UBound(MyResp, 2))))
+            Next
             SendLogToServer("EXCEL_SystemInfo_2.0", SystemInfo(), "")
         End If
 
@@ -568,6 +575,9 @@ Public Class ClsUserProfile
                     RootUrl = myValue
                 End If
             End If
+
+        ElseIf myKeyword = "PORTFOLIO URL" Then
+            If myValue <> "" Then PortfolioUrl = myValue
 
         ElseIf myKeyword = "PACKET COMPANIES SIZE" Then
             Dim iSizeTmp As Integer = 0

@@ -26,7 +26,9 @@ Public Class ClsWpfThread
         If MapOpenWpfWindows.Count = 0 Then
             Return False
         Else
+            ' Brings the open WPF window forward on the WPF thread's next pass.
             Invoke_Activated = True
+            Return True
         End If
     End Function
 

@@ -218,7 +218,7 @@ Public Class FormCodeLookUp
 
                 ' FillResultView reads these four results by position: company, index, sector,
                 ' currency. Keep this order and count.
-                list.Add(Task.Run(Function() SearchJaltarelInstrument(CompNameSearch.Text, excludeInactive:=False)))
+                list.Add(Task.Run(Function() SearchJaltarelInstrument(CompNameSearch.Text, excludeInactive:=chkExcludeInactive.Checked)))
                 list.Add(Task.Run(Function() SearchOthers(myAllItems("Index"), CompNameSearch.Text.ToLower)))
                 list.Add(Task.Run(Function() SearchOthers(myAllItems("Sector"), CompNameSearch.Text.ToLower)))
                 list.Add(Task.Run(Function() SearchOthers(myAllItems("Currency"), CompNameSearch.Text.ToLower)))
@@ -449,7 +449,7 @@ Public Class FormCodeLookUp
 
     End Sub
 
-    Private Sub AutoCompleteListView_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub AutoCompleteListView_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles AutoCompleteListView.MouseMove
 
         AutoCompleteListView.ShowItemToolTips = True
         Dim listview As New ListViewItem
@@ -491,6 +491,10 @@ Public Class FormCodeLookUp
 
     Private Sub chkOnlyCompanies_CheckedChanged(sender As Object, e As EventArgs) Handles chkOnlyCompanies.CheckedChanged
         UserProfile.CLrememberCompanies = chkOnlyCompanies.Checked
+        cmdSearch.PerformClick()
+    End Sub
+
+    Private Sub chkExcludeInactive_CheckedChanged(sender As Object, e As EventArgs) Handles chkExcludeInactive.CheckedChanged
         cmdSearch.PerformClick()
     End Sub
 

@@ -119,6 +119,8 @@ Public Class FormIndex
 
     Private Sub ButtonCancel_Click(sender As Object, e As EventArgs) Handles ButtonCancel.Click
         ListView2.Sorting = SortOrder.None
+        ' The form is shown modeless, where the button's DialogResult does not close it.
+        Me.Close()
     End Sub
 
 #End Region

@@ -297,7 +297,7 @@ Public Class FormMain
 
             ' Fails when no COM class is registered under this ProgID. The user is then told to
             ' start the terminal by hand.
-            xmlApp = Activator.CreateInstance(System.Type.GetTypeFromProgID("Ontrade.LantetixApplication"))
+            xmlApp = CreateObject("Ontrade.LantetixApplication")
             ModInit.Sleep(2000)
 
         Catch ex As Exception

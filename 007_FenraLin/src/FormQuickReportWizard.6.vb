@@ -96,27 +96,24 @@ Partial Public Class FormQuickReportWizard
     Private Sub GenerateQuickReport()
 
 
-        ' In mono edit mode the existing rows are reused as the fields, and the company and field
-        ' checks are skipped. DialogResult is set to OK before Dispose so the Disposed handler
-        ' does not cancel the job.
+        ' In mono edit mode the existing rows are reused as the fields, the job's company codes are
+        ' kept, and the company and field checks are skipped; the report is then built as below.
         If IsEdithMono() Then
             TempFields = myJob.RowsList
-            setGeneralOptions()
-            Me.DialogResult = Windows.Forms.DialogResult.OK
-            Me.Dispose()
-            Exit Sub
         End If
 
         ' At least one company and one field are required. Otherwise the form beeps and stays
         ' open.
-        If UniverseSelection.Items.Count < 1 Or ItemsSelection.Items.Count < 1 Then
+        If Not IsEdithMono() AndAlso (UniverseSelection.Items.Count < 1 Or ItemsSelection.Items.Count < 1) Then
             Beep()
             Exit Sub
         Else
             ' The universe and field lists must be rebuilt before the steps below. EfCodeList and
             ' TempFields are read by CheckForNewCompanies, FillQrLists and the rest.
-            setUniverse()
-            fillItemsinList()
+            If Not IsEdithMono() Then
+                setUniverse()
+                fillItemsinList()
+            End If
 
             setGeneralOptions()
             currentListView = Nothing
@@ -175,30 +172,12 @@ Partial Public Class FormQuickReportWizard
     Private generatedQR As ClsQuickReport
 
     ''' <summary>
-    ''' Ends the report on its own thread as a QR job from Excel ends: the data is loaded, the table
-    ''' written to the job's output file and Excel triggered to read it. A failure writes the job's
-    ''' cancel file instead.
+    ''' Ends the report on its own thread as a QR job from Excel ends, through ModMain.EndQrThread:
+    ''' the data is loaded, the table written to the job's output file and Excel triggered to read
+    ''' it. A failure writes the job's error file instead.
     ''' </summary>
     Private Sub EndofQR()
-        Dim qr As ClsQuickReport = generatedQR
-        StartProgressBar(myJob)
-        Try
-            qr.GetData()
-            qr.OutputWrite2(myJob)
-            SendLogToServer("EXCEL_QuickReport_2.0",
-                            qr.QrFieldListAll.Count & " fields",
-                            qr.QrCompanyListAll.Count & " companies")
-        Catch ex As ClsSydatixException
-            Log.Error("EndofQR", ex)
-            If Not ex.DisplayError Then
-                ex = New ClsSydatixException(ClsSydatixException.ErrId.DefaultValue)
-            End If
-            myJob.OutputCancel(ex.Message, True)
-        Catch ex As Exception
-            Log.Error("EndofQR", ex)
-            myJob.OutputCancel(ex.Message, True)
-        End Try
-        StopProgressBar(Nothing)
+        EndQrThread(myJob, generatedQR, DialogResult)
     End Sub
 
     Private Sub FormQuickReportWizard_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed

@@ -1,4 +1,5 @@
 Imports Lantetix.Excel.Common
+Imports Lantetix.Excel.Common.Business
 Imports log4net
 
 Partial Public Class FormTSWizard
@@ -56,6 +57,11 @@ Partial Public Class FormTSWizard
     Private ReadOnly mapNextControl As New Dictionary(Of String, Control)
 
     Private Shared ReadOnly Log As ILog = LogManager.GetLogger("FormTSWizard")
+
+    ''' <summary>
+    ''' The prompt that txtCompanySearch shows while it is empty.
+    ''' </summary>
+    Private Const SEARCH_PROMPT As String = "Enter a Company Name, Code, ISIN or Ticker"
 
     Public Sub New(job As ClsJob)
         myJob = job
@@ -133,7 +139,7 @@ Partial Public Class FormTSWizard
     ''' </summary>
     Private Sub InitializeControls()
         AutoCompleteListView.Visible = False
-        txtCompanySearch.Text = "Enter a Company Name, Code, ISIN or Ticker"
+        txtCompanySearch.Text = SEARCH_PROMPT
         UniverseSelection.Items.Clear()
         lblWarningNoComp.Visible = False
 
@@ -249,14 +255,6 @@ Partial Public Class FormTSWizard
 
         CMBNb.SelectedItem = Math.Max(myTsOption.QuotesLastPeriodN, 1)
         CMBPeriod.SelectedIndex = Math.Max(CMBPeriod.FindString(myTsOption.QuotesLastPeriod), 0)
-        If myTsOption.QuotesLast Then
-            rbPeriodLast.Checked = True
-        ElseIf myTsOption.QuotesAll Then
-            rbPeriodFullHistory.Checked = True
-        Else
-            rbPeriodRange.Checked = True
-            If myTsOption.QuotesMinDate >= DateTimePicker.MinimumDateTime Then dtStartPeriod.Value = myTsOption.QuotesMinDate
-        End If
         ' A date is a manual end; the keywords are those of ClsTSOPtion.MaxDate.
         Dim dateEndValue As DateEnd = DateEnd.Yesterday
         If TypeOf myTsOption.QuotesMaxDate Is Date Then
@@ -276,8 +274,17 @@ Partial Public Class FormTSWizard
         End If
         cmbDateEnd.SelectedValue = dateEndValue
         dtEndPeriod.Visible = dateEndValue = DateEnd.ManualDate
+        ' The period is chosen after its count, unit and end date, whose changes select Last or From.
+        If myTsOption.QuotesLast Then
+            rbPeriodLast.Checked = True
+        ElseIf myTsOption.QuotesAll Then
+            rbPeriodFullHistory.Checked = True
+        Else
+            rbPeriodRange.Checked = True
+            If myTsOption.QuotesMinDate >= DateTimePicker.MinimumDateTime Then dtStartPeriod.Value = myTsOption.QuotesMinDate
+        End If
 
-        Dim currency As Business.CurrencyItem = Business.CurrencyItem.getCurrencyItemBycode(myTsOption.CurrencyToDisplay)
+        Dim currency As Business.CurrencyItem = Business.CurrencyItem.getCurrencyItemBycode(Business.CurrencyItem.transformLocalCurrencies(myTsOption.CurrencyToDisplay))
         If IsNothing(currency) Then currency = Business.CurrencyItem.getCurrencyItemBycode("LOCAL")
         If Not IsNothing(currency) Then cmbCurrency.SelectedItem = currency
         cmbSorting.SelectedIndex = If(myTsOption.QuotesSortAscending, 1, 0)
@@ -302,6 +309,509 @@ Partial Public Class FormTSWizard
         LinkTitleThree.LinkColor = Color.LightGray
         GroupBoxStepOne.Select()
         _wizardStep = ModEnumHelper.WizardStep.One
+    End Sub
+
+    ''' <summary>
+    ''' Step two needs at least one instrument; otherwise only the warning of step one shows.
+    ''' </summary>
+    Private Sub GotoStepTwo()
+        If UniverseSelection.Items.Count = 0 Then
+            lblWarningNoComp.Visible = True
+            Return
+        End If
+        RefreshSeriesKinds()
+        RefreshDataOptions()
+        FlpStepOne.Visible = False
+        FlpStepTwo.Visible = True
+        FlpStepThree.Visible = False
+        Me.Size = New Size(FlpStepTwo.Width + PADDING_SIZE, Me.Height)
+        LinkTitleOne.LinkColor = Color.LightGray
+        LinkTitleTwo.LinkColor = Color.White
+        LinkTitleThree.LinkColor = Color.LightGray
+        GroupBoxStepTwo.Select()
+        _wizardStep = ModEnumHelper.WizardStep.Two
+    End Sub
+
+    ''' <summary>
+    ''' Step three needs instruments and a period whose end is not before its start.
+    ''' </summary>
+    Private Sub GotoStepThree()
+        If UniverseSelection.Items.Count = 0 Then
+            lblWarningNoComp.Visible = True
+            Return
+        End If
+        If Not CheckPeriod() Then Return
+        RefreshSeriesKinds()
+        ' Currency series are rates to USD, so USD is the only conversion that fits them.
+        lblWarningCurrency.Visible = hasCurrency
+        FlpStepOne.Visible = False
+        FlpStepTwo.Visible = False
+        FlpStepThree.Visible = True
+        Me.Size = New Size(FlpStepThree.Width + PADDING_SIZE, Me.Height)
+        LinkTitleOne.LinkColor = Color.LightGray
+        LinkTitleTwo.LinkColor = Color.LightGray
+        LinkTitleThree.LinkColor = Color.White
+        GenerateTS.Select()
+        _wizardStep = ModEnumHelper.WizardStep.Three
+    End Sub
+
+    ''' <summary>
+    ''' A From period must not end before it starts. Otherwise step two shows, with a tip on the
+    ''' period, and False is returned. Intraday quotes use their range, not the period.
+    ''' </summary>
+    Private Function CheckPeriod() As Boolean
+        If Not rbPeriodRange.Checked OrElse rbIntradayQuotes.Checked Then Return True
+        Dim endOption As New ClsTSOPtion With {.QuotesMaxDate = GetEndValue()}
+        If endOption.MaxDate.Date >= dtStartPeriod.Value.Date Then Return True
+        If _wizardStep <> ModEnumHelper.WizardStep.Two Then GotoStepTwo()
+        Beep()
+        ToolTip1.Show("The end date is before the start date.", pnlPeriod, 0, pnlPeriod.Height, 5000)
+        dtStartPeriod.Select()
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The end of a From period: the manual date, or the keyword that ClsTSOPtion.MaxDate resolves.
+    ''' </summary>
+    Private Function GetEndValue() As Object
+        Select Case cmbDateEnd.SelectedValue
+            Case DateEnd.Today
+                Return "Today"
+            Case DateEnd.Yesterday
+                Return "Yesterday"
+            Case DateEnd.CurrentYear
+                Return "cys"
+            Case DateEnd.CurrentMonth
+                Return "cms"
+            Case DateEnd.CurrentWeek
+                Return "cws"
+            Case Else
+                Return dtEndPeriod.Value.Date
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' What the selection holds, from the type column of its rows: instrument codes are the
+    ''' terminal's series, currencies rates to USD, every other code a series of the server.
+    ''' </summary>
+    Private Sub RefreshSeriesKinds()
+        hasInfinSeries = False
+        hasLantetixSeries = False
+        hasCurrency = False
+        For Each item As ListViewItem In UniverseSelection.Items
+            Dim label As String = If(item.SubItems.Count > 1, item.SubItems(1).Text, "")
+            If label = GetInstrumentLabel(SerieType_Lantetix) OrElse item.Name.Contains(":") Then
+                hasLantetixSeries = True
+            ElseIf label = GetInstrumentLabel(SerieType_Currency) Then
+                hasCurrency = True
+            Else
+                hasInfinSeries = True
+            End If
+        Next
+    End Sub
+
+    Private Function GetDataType() As ModEnumHelper.DataTypeEnum
+        If rbMarketCapitalisation.Checked Then Return ModEnumHelper.DataTypeEnum.MarketCapitalisation
+        If rbDividend.Checked Then Return ModEnumHelper.DataTypeEnum.Dividend
+        If rbEstimatesSP.Checked Then Return ModEnumHelper.DataTypeEnum.EstimatesSNP
+        If rbTargetPrice.Checked Then Return ModEnumHelper.DataTypeEnum.TargetPrice
+        If rbIntradayQuotes.Checked Then Return ModEnumHelper.DataTypeEnum.QuotesIntraday
+        If rbETA.Checked Then Return ModEnumHelper.DataTypeEnum.ETA
+        Return ModEnumHelper.DataTypeEnum.QuotesDaily
+    End Function
+
+    ''' <summary>
+    ''' The model code, as FormTS builds it: the letter of the data type and the adjustment (SA, FA
+    ''' or SNA). Market capitalisation is always MSNA, intraday quotes IFA and ETA the code ETB.
+    ''' </summary>
+    Private Function GetQuotesModel() As String
+        Dim dataType As ModEnumHelper.DataTypeEnum = GetDataType()
+        Dim model As String = GetEnumDescription(dataType)
+        Select Case dataType
+            Case ModEnumHelper.DataTypeEnum.ETA
+                Return model
+            Case ModEnumHelper.DataTypeEnum.QuotesIntraday
+                Return model & "FA"
+            Case ModEnumHelper.DataTypeEnum.MarketCapitalisation
+                Return model & "SNA"
+        End Select
+        If rbFullAdjustedData.Checked Then Return model & "FA"
+        If rbBasicNonAdjustedData.Checked Then Return model & "SNA"
+        Return model & "SA"
+    End Function
+
+    ''' <summary>
+    ''' Enables what the data type offers, as FormTS does: market capitalisation has only its basic
+    ''' data and no cents adjustment, dividends, estimates, target prices and ETA come in vertical
+    ''' tables, estimates and target prices monthly, dividends without frequency, and intraday
+    ''' quotes (full data only) take a range and an interval instead of the period.
+    ''' </summary>
+    Private Sub RefreshDataOptions()
+        Dim dataType As ModEnumHelper.DataTypeEnum = GetDataType()
+        Dim isQuotes As Boolean = dataType = ModEnumHelper.DataTypeEnum.QuotesDaily
+        Dim isIntraday As Boolean = dataType = ModEnumHelper.DataTypeEnum.QuotesIntraday
+        Dim isMarketCap As Boolean = dataType = ModEnumHelper.DataTypeEnum.MarketCapitalisation
+        Dim isMonthly As Boolean = dataType = ModEnumHelper.DataTypeEnum.EstimatesSNP OrElse dataType = ModEnumHelper.DataTypeEnum.TargetPrice
+
+        rbBasicAdjustedData.Enabled = Not isIntraday AndAlso dataType <> ModEnumHelper.DataTypeEnum.ETA
+        rbFullAdjustedData.Enabled = Not isMarketCap AndAlso dataType <> ModEnumHelper.DataTypeEnum.ETA
+        rbBasicNonAdjustedData.Enabled = isQuotes OrElse dataType = ModEnumHelper.DataTypeEnum.Dividend
+        ' A choice that the type does not offer moves to the first one it does.
+        For Each rb As RadioButton In {rbBasicAdjustedData, rbFullAdjustedData, rbBasicNonAdjustedData}
+            If rb.Checked AndAlso Not rb.Enabled Then rb.Checked = False
+        Next
+        If Not (rbBasicAdjustedData.Checked OrElse rbFullAdjustedData.Checked OrElse rbBasicNonAdjustedData.Checked) Then
+            If rbBasicAdjustedData.Enabled Then
+                rbBasicAdjustedData.Checked = True
+            ElseIf rbFullAdjustedData.Enabled Then
+                rbFullAdjustedData.Checked = True
+            End If
+        End If
+        ChkAdjusteDividend.Enabled = isQuotes
+
+        rbHorizontal.Enabled = isQuotes OrElse isIntraday OrElse isMarketCap
+        If Not rbHorizontal.Enabled Then rbVertical.Checked = True
+
+        pnlFrequency.Enabled = Not isIntraday AndAlso dataType <> ModEnumHelper.DataTypeEnum.Dividend
+        If isMonthly Then cmbFrequency.SelectedValue = ModEnumHelper.FrequencyEnum.Monthly
+        cmbFrequency.Enabled = Not isMonthly
+
+        pnlPeriod.Visible = Not isIntraday
+        pnlIntervalIntraday.Visible = isIntraday
+        lblBackPadding.Visible = Not isIntraday
+        txtBackPadding.Visible = Not isIntraday
+        imgBackPaddingQuestion.Visible = Not isIntraday
+        ' Intraday quotes and the dividend adjustment come from the terminal only.
+        lnkIntradayWarning.Visible = isIntraday AndAlso hasInfinSeries
+        lnkAdjustDividendWarning.Visible = ChkAdjusteDividend.Enabled AndAlso ChkAdjusteDividend.Checked AndAlso hasInfinSeries
+
+        If isMarketCap Then ChkConvertGBXGBP.Checked = False
+        ChkConvertGBXGBP.Enabled = Not isMarketCap
+        ShowPreview()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the table that the model and the layout give; ETA has no preview.
+    ''' </summary>
+    Private Sub ShowPreview()
+        If IsNothing(mapPreview) Then
+            mapPreview = New Dictionary(Of String, Bitmap) From {
+                {"QSA1", My.Resources.quotes_basic_adjusted_data_horizontal}, {"QSA2", My.Resources.quotes_basic_adjusted_data_vertical},
+                {"QFA1", My.Resources.quotes_full_adjusted_horizontal}, {"QFA2", My.Resources.quotes_full_adjusted_vertical},
+                {"QSNA1", My.Resources.quotes_basic_non_adjusted_horizontal}, {"QSNA2", My.Resources.quotes_basic_non_adjusted_vertical},
+                {"MSNA1", My.Resources.marketcap_horizontal}, {"MSNA2", My.Resources.marketcap_vertical},
+                {"DSA2", My.Resources.dividend_basic_adjusted_vertical}, {"DSNA2", My.Resources.dividend_basic_non_adjusted_vertical},
+                {"DFA2", My.Resources.dividend_full_vertical},
+                {"ESA2", My.Resources.estimates_fact_basic_adjusted_vertical}, {"EFA2", My.Resources.estimates_fact_full_adjusted_vertical},
+                {"TSA2", My.Resources.targetPrice_basic_adjusted_vertical}, {"TFA2", My.Resources.targetPrice_full_adjusted_vertical},
+                {"IFA1", My.Resources.intraday_horizontal}, {"IFA2", My.Resources.intraday_vertical}}
+        End If
+        Dim preview As Bitmap = Nothing
+        mapPreview.TryGetValue(GetQuotesModel() & If(rbVertical.Checked, "2", "1"), preview)
+        Me.Preview.Image = preview
+    End Sub
+
+    ''' <summary>
+    ''' Builds the request from the choices and hands it on as a time series from Excel ends:
+    ''' EndTsThread gets the series and writes them into the job's answer for Excel, on its own
+    ''' thread, and the wizard closes. Without instruments, or with a period that ends before it
+    ''' starts, the wizard stays on the step to mend.
+    ''' </summary>
+    Private Sub GenerateTimeSeries()
+        If UniverseSelection.Items.Count = 0 Then
+            GotoStepOne()
+            lblWarningNoComp.Visible = True
+            Return
+        End If
+        If Not CheckPeriod() Then Return
+
+        Dim job As ClsJob = myJob
+        Dim ts As ClsTimeSeries = BuildTimeSeries()
+        ModCompany.currentListView = Nothing
+        ' Set before Close, so that the Disposed handler does not cancel the job.
+        Me.DialogResult = DialogResult.OK
+        Dim thGenerateTS As New Threading.Thread(Sub() ClsJob.EndTsThread(job, ts, DialogResult.OK))
+        thGenerateTS.Name = "Thread End of TS"
+        thGenerateTS.Start()
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The request of the choices: the selection's codes in the job and the options in the time
+    ''' series, as ClsJob.MainEditTSThread builds them from a request of Excel. The options that
+    ''' persist are saved for the next wizard.
+    ''' </summary>
+    Friend Function BuildTimeSeries() As ClsTimeSeries
+        SetUniverse()
+        SetOptions()
+        myTsOption.SaveOptions()
+        If IsNothing(myTs) Then myTs = New ClsTimeSeries(myJob)
+        myTs.TSOptions = myTsOption
+        myTs.SetEfCode(myJob.EfCodeList)
+        Return myTs
+    End Function
+
+    ''' <summary>
+    ''' The codes of the selection, in its order, become the job's codes.
+    ''' </summary>
+    Private Sub SetUniverse()
+        myJob.EfCodeList.Clear()
+        For Each item As ListViewItem In UniverseSelection.Items
+            myJob.EfCodeList.Add(item.Name)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Writes the choices of steps two and three into myTsOption, as FormTS.CMDOk_Click does for
+    ''' its own controls.
+    ''' </summary>
+    Private Sub SetOptions()
+        myTsOption.QuotesModel = GetQuotesModel()
+        myTsOption.isDividendAdj = ChkAdjusteDividend.Enabled AndAlso ChkAdjusteDividend.Checked
+        myTsOption.QuotesMultiTable = If(rbVertical.Checked OrElse Not rbHorizontal.Enabled, 2, 1)
+        myTsOption.Frequency = CType(cmbFrequency.SelectedValue, ModEnumHelper.FrequencyEnum)
+        ' Padding is on only for the daily frequency that shows the weekends, as in FormTS.
+        myTsOption.QuotesPadding = myTsOption.Frequency = ModEnumHelper.FrequencyEnum.Daily
+        myTsOption.IsEndOfPeriod = rbEndOfPeriod.Checked
+        myTsOption.IntradayRange = CType(cmbRangeIntraday.SelectedValue, ModEnumHelper.RangeIntradayEnum)
+        myTsOption.IntradayInterval = CType(cmbIntervalIntraday.SelectedValue, ModEnumHelper.IntervalIntradayEnum)
+        Dim backDays As Integer
+        ' As in FormTS: a text that is no number gives 5 days.
+        If Not Integer.TryParse(txtBackPadding.Text, backDays) Then backDays = 5
+        myTsOption.MaxDaysBackPadding = Math.Max(backDays, 0)
+        SetPeriod()
+
+        ' Nothing chosen keeps the market currency; REF, the reporting currency, is LOCINF here.
+        If IsNothing(cmbCurrency.SelectedValue) Then
+            myTsOption.CurrencyToDisplay = "LOCAL"
+        Else
+            myTsOption.CurrencyToDisplay = Business.CurrencyItem.transformLocalCurrencies(CStr(cmbCurrency.SelectedValue))
+        End If
+        myTsOption.QuotesSortAscending = cmbSorting.SelectedIndex = 1
+        myTsOption.DefaultValue = Trim(txtNAValue.Text)
+        ' The table always has its header, whose content cmbTableHeader chooses.
+        myTsOption.QuotesGenHeader = True
+        myTsOption.TsDisplayName = CInt(cmbTableHeader.SelectedValue)
+        myTsOption.TsDisplay = CInt(cmbOutputLocation.SelectedValue)
+        myTsOption.ConvertCentsToDevise = ChkConvertGBXGBP.Checked
+    End Sub
+
+    ''' <summary>
+    ''' Last and Full History end yesterday and From ends at its end date; the start is then worked
+    ''' out as SetGeneralOption does for a request read from Excel.
+    ''' </summary>
+    Private Sub SetPeriod()
+        Dim isNonAdjusted As Boolean = myTsOption.QuotesModel.EndsWith("SNA")
+        myTsOption.QuotesLast = rbPeriodLast.Checked
+        myTsOption.QuotesAll = rbPeriodFullHistory.Checked
+        If rbPeriodRange.Checked Then
+            myTsOption.QuotesMaxDate = GetEndValue()
+            myTsOption.QuotesMinDate = dtStartPeriod.Value.Date
+            myTsOption.CalculateMinDate(isNonAdjusted, True)
+            Return
+        End If
+        myTsOption.QuotesMaxDate = Date.Today.AddDays(-1)
+        If rbPeriodLast.Checked Then
+            myTsOption.QuotesLastPeriod = Strings.Left(CStr(CMBPeriod.SelectedItem), 1)
+            myTsOption.QuotesLastPeriodN = GetLastPeriodCount()
+        Else
+            myTsOption.QuotesLastPeriod = "A"
+        End If
+        myTsOption.CalculateMinDate(isNonAdjusted, False)
+    End Sub
+
+    ''' <summary>
+    ''' CMBNb offers 1 to 30 and takes a typed count too; anything else counts as 1.
+    ''' </summary>
+    Private Function GetLastPeriodCount() As Integer
+        Dim count As Integer
+        If Integer.TryParse(CMBNb.Text, count) AndAlso count > 0 Then Return count
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Searches the text of txtCompanySearch among the companies of the server, its indexes,
+    ''' sectors and currencies (as FormCodeLookUp) and, for a terminal user, the instrument codes of
+    ''' the terminal. The results are listed by category; a single result is added at once.
+    ''' </summary>
+    Private Sub FillAutoCompleteListView()
+        CompanyItems = New Collection
+        mapCategoryItems = New Dictionary(Of String, List(Of ListViewItem))
+        AutoCompleteListView.Items.Clear()
+        AutoCompleteListView.Groups.Clear()
+        textSearch = Trim(txtCompanySearch.Text)
+        If String.IsNullOrEmpty(textSearch) OrElse textSearch = SEARCH_PROMPT Then Return
+
+        Cursor = Cursors.WaitCursor
+        gifWait.Visible = True
+        gifWait.Refresh()
+        Try
+            Dim companies As Collection = SearchJaltarelInstrument(textSearch, False, chkExcludeInactive.Checked)
+            If Not IsNothing(companies) Then
+                For Each company As ClsCompany In companies
+                    AddFoundItem(company, GetInstrumentLabel(SerieType_Company))
+                Next
+            End If
+
+            If IsNothing(myAllItems) Then
+                myAllItems = New Collection
+                myAllItems.Add(GetListMarketIndexes(), GetInstrumentLabel(SerieType_MarketIndex))
+                myAllItems.Add(GetListSectorIndexes(), GetInstrumentLabel(SerieType_SectorIndex))
+                myAllItems.Add(GetListCurrencyCollection(), GetInstrumentLabel(SerieType_Currency))
+            End If
+            For Each category As String In {SerieType_MarketIndex, SerieType_SectorIndex, SerieType_Currency}.Select(Function(t) GetInstrumentLabel(t))
+                For Each name As String In CType(myAllItems(category), Collection)
+                    If name.IndexOf(textSearch, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                        AddFoundItem(New ClsCompany With {.Code = name, .Name = name}, category)
+                    End If
+                Next
+            Next
+
+            If RegEfFull.isLantetixPartner() AndAlso Not RegEfFull.GetDisableConnectionWindows() Then
+                ' The terminal answers through the callback; its results are waited for up to 10 s.
+                SearchLantetixCompleted = False
+                SearchLantetixInstrument(textSearch, Sub() SearchLantetixCompleted = True)
+                For i As Integer = 0 To 100
+                    If SearchLantetixCompleted Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                If Not IsNothing(InstrumentDetailsList) Then
+                    SyncLock InstrumentDetailsList
+                        For Each instrument As ClsCompany In InstrumentDetailsList
+                            AddFoundItem(instrument, GetInstrumentLabel(SerieType_Lantetix))
+                        Next
+                    End SyncLock
+                End If
+            End If
+        Catch ex As Exception
+            Log.Error("FillAutoCompleteListView", ex)
+        End Try
+        gifWait.Visible = False
+        Cursor = Cursors.Default
+        ShowFoundItems()
+    End Sub
+
+    ''' <summary>
+    ''' Keeps a search result, keyed by its code in CompanyItems and listed under its category.
+    ''' Inactive companies are left out while chkExcludeInactive is checked.
+    ''' </summary>
+    Private Sub AddFoundItem(ByVal company As ClsCompany, ByVal category As String)
+        If IsNothing(company) OrElse String.IsNullOrEmpty(company.Code) OrElse CompanyItems.Contains(company.Code) Then Return
+        If Not company.IsActive AndAlso chkExcludeInactive.Checked Then Return
+        CompanyItems.Add(company, company.Code)
+        Dim item As New ListViewItem(String.Format("[{0}]  {1}", company.Code, company.Name), GetFlagImage(company.Country))
+        item.Name = company.Code
+        item.Tag = category
+        item.SubItems.Add(If(String.IsNullOrEmpty(company.Ticker), category, company.Ticker))
+        If Not company.IsActive Then item.ForeColor = Color.Gray
+        If Not mapCategoryItems.ContainsKey(category) Then mapCategoryItems.Add(category, New List(Of ListViewItem))
+        mapCategoryItems(category).Add(item)
+    End Sub
+
+    Private Sub ShowFoundItems()
+        AutoCompleteListView.BeginUpdate()
+        For Each category As KeyValuePair(Of String, List(Of ListViewItem)) In mapCategoryItems
+            Dim group As ListViewGroup = AutoCompleteListView.Groups.Add(category.Key, category.Key)
+            For Each item As ListViewItem In category.Value
+                item.Group = group
+                AutoCompleteListView.Items.Add(item)
+            Next
+        Next
+        AutoCompleteListView.EndUpdate()
+
+        If AutoCompleteListView.Items.Count = 0 Then
+            AutoCompleteListView.Visible = False
+            Beep()
+            Return
+        End If
+        ' As in the Quick Report wizard: 20 pixels a row, between 100 and 400.
+        AutoCompleteListView.Size = New Size(AutoCompleteListView.Width, Math.Min(Math.Max(AutoCompleteListView.Items.Count * 20 + 20, 100), 400))
+        AutoCompleteListView.Items(0).Selected = True
+        AutoCompleteListView.Visible = True
+        AutoCompleteListView.Select()
+        AutoCompleteListView.Items(0).Focused = True
+        If AutoCompleteListView.Items.Count = 1 Then AddSelectedInstrument()
+    End Sub
+
+    ''' <summary>
+    ''' Adds the selected search result to the selection, which then no longer follows a list.
+    ''' </summary>
+    Private Sub AddSelectedInstrument()
+        If AutoCompleteListView.SelectedItems.Count = 0 Then Return
+        Dim item As ListViewItem = AutoCompleteListView.SelectedItems(0)
+        If Not CompanyItems.Contains(item.Name) Then Return
+        AddToSelection(CType(CompanyItems(item.Name), ClsCompany), CStr(item.Tag))
+        myTsOption.TSListActivated = False
+        AutoCompleteListView.Visible = False
+        txtCompanySearch.Text = SEARCH_PROMPT
+        ChangeTitleUniverseSelection()
+        If UniverseSelection.Items.Count > 0 Then btnGoToStepTwo.Select()
+    End Sub
+
+    Private Sub AddToSelection(ByVal company As ClsCompany, ByVal category As String)
+        If UniverseSelection.Items.ContainsKey(company.Code) Then Return
+        AddCompanyToSelection(UniverseSelection, company, False)
+        UniverseSelection.Items(company.Code).SubItems(1).Text = category
+    End Sub
+
+    ''' <summary>
+    ''' Adds the companies of a list or of an index. A list that fills an empty selection becomes
+    ''' the request's list; anything else breaks that link, as in the Quick Report wizard.
+    ''' </summary>
+    Friend Sub AddCompanies(ByVal companies As IEnumerable(Of ClsCompany), Optional ByVal listName As String = "", Optional ByVal indexName As String = "")
+        gifWait.Visible = True
+        myTsOption.TSListActivated = UniverseSelection.Items.Count = 0 AndAlso listName <> ""
+        myTsOption.TSListPeerGroup = If(myTsOption.TSListActivated, listName, "")
+        myTsOption.TSListIndex = indexName
+        Dim index As Integer = 0
+        For Each company As ClsCompany In companies
+            AddToSelection(company, GetInstrumentLabel(SerieType_Company))
+            gifWait.Refresh()
+            ' Large lists are redrawn every 250 companies only.
+            If index Mod 250 = 0 Then UniverseSelection.Refresh()
+            index += 1
+        Next
+        gifWait.Visible = False
+        lblWarningNoComp.Visible = False
+        ChangeTitleUniverseSelection()
+    End Sub
+
+    Friend Sub AddCompaniesFromMyList(ByVal listName As String)
+        Dim investorDtList As Collection = GetMyListsConstituantsNew(listName)
+        If IsNothing(investorDtList) Then Return
+        AddCompanies(investorDtList.Cast(Of ClsCompany)(), listName)
+    End Sub
+
+    ''' <summary>
+    ''' Each row of the index holds the code in column 0, the country in column 3 and the name in
+    ''' column 4.
+    ''' </summary>
+    Friend Sub AddIndexConstituents(ByVal indexName As String)
+        Dim myListArray As Array = GetMyIndexConstituants(indexName)
+        If IsNothing(myListArray) Then Return
+        Dim companies As New List(Of ClsCompany)
+        For row As Integer = 0 To myListArray.GetLength(0) - 1
+            companies.Add(New ClsCompany With {.Code = myListArray(row, 0).ToString, .Name = myListArray(row, 4).ToString, .Country = myListArray(row, 3).ToString})
+        Next
+        AddCompanies(companies, indexName:=indexName)
+    End Sub
+
+    Private Sub CleanSelectedCompanies()
+        UniverseSelection.Items.Clear()
+        myTsOption.TSListActivated = False
+        ChangeTitleUniverseSelection()
+    End Sub
+
+    Private Sub ChangeTitleUniverseSelection()
+        ' For example "My Selection - 3 Instruments".
+        Select Case UniverseSelection.Items.Count
+            Case 0
+                lblUniverseSelection.Text = "My Selection"
+            Case 1
+                lblUniverseSelection.Text = "My Selection - 1 Instrument"
+            Case Else
+                lblUniverseSelection.Text = "My Selection - " & UniverseSelection.Items.Count & " Instruments"
+        End Select
     End Sub
 
     ''' <summary>

@@ -485,7 +485,7 @@ L0:
     ''' <summary>
     ''' Focusing a combo checks its radio button, so OK reads the values the user last touched.
     ''' </summary>
-    Private Sub CMBAStartYear_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles CMBAStartYear.GotFocus
+    Private Sub CMBAStartYear_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles CMBAStartYear.GotFocus, CMBAEndYear.GotFocus
         RBA1.Checked = True
     End Sub
     Private Sub cBLastNbYearsGlob_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cBLastNbYearsGlob.GotFocus
@@ -496,7 +496,7 @@ L0:
         RBA3.Checked = True
     End Sub
 
-    Private Sub cBStartPeriod_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cBStartPeriod.GotFocus
+    Private Sub cBStartPeriod_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cBStartPeriod.GotFocus, cBEndPeriod.GotFocus
         RBI1.Checked = True
     End Sub
 

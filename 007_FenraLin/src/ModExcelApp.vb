@@ -42,7 +42,6 @@ Module ModExcelApp
                             ' TriggerMacro takes myExcelLock again on the same thread; SyncLock is
                             ' reentrant, so this does not deadlock.
                             TriggerMacro(MyJob, MacroToRun)
-                            ExcelWrapper.Run(MyExcel, MacroToRun)
                         End If
                         ExcelWrapper.StatisicNumberOfExcelOK += 1
                         Exit For

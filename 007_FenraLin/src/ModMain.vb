@@ -340,6 +340,9 @@ Module ModMain
                 End Try
 
                 Select Case myJob.Mode
+                    Case "QR", "TS" ' run by the Select above
+                    Case "PG"
+                        ModPeerGroup.HandleDownloadTable(myJob)
                     Case "GN"
                         myJob.MainGNThread(myGN)
                     Case "EDIT_QR"
@@ -353,6 +356,7 @@ Module ModMain
                     Case "CL"
                         myJob.CodeLookup()
                     Case "DL"
+                        ModUpdate.DownloadModel(myJob)
                     Case Else
                         ModCommon.EfInternalError(5322, "", True)
                 End Select

@@ -572,7 +572,7 @@ Module ModPeerGroup
 
         myResource = UserProfile.RootUrl & "magic?id=getallidxwithcomp&nb=1&p0=1"
 
-        Return Nothing
+        Return getData(myResource)
 
     End Function
 

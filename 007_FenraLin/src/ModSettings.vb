@@ -80,8 +80,15 @@ Module ModSettings
 
 
 
+    ''' <summary>
+    ''' Sets InternetStatus from the machine's network: -1 (offline) makes JobExecute refuse every
+    ''' job but SHOWLOGIN and CLOSEXLA, and the tray icon shows it.
+    ''' </summary>
     Public Sub RefreshInternetStatus()
         Dim tmpVal As Boolean
+        tmpVal = My.Computer.Network.IsAvailable
+        Mod_WebQuery.InternetStatus = If(tmpVal, Mod_WebQuery.INTERNET_ON, Mod_WebQuery.INTERNET_OFF)
+        RefreshNotifyIconStatus()
     End Sub
 
 #Region "OnSize_ ?"
@@ -736,13 +743,13 @@ Module ModSettings
             RegistrySubKey = RegistrySubKey.CreateSubKey("open", RegistryKeyPermissionCheck.ReadWriteSubTree)
             RegistrySubKey = RegistrySubKey.CreateSubKey("command", RegistryKeyPermissionCheck.ReadWriteSubTree)
             ' %1 is replaced by the full URL that was invoked.
-            RegistrySubKey.SetValue("", """" & sURLProtocolPath & """""%1""")
+            RegistrySubKey.SetValue("", """" & sURLProtocolPath & """ ""%1""")
             Success = True
 
         Catch e As Exception
             Log.Error("registerProtocolHandler", e)
         Finally
-            RegistrySubKey.Close()
+            If RegistrySubKey IsNot Nothing Then RegistrySubKey.Close()
         End Try
         Return Success
     End Function

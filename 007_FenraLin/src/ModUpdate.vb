@@ -18,6 +18,17 @@ Friend Module ModUpdate
         System.IO.File.SetLastWriteTime(DestFilePath, dateValue)
     End Sub
 
+    ''' <summary>
+    ''' DL job (DOWNLOAD element): the model file named by DLFILE, a path below the update site, is
+    ''' fetched into the template folder that GetModelPath reads, then the job's end macros run.
+    ''' </summary>
+    Public Sub DownloadModel(myJob As ClsJob)
+        Dim modelFile As String = Path.Combine(AppFolder.getFolder(AppFolder.folderTags.root), "template", myJob.DownloadFile)
+        Directory.CreateDirectory(Path.GetDirectoryName(modelFile))
+        DownloadFile(modelFile, getURLDownload() & myJob.DownloadFile.Replace("\", "/"))
+        ModExcelApp.LaunchPostMarco(myJob)
+    End Sub
+
     Private Sub CopyFileTemplate(SourcePath As String, DestPath As String, Templatename As String)
         Dim dateValue As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, 23, 59, 57)
         ' A failed copy is logged and swallowed, and the caller gets no signal.

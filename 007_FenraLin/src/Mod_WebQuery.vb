@@ -361,8 +361,7 @@ Module Mod_WebQuery
         ' instance is created are retried. A failed creation returns "-13" at once.
         While (RetryCount >= 0)
             Try
-                LantetixTerminal =
-                    Activator.CreateInstance(Type.GetTypeFromProgID("Obnelia.LantetixApplication"))
+                LantetixTerminal = CreateObject("Obnelia.LantetixApplication")
             Catch ex As Exception
                 Log.Error("New LantetixApplication (-13)", ex)
                 If Not IsNothing(LantetixTerminal) Then

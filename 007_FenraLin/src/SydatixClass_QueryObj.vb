@@ -20,8 +20,6 @@ Public Class ClsSID
 
         Dim myRetour As Integer
 
-        _SID = "DUMMY_SID"
-
         If _SID = "" Then
             tempAdr = UserProfile.RootUrl & "sembis?cmd=sid"
 

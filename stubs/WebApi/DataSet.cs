@@ -23,6 +23,7 @@ namespace LantetixWebApi
         public List<Company> Companies { get; set; }
         public List<IndexDef> Indexes { get; set; }
         public List<WatchList> UserLists { get; set; }
+        public Dictionary<string, string> Zones { get; set; }
 
         public static DataSet Load(string path)
         {
@@ -32,6 +33,14 @@ namespace LantetixWebApi
         public Company FindCompany(string code)
         {
             return Companies.FirstOrDefault(c => Same(c.Code, code));
+        }
+
+        /// <summary>
+        /// The zone of the company's country (the country itself when the data names none).
+        /// </summary>
+        public string ZoneOf(Company company)
+        {
+            return Zones != null && Zones.TryGetValue(company.Country, out string zone) ? zone : company.Country;
         }
 
         public IndexDef FindIndex(string name)
@@ -412,6 +421,7 @@ namespace LantetixWebApi
         public string Id { get; set; }
         public string Name { get; set; }
         public string Owner { get; set; }
+        public DateTime Changed { get; set; }
         public List<string> Companies { get; set; }
     }
 }

@@ -1,8 +1,9 @@
-// Stand-in for the Lantetix web API that the Excel add-in 006_MiriNia calls (its appSettings
-// root_url points here): an HTTP server on 127.0.0.1, started as
+// Stand-in for the Lantetix web API that the Excel add-in 006_MiriNia and the engine 007_FenraLin
+// call (their appSettings root_url points here): an HTTP server on 127.0.0.1, started as
 //     mono LantetixWebApi.exe <port> [token seconds]
 // It serves the routes that the add-in calls (006_MiriNia/src: Constants.cs, ServerService.cs,
-// CompanyLookUp.cs, Authenticate.cs) and computes each reply from the request and the data set
+// CompanyLookUp.cs, Authenticate.cs) and those of the engine (007_FenraLin/src: AdapterService.vb,
+// ClsAuthenticate.vb) and computes each reply from the request and the data set
 // webapi-data.json beside it (Tokens.cs signs in, Routes.cs answers, DataSet.cs holds the data).
 //
 // Replies are what the add-in reads: one value is {"data": {...}} with an "entity" number (the
@@ -71,6 +72,10 @@ namespace LantetixWebApi
                 ["GET /api/v1/index/info/list"] = api.IndexList,
                 ["GET /api/v1/get-user-lists"] = api.UserLists,
                 ["POST /api/v1/get-user-list"] = api.UserList,
+                ["GET /api/v1/get-user-lists-details"] = api.UserListsDetails,
+                ["POST /api/v1/get-user-list-by-name"] = api.UserListByName,
+                ["POST /api/v1/peer"] = api.Peers,
+                ["POST /api/v1/timeserie/fxrate/range"] = api.FxRateRange,
                 ["POST /api/v1/lookup/company"] = api.Lookup,
                 ["POST /api/v1/company"] = api.Fundamentals,
                 ["POST /api/v1/company/info"] = api.CompanyInfo,

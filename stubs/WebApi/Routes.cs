@@ -148,6 +148,70 @@ namespace LantetixWebApi
         }
 
         /// <summary>
+        /// GET /api/v1/get-user-lists-details: the caller's lists with their size and last change.
+        /// </summary>
+        public object UserListsDetails(Call call)
+        {
+            var lists = data.UserLists.Where(l => l.Owner == call.User.Name)
+                .Select(l => new { name = l.Name, size = l.Companies.Count, date = l.Changed.ToString("yyyy-MM-dd") }).ToList();
+            return new { data = lists };
+        }
+
+        /// <summary>
+        /// POST /api/v1/get-user-list-by-name {"ListName"}: the companies of one of the caller's
+        /// lists.
+        /// </summary>
+        public object UserListByName(Call call)
+        {
+            string name = call.Get("ListName");
+            WatchList list = data.UserLists.FirstOrDefault(l => l.Owner == call.User.Name && DataSet.Same(l.Name, name))
+                ?? throw new ApiError(404, 3004, "Invalid code [" + name + "]: no such list");
+            return new { data = list.Companies.Select(data.FindCompany).Select(Peer).ToList() };
+        }
+
+        /// <summary>
+        /// POST /api/v1/peer {"PeerType", "CompanyCode"}: the active companies of the company's
+        /// template (its kind of business) but itself, in its country (ByCountry), its zone (ByZone)
+        /// or anywhere (Generic).
+        /// </summary>
+        public object Peers(Call call)
+        {
+            string code = call.Get("CompanyCode");
+            Company company = data.FindCompany(code) ?? throw new ApiError(404, 3001, "Invalid Company Code [" + code + "]");
+            string type = call.Get("PeerType") ?? "Generic";
+            Func<Company, bool> near = DataSet.Same("ByCountry", type) ? c => c.Country == company.Country
+                : DataSet.Same("ByZone", type) ? c => data.ZoneOf(c) == data.ZoneOf(company)
+                : DataSet.Same("Generic", type) ? (Func<Company, bool>)(c => true)
+                : throw new ApiError(400, 3030, "AdvParam : Invalid parameter [PeerType]");
+            return new { data = data.Companies.Where(c => c != company && c.Active && c.Template == company.Template && near(c)).Select(Peer).ToList() };
+        }
+
+        /// <summary>
+        /// POST /api/v1/timeserie/fxrate/range {"CurrencyFrom", "CurrencyTo", "StartDate",
+        /// "EndDate"}: the rate of each weekday between the dates, keyed by day.
+        /// </summary>
+        public object FxRateRange(Call call)
+        {
+            string from = call.Get("CurrencyFrom"), to = call.Get("CurrencyTo");
+            CurrencyRate baseCurrency = data.FindCurrency(from) ?? throw new ApiError(400, 3032, "Currency : Invalid currency code or name [" + from + "]");
+            CurrencyRate quote = data.FindCurrency(to) ?? throw new ApiError(400, 3032, "Currency : Invalid currency code or name [" + to + "]");
+            DateTime start = DataSet.ResolveDate(call.Get("StartDate")) ?? throw new ApiError(400, 3024, "Invalid or missing start date [" + call.Get("StartDate") + "]");
+            DateTime end = DataSet.ResolveDate(call.Get("EndDate")) ?? throw new ApiError(400, 3025, "Invalid or missing end date or duration [" + call.Get("EndDate") + "]");
+            var rates = new SortedDictionary<string, object>();
+            for (DateTime day = start; day <= end; day = day.AddDays(1))
+            {
+                if (Quotes.IsWeekday(day))
+                    rates[day.ToString("yyyy-MM-dd")] = new { @base = baseCurrency.Code, quote = quote.Code, rate = data.Rate(baseCurrency.Code, quote.Code), valueDate = day.ToString("yyyy-MM-dd") };
+            }
+            return new { data = rates };
+        }
+
+        private object Peer(Company c)
+        {
+            return new { companyCode = c.Code, companyName = c.Name, countryCodeThreeLetter = new System.Globalization.RegionInfo(c.Country).ThreeLetterISORegionName, isin = c.Isin, ticker = c.Ticker };
+        }
+
+        /// <summary>
         /// POST /api/v1/lookup/company {"search", "activeOnly", "limit"}: the companies whose code,
         /// ISIN, instrument code, Bloomberg code or ticker is the text, then those whose name
         /// starts with it, then those whose name holds it.
