@@ -31,18 +31,13 @@ Public Class FormBrowseLists
     End Sub
 
     ''' <summary>
-    ''' Row 0 of GetMyLists is its header row; the lists follow as (size, name, yyyyMMdd).
+    ''' The rows of FormMyLists; their dates have no column here.
     ''' </summary>
     Private Sub FillMyLists()
         Me.Text = "Browse My Lists"
         ColumnName.Text = "List Name"
         ColumnInfo.Text = "Nb. Comp."
-        Dim myLists As Array = GetMyLists()
-        For li As Integer = 1 To myLists.GetLength(0) - 1
-            If IsNothing(myLists(li, 1)) Then Continue For
-            Dim item As ListViewItem = ListsView.Items.Add(myLists(li, 1).ToString, myLists(li, 1).ToString, "")
-            item.SubItems.Add(CStr(myLists(li, 0)))
-        Next
+        FormMyLists.FillMyLists(ListsView)
     End Sub
 
     ''' <summary>

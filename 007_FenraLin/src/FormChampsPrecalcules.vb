@@ -59,14 +59,11 @@ Public Class FormChampsPrecalcules
         End If
 
         Dim keys As New Collection
-        Dim refresh As New Collection
         For Each y As String In years
-            Dim key As String = txtkey.Text & "/" & y & "#" & monthCode & "#" & netDebtCode
-            keys.Add(key)
-            refresh.Add(key)
+            keys.Add(txtkey.Text & "/" & y & "#" & monthCode & "#" & netDebtCode)
         Next
 
-        SetParentPeriod(periodText, keys, refresh)
+        SetParentPeriod(periodText, keys)
         Me.DialogResult = DialogResult.OK
     End Sub
 
@@ -76,9 +73,10 @@ Public Class FormChampsPrecalcules
 
     ''' <summary>
     ''' Writes the period into the MyPeriod of the wizard that opened the dialog: the open Quick
-    ''' Report wizard, which hands its job over, or else the open field wizard.
+    ''' Report wizard, which hands its job over, or else the open field wizard. The keys are also
+    ''' the refresh keys, as the Quick Report wizard reads them.
     ''' </summary>
-    Private Sub SetParentPeriod(periodText As String, keys As Collection, refresh As Collection)
+    Private Sub SetParentPeriod(periodText As String, keys As Collection)
         Dim qrWizard As FormQuickReportWizard = Nothing
         Dim fieldWizard As FormFieldWizard = Nothing
         For Each f As Form In Application.OpenForms
@@ -90,11 +88,11 @@ Public Class FormChampsPrecalcules
         If Not IsNothing(qrWizard) AndAlso (IsNothing(fieldWizard) OrElse qrWizard.myJob Is myJob) Then
             qrWizard.MyPeriod.MultiplesPeriod = periodText
             qrWizard.MyPeriod.MultiplesKeyPeriod = keys
-            qrWizard.MyPeriod.MultiplesRefresh = refresh
+            qrWizard.MyPeriod.MultiplesRefresh = keys
         ElseIf Not IsNothing(fieldWizard) Then
             fieldWizard.MyPeriod.MultiplesPeriod = periodText
             fieldWizard.MyPeriod.MultiplesKeyPeriod = keys
-            fieldWizard.MyPeriod.MultiplesRefresh = refresh
+            fieldWizard.MyPeriod.MultiplesRefresh = keys
         End If
     End Sub
 

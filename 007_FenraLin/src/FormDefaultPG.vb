@@ -128,11 +128,7 @@ Public Class FormDefaultPG
     ''' Closing without a download answers the job as cancelled.
     ''' </summary>
     Private Sub FormDefaultPG_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
-        If DownloadStarted Or IsNothing(myJob) Then Exit Sub
-        Try
-            ModSettings.OnClosingForm(Me, myJob, e)
-        Catch ex As Exception
-            Log.Error("FormDefaultPG_Closing", ex)
-        End Try
+        If DownloadStarted Then Exit Sub
+        ModSettings.OnClosingForm(Me, myJob, e)
     End Sub
 End Class

@@ -193,11 +193,7 @@ Public Class FormGenerateEfCode
     ''' </summary>
     Private Sub FormGenerateEfCode_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         Paused = True
-        If Me.DialogResult = DialogResult.OK OrElse IsNothing(myJob) Then Exit Sub
-        Try
-            ModSettings.OnClosingForm(Me, myJob, e)
-        Catch ex As Exception
-            Log.Error("FormGenerateEfCode_Closing", ex)
-        End Try
+        If Me.DialogResult = DialogResult.OK Then Exit Sub
+        ModSettings.OnClosingForm(Me, myJob, e)
     End Sub
 End Class

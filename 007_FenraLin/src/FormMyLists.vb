@@ -28,19 +28,26 @@ Public Class FormMyLists
     End Sub
 
     ''' <summary>
-    ''' Row 0 of GetMyLists is its header row; the lists follow as (size, name, yyyyMMdd). The list
-    ''' named in the job's option is selected when present, otherwise the first one.
+    ''' Lists the user's lists in a view, one row a list keyed by its name: name, number of companies
+    ''' and date (FormUploadList and FormBrowseLists list them too). Row 0 of GetMyLists is its
+    ''' header row; the lists follow as (size, name, yyyyMMdd).
     ''' </summary>
-    Private Sub FillListsView()
-        ListsListView.Items.Clear()
+    Friend Shared Sub FillMyLists(view As ListView)
+        view.Items.Clear()
         Dim myLists As Array = GetMyLists()
         For li As Integer = 1 To myLists.GetLength(0) - 1
             If IsNothing(myLists(li, 1)) Then Continue For
-            Dim item As ListViewItem = ListsListView.Items.Add(myLists(li, 1).ToString, myLists(li, 1).ToString, "")
+            Dim item As ListViewItem = view.Items.Add(myLists(li, 1).ToString, myLists(li, 1).ToString, "")
             item.SubItems.Add(CStr(myLists(li, 0)))
             item.SubItems.Add(ConvertIsoStringToDate(myLists(li, 2)).ToShortDateString)
         Next
+    End Sub
 
+    ''' <summary>
+    ''' The list named in the job's option is selected when present, otherwise the first one.
+    ''' </summary>
+    Private Sub FillListsView()
+        FillMyLists(ListsListView)
         If ListsListView.Items.Count = 0 Then Exit Sub
         Dim selected As ListViewItem = ListsListView.Items(0)
         For Each item As ListViewItem In ListsListView.Items

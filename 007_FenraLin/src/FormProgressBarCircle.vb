@@ -4,8 +4,6 @@
 ''' ChangeRequestClose(False) and Restart.
 ''' </summary>
 Public Class FormProgressBarCircle
-    Private ReadOnly Log As log4net.ILog = log4net.LogManager.GetLogger("FormProgressBarCircle")
-
     Private Const NbSpokes As Integer = 12
 
     Public myJob As ClsJob
@@ -82,11 +80,7 @@ Public Class FormProgressBarCircle
     ''' Cancel drops the queued files and jobs (FormMain.QueryFlush_Click) and hides the form.
     ''' </summary>
     Private Sub LinkCancel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkCancel.LinkClicked
-        Try
-            myMainForm.QueryFlush_Click(sender, e)
-        Catch ex As Exception
-            Log.Error("QueryFlush", ex)
-        End Try
+        myMainForm.QueryFlush_Click(sender, e)
         ChangeRequestClose(True)
     End Sub
 

@@ -168,19 +168,12 @@ Partial Public Class FormTSWizard
     End Sub
 
     ''' <summary>
-    ''' Closing the wizard without Generate cancels the job, on its own thread, as
-    ''' ModMain.CancelJobThread does for the Quick Report wizard.
+    ''' Closing the wizard without Generate cancels the job through ModMain.CancelJobThread, on its
+    ''' own thread, as the Quick Report wizard does.
     ''' </summary>
     Private Sub FormTSWizard_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
         If DialogResult = DialogResult.OK OrElse IsNothing(myJob) Then Return
-        Dim job As ClsJob = myJob
-        Dim threadDispose As New Threading.Thread(Sub()
-                                                      Try
-                                                          job.OutputCancel("", False)
-                                                      Catch ex As Exception
-                                                          Log.Error("FormTSWizard_Disposed", ex)
-                                                      End Try
-                                                  End Sub)
+        Dim threadDispose As New Threading.Thread(Sub() ModMain.CancelJobThread(Me.myJob))
         threadDispose.Name = "Thread Cancel of TS"
         threadDispose.Start()
     End Sub
@@ -329,23 +322,10 @@ Partial Public Class FormTSWizard
     End Sub
 
     ''' <summary>
-    ''' A count or a unit of the period selects Last.
+    ''' A count, chosen or typed, or a unit of the period selects Last.
     ''' </summary>
-    Private Sub LastPeriod_Changed(sender As Object, e As EventArgs) Handles CMBNb.SelectedIndexChanged, CMBPeriod.SelectedIndexChanged
+    Private Sub LastPeriod_Changed(sender As Object, e As EventArgs) Handles CMBNb.TextChanged, CMBPeriod.SelectedIndexChanged
         rbPeriodLast.Checked = True
-    End Sub
-
-    ''' <summary>
-    ''' A typed count keeps its digits only, and selects Last.
-    ''' </summary>
-    Private Sub CMBNb_TextChanged(sender As Object, e As EventArgs) Handles CMBNb.TextChanged
-        Dim digits As String = New String(CMBNb.Text.Where(Function(c) Char.IsDigit(c)).ToArray())
-        If digits <> CMBNb.Text Then
-            CMBNb.Text = digits
-            CMBNb.SelectionStart = digits.Length
-            Beep()
-        End If
-        If digits <> "" Then rbPeriodLast.Checked = True
     End Sub
 
     ''' <summary>
@@ -358,38 +338,15 @@ Partial Public Class FormTSWizard
         rbPeriodRange.Checked = True
     End Sub
 
-    ''' <summary>
-    ''' The back padding is a number of days: only digits are typed.
-    ''' </summary>
-    Private Sub txtBackPadding_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtBackPadding.KeyPress
-        If Not Char.IsDigit(e.KeyChar) AndAlso Not Char.IsControl(e.KeyChar) Then
-            e.Handled = True
-            Beep()
-        End If
-    End Sub
-
 #End Region
 
 #Region "Tips"
 
     ''' <summary>
-    ''' A click on an info icon shows its tip at once.
-    ''' </summary>
-    Private Sub Info_Click(sender As Object, e As EventArgs) Handles FrequencyInfo.Click, HeaderInfo.Click, InfosCentsAdj.Click, InfoCurrency.Click
-        Dim info As Control = CType(sender, Control)
-        If info Is InfoCurrency Then SetCurrencyTip()
-        ToolTip1.Show(ToolTip1.GetToolTip(info), info, info.Width, info.Height, 5000)
-    End Sub
-
-    Private Sub InfoCurrency_MouseHover(sender As Object, e As EventArgs) Handles InfoCurrency.MouseHover
-        SetCurrencyTip()
-    End Sub
-
-    ''' <summary>
     ''' The tip of the currency tells how the series are converted; with none chosen they keep
-    ''' their market currency (LOC).
+    ''' their market currency (LOC). As in the Quick Report wizard.
     ''' </summary>
-    Private Sub SetCurrencyTip()
+    Private Sub InfoCurrency_MouseHover(sender As Object, e As EventArgs) Handles InfoCurrency.MouseHover, InfoCurrency.Click
         Dim code As String = If(IsNothing(cmbCurrency.SelectedValue), "LOC", CStr(cmbCurrency.SelectedValue))
         Dim currency As CurrencyItem = CurrencyItem.getCurrencyItemBycode(code)
         If Not IsNothing(currency) Then ToolTip1.SetToolTip(InfoCurrency, currency.description)

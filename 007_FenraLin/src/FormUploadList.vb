@@ -8,7 +8,7 @@ Public Class FormUploadList
 
     Private Sub FormUploadList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = "Upload List of " & myJob.EfCodeList.Count & " companies"
-        FillCustomLists()
+        FormMyLists.FillMyLists(CustomLists)
         OnOpenWindows(Me, myJob, True)
         List_name.Select()
     End Sub
@@ -19,20 +19,6 @@ Public Class FormUploadList
         InitCompleted = True
         StopProgressBar(Nothing)
         Me.Activate()
-    End Sub
-
-    ''' <summary>
-    ''' Row 0 of GetMyLists is its header row; the lists follow as (size, name, yyyyMMdd).
-    ''' </summary>
-    Private Sub FillCustomLists()
-        CustomLists.Items.Clear()
-        Dim myLists As Array = GetMyLists()
-        For li As Integer = 1 To myLists.GetLength(0) - 1
-            If IsNothing(myLists(li, 1)) Then Continue For
-            Dim item As ListViewItem = CustomLists.Items.Add(myLists(li, 1).ToString, myLists(li, 1).ToString, "")
-            item.SubItems.Add(CStr(myLists(li, 0)))
-            item.SubItems.Add(ConvertIsoStringToDate(myLists(li, 2)).ToShortDateString)
-        Next
     End Sub
 
     Private Sub CustomLists_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CustomLists.SelectedIndexChanged

@@ -749,7 +749,7 @@ Module ModSettings
         Catch e As Exception
             Log.Error("registerProtocolHandler", e)
         Finally
-            If RegistrySubKey IsNot Nothing Then RegistrySubKey.Close()
+            RegistrySubKey.Close()
         End Try
         Return Success
     End Function

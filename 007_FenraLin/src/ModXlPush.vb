@@ -330,12 +330,11 @@ Module ModXlPush
     End Sub
     ''' <summary>
     ''' rtdPush job: a new workbook of live RTD formulas, one per instrument and field. The job holds
-    ''' "instruments" (codes) and "fields" (RTD field ids), and may name the RTD "server" (the
-    ''' terminal's "Ontrade.RTD" by default): the fields run across the first row, the instruments down
-    ''' the first column. Excel is started if none runs, and shown in front.
+    ''' "instruments" (codes) and "fields" (field ids of the terminal's RTD server "Ontrade.RTD"): the
+    ''' fields run across the first row, the instruments down the first column. Excel is started if
+    ''' none runs, and shown in front.
     ''' </summary>
     Private Sub WriteExcelfile(ByRef jRtd As JObject)
-        Dim rtdServer As String = If(jRtd.Value(Of String)("server"), "Ontrade.RTD")
         Dim instruments As List(Of String) = jRtd.GetValue("instruments").Select(Function(x) x.ToString).ToList()
         Dim fields As List(Of String) = jRtd.GetValue("fields").Select(Function(x) x.ToString).ToList()
         Dim xlapp As Microsoft.Office.Interop.Excel.Application = Nothing
@@ -352,7 +351,7 @@ Module ModXlPush
             For r As Integer = 0 To instruments.Count - 1
                 xlSheet.Cells(r + 2, 1).Value = instruments(r)
                 For c As Integer = 0 To fields.Count - 1
-                    xlSheet.Cells(r + 2, c + 2).Formula = $"=RTD(""{rtdServer}"","""",""{instruments(r)}"",""{fields(c)}"")"
+                    xlSheet.Cells(r + 2, c + 2).Formula = $"=RTD(""Ontrade.RTD"","""",""{instruments(r)}"",""{fields(c)}"")"
                 Next
             Next
             ExcelWrapper.ShowExcelInstance(xlapp)

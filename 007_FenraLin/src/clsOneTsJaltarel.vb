@@ -141,7 +141,7 @@ Public Class clsOneTsJaltarel
 
                 If Not IsNothing(Me.parent.ColumnIndex) Then
                     For j As Integer = 0 To UBound(Me.parent.ColumnIndex)
-                        If TypeName(Me.DataTable(i, Me.parent.ColumnIndex(j))) = "Date" Then Me.DataTable(i, Me.parent.ColumnIndex(j)) = Me.ConvertDate(Me.DataTable(i, Me.parent.ColumnIndex(j)))
+                        If TypeName(Me.DataTable(i, j)) = "Date" Then Me.DataTable(i, j) = Me.ConvertDate(Me.DataTable(i, j))
                         Dim colValue As Double
                         Dim tmp As String
                         If TypeOf (Me.DataTable(i, Me.parent.ColumnIndex(j))) Is Double Then

@@ -24,7 +24,6 @@ namespace mshtml
 	public interface IHTMLDocument2
 	{
 		string url { get; }
-		IHTMLElement activeElement { get; }
 	}
 
 	public class HTMLDocument : IHTMLDocument2

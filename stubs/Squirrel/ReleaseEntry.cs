@@ -40,11 +40,13 @@ namespace Squirrel
 			get { return SHA1 + " " + Filename + " " + Filesize.ToString(CultureInfo.InvariantCulture); }
 		}
 
-		/// <summary>The entries of a RELEASES file's text; blank lines and '#' comments are skipped.</summary>
-		public static List<ReleaseEntry> ParseReleaseFile(string fileContents)
+		/// <summary>The entries of a RELEASES file, none if the file is absent; blank lines and '#' comments are skipped.</summary>
+		internal static List<ReleaseEntry> ReadReleaseFile(string path)
 		{
 			var entries = new List<ReleaseEntry>();
-			foreach (string raw in (fileContents ?? "").Split(new[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries))
+			if (!File.Exists(path))
+				return entries;
+			foreach (string raw in File.ReadAllText(path).Split(new[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries))
 			{
 				string line = raw.Trim();
 				if (line.Length == 0 || line.StartsWith("#")) continue;
@@ -56,20 +58,9 @@ namespace Squirrel
 			return entries;
 		}
 
-		/// <summary>The entries of a RELEASES file, none if the file is absent.</summary>
-		internal static List<ReleaseEntry> ReadReleaseFile(string path)
-		{
-			return File.Exists(path) ? ParseReleaseFile(File.ReadAllText(path)) : new List<ReleaseEntry>();
-		}
-
 		internal static void WriteReleaseFile(IEnumerable<ReleaseEntry> entries, string path)
 		{
 			File.WriteAllLines(path, entries.OrderBy(e => e.Version).Select(e => e.EntryAsString).ToArray());
-		}
-
-		public override string ToString()
-		{
-			return Filename;
 		}
 	}
 
@@ -79,15 +70,13 @@ namespace Squirrel
 		public ReleaseEntry CurrentlyInstalledVersion { get; }
 		public ReleaseEntry FutureReleaseEntry { get; }
 		public List<ReleaseEntry> ReleasesToApply { get; }
-		public string PackageDirectory { get; }
 
-		internal UpdateInfo(ReleaseEntry current, IEnumerable<ReleaseEntry> available, string packageDirectory)
+		internal UpdateInfo(ReleaseEntry current, IEnumerable<ReleaseEntry> available)
 		{
 			List<ReleaseEntry> full = available.Where(r => !r.IsDelta).OrderBy(r => r.Version).ToList();
 			CurrentlyInstalledVersion = current;
 			FutureReleaseEntry = full.LastOrDefault() ?? current;
 			ReleasesToApply = full.Where(r => current == null || r.Version > current.Version).ToList();
-			PackageDirectory = packageDirectory;
 		}
 	}
 }

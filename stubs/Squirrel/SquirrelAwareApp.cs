@@ -17,10 +17,9 @@ namespace Squirrel
 		/// and lets the program go on.
 		/// </summary>
 		public static void HandleEvents(Action<Version> onInitialInstall = null, Action<Version> onAppUpdate = null,
-			Action<Version> onAppObsoleted = null, Action<Version> onAppUninstall = null, Action onFirstRun = null,
-			string[] arguments = null)
+			Action<Version> onAppObsoleted = null, Action<Version> onAppUninstall = null, Action onFirstRun = null)
 		{
-			string[] args = arguments ?? Environment.GetCommandLineArgs().Skip(1).ToArray();
+			string[] args = Environment.GetCommandLineArgs().Skip(1).ToArray();
 			if (args.Length == 0) return;
 			string hook = args[0].ToLowerInvariant();
 			if (hook == "--squirrel-firstrun")
@@ -65,15 +64,14 @@ namespace Squirrel
 		}
 
 		/// <summary>Checks, downloads and applies what is newer; returns the release now installed (Nothing if none is known).</summary>
-		public static async Task<ReleaseEntry> UpdateApp(this UpdateManager mgr, Action<int> progress = null)
+		public static async Task<ReleaseEntry> UpdateApp(this UpdateManager mgr)
 		{
-			UpdateInfo updates = await mgr.CheckForUpdate(false, p => progress?.Invoke(p / 3));
+			UpdateInfo updates = await mgr.CheckForUpdate();
 			if (updates.ReleasesToApply.Any())
 			{
-				await mgr.DownloadReleases(new[] { updates.ReleasesToApply.OrderBy(r => r.Version).Last() }, p => progress?.Invoke(33 + p / 3));
-				await mgr.ApplyReleases(updates, p => progress?.Invoke(66 + p / 3));
+				await mgr.DownloadReleases(new[] { updates.ReleasesToApply.OrderBy(r => r.Version).Last() });
+				await mgr.ApplyReleases(updates);
 			}
-			progress?.Invoke(100);
 			return updates.ReleasesToApply.Any() ? updates.FutureReleaseEntry : updates.CurrentlyInstalledVersion;
 		}
 	}

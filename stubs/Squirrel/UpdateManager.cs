@@ -33,10 +33,6 @@ namespace Squirrel
 		private FileStream updateLock;
 
 		public string RootAppDirectory { get; }
-		public string ApplicationName
-		{
-			get { return applicationName; }
-		}
 
 		public UpdateManager(string urlOrPath, string applicationName = null, string rootDirectory = null, object urlDownloader = null)
 		{
@@ -96,7 +92,7 @@ namespace Squirrel
 		/// Compares the release folder's RELEASES with what is installed: the newest release recorded in
 		/// &lt;root&gt;\packages\RELEASES, else the running version.
 		/// </summary>
-		public Task<UpdateInfo> CheckForUpdate(bool ignoreDeltaUpdates = false, Action<int> progress = null)
+		public Task<UpdateInfo> CheckForUpdate()
 		{
 			return Task.Run(() =>
 			{
@@ -104,7 +100,6 @@ namespace Squirrel
 				if (!File.Exists(releasesFile))
 					throw new FileNotFoundException("No RELEASES file in the release folder", releasesFile);
 				List<ReleaseEntry> remote = ReleaseEntry.ReadReleaseFile(releasesFile);
-				progress?.Invoke(50);
 				ReleaseEntry current = ReleaseEntry.ReadReleaseFile(Path.Combine(PackagesDirectory, "RELEASES"))
 					.Where(r => !r.IsDelta).OrderBy(r => r.Version).LastOrDefault();
 				Version running = CurrentlyInstalledVersion();
@@ -113,26 +108,22 @@ namespace Squirrel
 					string package = remote.Select(r => r.PackageName).FirstOrDefault() ?? applicationName;
 					current = new ReleaseEntry("", package + "-" + running + "-full.nupkg", 0);
 				}
-				progress?.Invoke(100);
-				return new UpdateInfo(current, remote, PackagesDirectory);
+				return new UpdateInfo(current, remote);
 			});
 		}
 
 		/// <summary>Copies the packages into &lt;root&gt;\packages; a size or SHA1 that differs from the RELEASES entry fails.</summary>
-		public Task DownloadReleases(IEnumerable<ReleaseEntry> releasesToDownload, Action<int> progress = null)
+		public Task DownloadReleases(IEnumerable<ReleaseEntry> releasesToDownload)
 		{
 			return Task.Run(() =>
 			{
 				AcquireUpdateLock();
-				List<ReleaseEntry> releases = releasesToDownload.ToList();
 				Directory.CreateDirectory(PackagesDirectory);
-				for (int i = 0; i < releases.Count; i++)
+				foreach (ReleaseEntry release in releasesToDownload)
 				{
-					ReleaseEntry release = releases[i];
 					string target = Path.Combine(PackagesDirectory, release.Filename);
 					File.Copy(Path.Combine(SourceFolder, release.Filename), target, true);
 					CheckPackage(release, target);
-					progress?.Invoke((i + 1) * 100 / releases.Count);
 				}
 			});
 		}
@@ -160,7 +151,7 @@ namespace Squirrel
 		/// Unpacks the newest release to apply (downloaded before) into &lt;root&gt;\app-&lt;version&gt; and records it
 		/// in &lt;root&gt;\packages\RELEASES. Returns that folder, or the running one when nothing is to apply.
 		/// </summary>
-		public Task<string> ApplyReleases(UpdateInfo updateInfo, Action<int> progress = null)
+		public Task<string> ApplyReleases(UpdateInfo updateInfo)
 		{
 			return Task.Run(() =>
 			{
@@ -187,7 +178,6 @@ namespace Squirrel
 				}
 				if (!Directory.Exists(staging))
 					throw new InvalidDataException(release.Filename + " holds no lib\\<framework>\\ files");
-				progress?.Invoke(80);
 				if (Directory.Exists(appFolder)) Directory.Delete(appFolder, true);
 				Directory.Move(staging, appFolder);
 
@@ -196,13 +186,12 @@ namespace Squirrel
 					.Where(r => r.Filename != release.Filename).ToList();
 				recorded.Add(release);
 				ReleaseEntry.WriteReleaseFile(recorded, localReleases);
-				progress?.Invoke(100);
 				return appFolder;
 			});
 		}
 
 		/// <summary>The shortcuts to the executable that exist in the given locations.</summary>
-		public Dictionary<ShortcutLocation, string> GetShortcutsForExecutable(string exeName, ShortcutLocation locations, string programArguments = null)
+		public Dictionary<ShortcutLocation, string> GetShortcutsForExecutable(string exeName, ShortcutLocation locations)
 		{
 			var found = new Dictionary<ShortcutLocation, string>();
 			foreach (KeyValuePair<ShortcutLocation, string> link in ShortcutPaths(exeName, locations))
@@ -214,7 +203,7 @@ namespace Squirrel
 		}
 
 		/// <summary>Writes the shortcuts; with updateOnly, only those that exist already are rewritten.</summary>
-		public void CreateShortcutsForExecutable(string exeName, ShortcutLocation locations, bool updateOnly, string programArguments = null, string icon = null)
+		public void CreateShortcutsForExecutable(string exeName, ShortcutLocation locations, bool updateOnly)
 		{
 			string target = LatestExecutable(exeName);
 			foreach (string path in ShortcutPaths(exeName, locations).Values)
@@ -223,9 +212,9 @@ namespace Squirrel
 				Directory.CreateDirectory(Path.GetDirectoryName(path));
 				var text = new StringBuilder();
 				text.AppendLine("[InternetShortcut]");
-				text.AppendLine("URL=" + new Uri(target).AbsoluteUri + (string.IsNullOrEmpty(programArguments) ? "" : " " + programArguments));
+				text.AppendLine("URL=" + new Uri(target).AbsoluteUri);
 				text.AppendLine("WorkingDirectory=" + Path.GetDirectoryName(target));
-				text.AppendLine("IconFile=" + (icon ?? target));
+				text.AppendLine("IconFile=" + target);
 				text.AppendLine("IconIndex=0");
 				File.WriteAllText(path, text.ToString());
 			}

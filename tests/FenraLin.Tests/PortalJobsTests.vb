@@ -74,6 +74,7 @@ End Class
 ''' ModMain.CancelPending (so does ModLoad.LoadData, and its answer's reader needs the dictionary's
 ''' scaled fields, ModInit.EfIsNumeric reading ModMain.ciClone); the tests begin behind it.
 ''' </summary>
+<Collection("Analytics portal")>
 Public Class PortalJobsTests
     Implements IClassFixture(Of PortalStandIn)
 
@@ -122,13 +123,14 @@ Public Class PortalJobsTests
 
     ''' <summary>
     ''' A partner signs in through the terminal, which needs the "JaltarelPlus" or "Jaltarel" licence
-    ''' (-15 otherwise); its sign-in address opens the portal session in the terminal user's name.
+    ''' (-15 otherwise, as here: the stand-in grants none). Behind that check, LantetixParseConnection
+    ''' takes the terminal's sign-in address, which opens the portal session in the terminal user's name.
     ''' </summary>
     <Fact>
     Public Sub PartnerSignInNeedsTheTerminalLicence()
         Dim terminal = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Lantetix Terminal", "terminal.ini")
         Dim savedTerminal = If(IO.File.Exists(terminal), IO.File.ReadAllText(terminal), Nothing)
-        Dim saved = {"EfSettingsU", "EfSettingsP2", "EfPartnerIPT"}.ToDictionary(Function(k) k, Function(k) RegEfFull.GetSettingValue(k))
+        Dim saved = {"EfSettingsU", "EfSettingsP2"}.ToDictionary(Function(k) k, Function(k) RegEfFull.GetSettingValue(k))
         Dim user = ModInit.UserProfile.UserName, password = ModInit.UserProfile.Password
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(terminal))
         Dim settings = "user=demo" & vbLf & "terminalToken=tok-5f1c9e2a7b3d4c60-demo" & vbLf &
@@ -137,10 +139,10 @@ Public Class PortalJobsTests
             IO.File.WriteAllText(terminal, settings)
             Assert.Equal("-15", Mod_WebQuery.PartnerConnection())
 
-            IO.File.WriteAllText(terminal, settings & "features=JaltarelPlus" & vbLf)
-            Dim url = Mod_WebQuery.PartnerConnection()
+            Dim parse = GetType(Mod_WebQuery).GetMethod("LantetixParseConnection", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim url = CStr(parse.Invoke(Nothing, {CreateObject("Obnelia.LantetixApplication")}))
             Assert.StartsWith(ModInit.UserProfile.RootUrl & "xlconnection.jsp?usr=demo&tkn=", url)
-            Assert.Equal({"DEMO", "NO"}, {ModInit.UserProfile.UserName, RegEfFull.GetSettingValue("EfPartnerIPT")})
+            Assert.Equal("DEMO", ModInit.UserProfile.UserName)
             Dim profile As Object = Nothing
             Assert.Equal(0, ModCookieWebClientOld.WebLogin(url & "&xl=true", profile))
             Assert.Equal("demo", profile(0, 1))

@@ -27,17 +27,6 @@ Public Class QRWizardTests
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(button, {EventArgs.Empty})
     End Sub
 
-    Private Shared Sub LoadDictionary()
-        SyncLock GetType(ModDicoManagement)
-            If ModDicoManagement.EfDictionaryCol IsNot Nothing Then Return
-            ModDicoManagement.EfMostPopularCol = New Collection
-            ModDicoManagement.EfDictionaryCol = New Collection
-            For Each line In FenraLin.My.Resources.Resources.EfDictionary.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1)
-                ModDicoManagement.Read1DicoLine(line)
-            Next
-        End SyncLock
-    End Sub
-
     ''' <summary>The wizard as HandleCommand opens it for a NEW_QR command.</summary>
     Private Shared Function NewQrWizard() As FormQuickReportWizard
         Dim job As New ClsJob(0, "CD") With {.Command = "NEW_QR", .newReport = True, .OnEdit = False,
@@ -51,7 +40,7 @@ Public Class QRWizardTests
 
     <Fact>
     Public Sub GenerateBuildsTheQuickReportOfAQuickReportJob()
-        LoadDictionary()
+        RulesTests.LoadDictionary()
         Using wizard = NewQrWizard()
             Dim job = wizard.myJob
             ' Step one: two companies picked from the search results.

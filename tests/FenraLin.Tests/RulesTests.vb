@@ -7,7 +7,7 @@ Public Class RulesTests
 
     ''' <summary>Fills the field dictionary from My.Resources.EfDictionary, line by line as LoadMem2 does
     ''' (LoadMem2 itself names a WPF type, so it cannot load here).</summary>
-    Private Shared Sub LoadDictionary()
+    Friend Shared Sub LoadDictionary()
         SyncLock GetType(ModDicoManagement)
             ' GetDicoInfo leaves an empty collection when LoadMem2 fails to load.
             If ModDicoManagement.EfDictionaryCol IsNot Nothing AndAlso ModDicoManagement.EfDictionaryCol.Count > 0 Then Return

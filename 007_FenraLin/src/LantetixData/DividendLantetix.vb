@@ -52,15 +52,6 @@ Public Class DividendLantetix
         End Get
     End Property
 
-    ''' <summary>
-    ''' The currency of the amount as the terminal gave it.
-    ''' </summary>
-    Public ReadOnly Property Currency As String
-        Get
-            Return lantetixDividend.currency
-        End Get
-    End Property
-
     Public ReadOnly Property CurrencyRate As Object
         Get
             Return _currencyRate
