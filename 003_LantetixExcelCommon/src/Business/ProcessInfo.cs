@@ -44,20 +44,21 @@ namespace Lantetix.Excel.Common.Business
 
         /// <summary>
         /// A managed program that Mono starts through Process.Start is listed under Mono's own name
-        /// (mono-sgen); its own name is that of the first .exe on its command line.
+        /// (mono-sgen); its own name is that of the first .exe on its command line. A process that
+        /// ends while it is read has no name (Mono reads it when asked) and so is no match.
         /// </summary>
         private static string NameOf(Process process)
         {
-            if (!process.ProcessName.StartsWith("mono", StringComparison.OrdinalIgnoreCase))
-                return process.ProcessName;
             try
             {
+                if (!process.ProcessName.StartsWith("mono", StringComparison.OrdinalIgnoreCase))
+                    return process.ProcessName;
                 string exe = File.ReadAllText("/proc/" + process.Id + "/cmdline").Split('\0').FirstOrDefault(a => a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase));
                 return exe == null ? process.ProcessName : Path.GetFileNameWithoutExtension(exe.Replace('\\', '/'));
             }
             catch (Exception)
             {
-                return process.ProcessName;
+                return null;
             }
         }
 
