@@ -324,7 +324,7 @@ Partial Public Class FormTSWizard
     ''' <summary>
     ''' A count, chosen or typed, or a unit of the period selects Last.
     ''' </summary>
-    Private Sub LastPeriod_Changed(sender As Object, e As EventArgs) Handles CMBNb.TextChanged, CMBPeriod.SelectedIndexChanged
+    Private Sub LastPeriod_Changed(sender As Object, e As EventArgs) Handles CMBNb.SelectedIndexChanged, CMBNb.TextChanged, CMBPeriod.SelectedIndexChanged
         rbPeriodLast.Checked = True
     End Sub
 
@@ -338,9 +338,24 @@ Partial Public Class FormTSWizard
         rbPeriodRange.Checked = True
     End Sub
 
+    ''' <summary>
+    ''' The back padding is a number of days: a key that is no digit is refused.
+    ''' </summary>
+    Private Sub txtBackPadding_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtBackPadding.KeyPress
+        e.Handled = Not Char.IsDigit(e.KeyChar) AndAlso Not Char.IsControl(e.KeyChar)
+    End Sub
+
 #End Region
 
 #Region "Tips"
+
+    ''' <summary>
+    ''' A click on an info icon shows its tip.
+    ''' </summary>
+    Private Sub Info_Click(sender As Object, e As EventArgs) Handles FrequencyInfo.Click, HeaderInfo.Click, InfosCentsAdj.Click
+        Dim info As Control = CType(sender, Control)
+        ToolTip1.Show(ToolTip1.GetToolTip(info), info, info.Width, info.Height, 5000)
+    End Sub
 
     ''' <summary>
     ''' The tip of the currency tells how the series are converted; with none chosen they keep

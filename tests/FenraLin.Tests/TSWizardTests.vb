@@ -113,6 +113,16 @@ Public Class TSWizardTests
         Assert.Equal("DSNA", options.QuotesModel)
         Assert.Equal(2, options.QuotesMultiTable)
         Assert.Contains("Last Period:<3M>", options.GetOptionString())
+        ' A count chosen from the list selects Last too; the back padding refuses a letter.
+        Find(Of RadioButton)("rbPeriodRange").Checked = True
+        Find(Of ComboBox)("CMBNb").SelectedIndex = 4
+        Assert.True(Find(Of RadioButton)("rbPeriodLast").Checked)
+        Dim letter As New KeyPressEventArgs("x"c), digit As New KeyPressEventArgs("7"c)
+        Dim keyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        keyPress.Invoke(Find(Of TextBox)("txtBackPadding"), {letter})
+        keyPress.Invoke(Find(Of TextBox)("txtBackPadding"), {digit})
+        Assert.True(letter.Handled)
+        Assert.False(digit.Handled)
 
         ' Intraday quotes have their full data only; a non-adjusted choice moves to it.
         Find(Of RadioButton)("rbQuotes").Checked = True
