@@ -337,11 +337,11 @@ namespace Lantetix
                     retval = ((buf[bufpos + 0] & firstByteMask) + (buf[bufpos + 1] << 3) + (buf[bufpos + 2] << 11) + (buf[bufpos + 3] << 19));
                     break;
                 default:
-                    // For five or more bytes the loop reads datalen further bytes after the first,
-                    // so the consumed length can exceed the datalen reported to the caller.
+                    // For five or more bytes the first byte's low bits come first, then the
+                    // datalen - 1 further bytes above them, little-endian.
                     byte nShift = (byte)(7 - datalen);
                     retval = buf[bufpos++] & ((1 << nShift) - 1);
-                    for (int i = 0; i < datalen; i++)
+                    for (int i = 0; i < datalen - 1; i++)
                     {
                         long nData = buf[bufpos++];
                         nData <<= nShift;

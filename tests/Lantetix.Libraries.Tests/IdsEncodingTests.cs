@@ -13,6 +13,7 @@ namespace Lantetix.Libraries.Tests
 			mids.Add(Tags.FEED, 5);
 			mids.Add(Tags.LIMIT, 100);          // two-byte varint
 			mids.Add(Tags.CHAIN_NAME, 70000);   // three-byte tag and value
+			mids.Add(Tags.COMPANY_ID, 300814653); // five-byte value, read before the next field
 			mids.Add(Tags.SYMBOL, "ACME");
 			mids.Add(Tags.Last, 12.25);
 			mids.AddInt32(Tags.Date, 20240102);
@@ -28,6 +29,8 @@ namespace Lantetix.Libraries.Tests
 			Assert.Equal((Tags.LIMIT, 100), (it.tag, dec.GetInt32(it)));
 			it = dec.Get();
 			Assert.Equal((Tags.CHAIN_NAME, 70000), (it.tag, dec.GetInt32(it)));
+			it = dec.Get();
+			Assert.Equal((Tags.COMPANY_ID, 300814653.0), (it.tag, dec.GetDouble(it)));
 			it = dec.Get();
 			Assert.Equal((Tags.SYMBOL, "ACME"), (it.tag, dec.GetString(it)));
 			it = dec.Get();

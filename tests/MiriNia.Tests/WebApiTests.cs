@@ -46,6 +46,8 @@ namespace MiriNia.Tests
 		{
 			var table = (object[,])AddIn.Await(() => Functions.InfGetTable("LSE:LTX", "OFFICERS", ExcelMissing.Value));
 			Assert.Equal(new object[,] { { "Title", "Name" }, { "Chief Executive Officer", "Helen Marsh" }, { "Chief Financial Officer", "David Okafor" }, { "Chair", "Priya Raman" } }, table);
+			table = (object[,])AddIn.Await(() => Functions.InfGetTable("LSE:LTX", "OFFICERS", "{\"orientation\":\"Horizontal\"}"));
+			Assert.Equal(new object[,] { { "Title", "Chief Executive Officer", "Chief Financial Officer", "Chair" }, { "Name", "Helen Marsh", "David Okafor", "Priya Raman" } }, table);
 		}
 
 		[Fact]

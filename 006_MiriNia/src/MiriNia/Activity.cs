@@ -21,7 +21,7 @@ namespace MiriNia
         private int nbCodeConvertCall = 0;
         private int nbInfGetMatrixCall = 0;
         /// <summary>
-        /// Set once at construction, so Actual_Time is the creation time rather than the send time.
+        /// The creation time, the first Actual_Time; each report then gives the current time.
         /// </summary>
         private readonly DateTime actualTime = DateTime.Now;
         private readonly Dictionary<string, object> listActivities;
@@ -108,8 +108,7 @@ namespace MiriNia
 
         private string GetList()
         {
-            // Reassigns the constructor time, so the timestamp in the report never advances.
-            listActivities["Actual_Time"] = actualTime;
+            listActivities["Actual_Time"] = DateTime.Now;
             // Produces "key=value;key=value"; order follows the dictionary's insertion order in
             // practice.
             return string.Join(";", listActivities.Select(kv => kv.Key + "=" + kv.Value).ToArray());

@@ -955,9 +955,9 @@ namespace MiriNia {
 
         /// <summary>
         /// Writes one column per dictionary key in vertical mode, or one row per key in horizontal
-        /// mode. The key is the header, and the list values go below it or beside it. The size
-        /// comes from the first list, so longer lists in later keys go out of range, and the catch
-        /// writes "#N/A" at an index that is already out of range.
+        /// mode. The key is the header, first in its column or row, and the list values follow it,
+        /// below it or beside it. The size comes from the first list, so longer lists in later keys
+        /// go out of range, and the catch writes "#N/A" at an index that is already out of range.
         /// </summary>
         internal static object[,] getResultDetailsArray(Dictionary<string, List<object>> dicoResult, bool vertical, string myDecimals) {
             int nbrResult = dicoResult.Count;
@@ -1003,24 +1003,24 @@ namespace MiriNia {
                 } else {
                     if (withHeader) arrayResult[i, 0] = dicoResult.ElementAt(i).Key;
                     for (int j = 0; j < item.Count; j++) {
-                        int l = withHeader ? j : j+1;
+                        int l = withHeader ? j + 1 : j;
                         try {
                             if (item.ElementAt(j) is double) {
                                 double roundResult = roundingDecimals((double)item.ElementAt(j), myDecimals);
-                                arrayResult[i + 1, l] = roundResult;
+                                arrayResult[i, l] = roundResult;
                             }
                             else if (item.ElementAt(j) is int) {
-                                arrayResult[i + 1, l] = (int)item.ElementAt(j);
+                                arrayResult[i, l] = (int)item.ElementAt(j);
                             }
                             else if (item.ElementAt(j) is string) {
-                                arrayResult[i + 1, l] = (string)item.ElementAt(j);
+                                arrayResult[i, l] = (string)item.ElementAt(j);
                             }
                             else {
-                                arrayResult[i + 1, l] = "#N/A";
+                                arrayResult[i, l] = "#N/A";
                             }
                         }
                         catch (System.Exception) {
-                            arrayResult[i + 1, l] = "#N/A";
+                            arrayResult[i, l] = "#N/A";
                         }
                     }
                 }

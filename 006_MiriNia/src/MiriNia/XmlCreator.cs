@@ -1203,7 +1203,7 @@ namespace MiriNia
 				// At startup, the update check is skipped if the last check recorded in the
 				// settings is less than 24 hours old. An unreadable value does not stop the check.
 				if (fromStartup &&
-					 DateTime.TryParse(RegEfFull.GetSettingValue("EfLastCheckUpdates"), out lastChekUpdate) &&
+					 DateTime.TryParseExact(RegEfFull.GetSettingValue("EfLastCheckUpdates"), "dd\\/MM\\/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out lastChekUpdate) &&
 					Microsoft.VisualBasic.DateAndTime.DateDiff(Microsoft.VisualBasic.DateInterval.Hour, lastChekUpdate, DateTime.Now, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) < 24)   //If less than 24 hours since the last check dont update
 					return;
 
