@@ -370,7 +370,7 @@ Module ModMain
                 End If
                 ' Only jobs that write output to the sheet get a cancel. When DisplayError is
                 ' False, the default message replaces the exception text.
-                If (myJob.Command = "QR" Or myJob.Command = "TS" Or myJob.Command = "WB" Or myJob.Mode = "EDIT_TS" Or myJob.Mode = "EDIT_QR") Then
+                If (myJob.Mode = "QR" Or myJob.Mode = "TS" Or myJob.Mode = "WB" Or myJob.Mode = "EDIT_TS" Or myJob.Mode = "EDIT_QR") Then
                     If (Not clsSydatixEx.DisplayError) Then
                         clsSydatixEx = New ClsSydatixException(ClsSydatixException.ErrId.DefaultValue)
                     End If
