@@ -479,7 +479,7 @@ Public Class ClsManageLantetixTS
             Sleep(100)
 
             ' Close thread after 10 hours of absolutely no activities
-            If (DateDiff(DateInterval.Second, Now, Instance.LastActivityTime) > 36000) And (Instance.NbLantetixWaitingQueries() = 0) Then
+            If (DateDiff(DateInterval.Second, Instance.LastActivityTime, Now) > 36000) And (Instance.NbLantetixWaitingQueries() = 0) Then
                 ' Clearing the singleton makes the next StartLantetixThread call build a new
                 ' manager and a new loop thread.
                 instanceLantetixManager = Nothing
