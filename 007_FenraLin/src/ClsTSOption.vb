@@ -427,6 +427,7 @@ Public Class ClsTSOPtion
             Try
                 If strTemp.ToString.ToLower.Equals("today") Or strTemp.ToString.ToLower.Equals("yesterday") Then
                     QuotesMaxDate = strTemp
+                    LastIntraday = QuotesMaxDate.ToString.ToLower.Equals("today")
                 Else
                     ' The first format tried is yyyyMMdd, e.g. "20240315".
                     QuotesMaxDate = DateSerial(CInt(Left(strTemp, 4)), CInt(Mid(strTemp, 5, 2)), CInt(Mid(strTemp, 7, 2)))
@@ -440,9 +441,8 @@ Public Class ClsTSOPtion
                 Catch exx As Exception
                     Log.Warn("End Period", exx)
                     ' Anything else is kept as raw text and later resolved by ConvertTodate, which
-                    ' also knows cys, cms and cws. LastIntraday is only set on this path.
+                    ' also knows cys, cms and cws.
                     QuotesMaxDate = strTemp
-                    LastIntraday = QuotesMaxDate.ToString.ToLower.Equals("today")
                 End Try
             End Try
 

@@ -59,6 +59,11 @@ Public Class RulesTests
         qr.SetOption("")
         Assert.Equal({"LOCAL", "WARNING", "100"}, {qr.QrOptions.CurrencyToDisplay, qr.QrOptions.QRMergeEfCodeManagement, CStr(qr.QrOptions.QrFormatReport)})
         Assert.False(qr.QrOptions.QRListActivated)
+
+        ' A time series that ends today also asks for the last intraday point.
+        Dim ts As New ClsTimeSeries(job)
+        ts.SetOption("Data Type:<QSA>" & vbCrLf & "End Period:<today>")
+        Assert.True(ts.TSOptions.LastIntraday)
     End Sub
 
     ''' <summary>ModInit's period arithmetic, and the twins FormYearAndPeriod keeps of it.</summary>
