@@ -95,7 +95,7 @@ Public Class ClsLantetixPortfolios
     ''' <summary>
     ''' Returns portfolio composition and characteristic passed as argument
     ''' </summary>
-    ''' <param name="myPortfolioName">Name of the portfolio, need to be url encoded</param>
+    ''' <param name="myPortfolioName">Name of the portfolio, url encoded here</param>
     Public Shared Function Get1Portfolio(myJob As ClsJob, myPortfolioName As String) As Object
         Try
             Dim myEncoder As UTF8Encoding = New UTF8Encoding(True)
@@ -105,8 +105,7 @@ Public Class ClsLantetixPortfolios
             ServerService()
             _Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
             _Client.DefaultRequestHeaders.Authorization = GetAuthentificationHeader()
-            ' The name is appended as passed, so callers must give it already URL-encoded.
-            Dim listResult = _Client.GetStringAsync(rootPortfolios & "?list=" & myEncoder.GetString(inputBytes)).Result
+            Dim listResult = _Client.GetStringAsync(rootPortfolios & "?list=" & myEncoded).Result
             Dim jsonParam As Newtonsoft.Json.Linq.JObject = New JObject
             ' The body must be a JSON object; anything else throws and Nothing is returned.
             Dim jsonListResult = Newtonsoft.Json.Linq.JObject.Parse(listResult)
@@ -369,9 +368,8 @@ Public Class ClsLantetixPortfolios
             Dim inputBytes As Byte() = myEncoder.GetBytes(myPortfolioName)
             Dim myEncoded As String = Net.WebUtility.UrlEncode(myPortfolioName)
 
-            ' The name is appended as passed, so the caller must URL-encode it, and the response
-            ' is returned without a status check.
-            Dim listResult As Net.Http.HttpResponseMessage = _Client.DeleteAsync(rootPortfolios & "?list=" & myEncoder.GetString(inputBytes)).Result
+            ' The response is returned without a status check.
+            Dim listResult As Net.Http.HttpResponseMessage = _Client.DeleteAsync(rootPortfolios & "?list=" & myEncoded).Result
 
             Return listResult
         Catch ex As Exception

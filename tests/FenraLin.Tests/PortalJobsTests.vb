@@ -186,12 +186,14 @@ Public Class PortalJobsTests
             Assert.Equal({"Core UK", "GBP", "100:LTX", "1500", "9.95", "Sterling deposit", "2500"},
                          {table(1, 1), table(2, 1), table(4, 0), table(4, 2), table(4, 3), table(6, 4), table(6, 6)}.Select(Function(cell) cell.ToString()).ToArray())
 
-            Dim upload = JObject.Parse("{""request_data"": ""Pass through"", ""md_save_user_list_request"": {""list"": ""Growth"", ""is_portfolio"": true, ""currency"": ""EUR"", ""positions"": [{""instrument"": {""feed"": 101, ""ticker"": ""AUR""}, ""volume"": 10}]}}")
+            Dim upload = JObject.Parse("{""request_data"": ""Pass through"", ""md_save_user_list_request"": {""list"": ""R&D"", ""is_portfolio"": true, ""currency"": ""EUR"", ""positions"": [{""instrument"": {""feed"": 101, ""ticker"": ""AUR""}, ""volume"": 10}]}}")
             Assert.True(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
             Assert.False(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
             Assert.Equal(3, ClsLantetixPortfolios.GetPortfolios().GetLength(0))
-            Assert.True(ClsLantetixPortfolios.DeletePortfolio("Growth").IsSuccessStatusCode)
-            Assert.Null(ClsLantetixPortfolios.Get1Portfolio(job, "Growth"))
+            ' A name with "&" is sent encoded.
+            Assert.NotNull(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
+            Assert.True(ClsLantetixPortfolios.DeletePortfolio("R&D").IsSuccessStatusCode)
+            Assert.Null(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
 
             RegEfFull.SetLantetixValue("lantetixPwd", Lantetix.Crypto.Encrypt("wrong"))
             Assert.Null(ClsLantetixPortfolios.GetPortfolios())
