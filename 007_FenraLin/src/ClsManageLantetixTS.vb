@@ -194,8 +194,8 @@ Public Class ClsManageLantetixTS
     Public Shared Sub RequestChainsList(feednu As Integer)
         StartLantetixThread()
         Dim myChainsList As New ChainsData(Instance.Comms)
-        myChainsList.getChainsList(feednu, "", New ChainsData.ChainsDataCallback(AddressOf ChainsListCallBack), -1)
         requestChainsFinish = False
+        myChainsList.getChainsList(feednu, "", New ChainsData.ChainsDataCallback(AddressOf ChainsListCallBack), -1)
     End Sub
 
     Public Shared Sub ChainsListCallBack(items As ChainsData.ChainsDataItems, threadId As Integer)
@@ -220,8 +220,8 @@ Public Class ClsManageLantetixTS
     Public Shared Sub RequestChainsDetails(feednu As Integer, chain_name As String)
         StartLantetixThread()
         Dim myChainsList As New ChainsData(Instance.Comms)
-        myChainsList.getChainsDetails(feednu, chain_name, New ChainsData.ChainsDataCallback(AddressOf ChainsDetailsCallBack), -1)
         requestChainsFinish = False
+        myChainsList.getChainsDetails(feednu, chain_name, New ChainsData.ChainsDataCallback(AddressOf ChainsDetailsCallBack), -1)
     End Sub
 
     Public Shared Sub ChainsDetailsCallBack(items As ChainsData.ChainsDataItems, threadId As Integer)
