@@ -113,7 +113,6 @@ Public Module ClsXml
                                 ColumnsPos = 0
                                 ExcelReferencePos = 0
                                 reader = Nothing
-                                Cpt = 5
                                 ErrorMessage = ""
                                 showProgress = False
                                 bWorkBook = False
@@ -649,8 +648,8 @@ Public Module ClsXml
                                 Cpt = 0
                         Catch ex As System.IO.IOException
                                 ' Any other I/O error, such as a file still held by its
-                                ' writer, leaves Cpt non-zero, so the file is read again
-                                ' after the pause below.
+                                ' writer, counts Cpt down, so the file is read again after
+                                ' the pause below until five reads have failed.
                                 Log.Error("ParseSydatixQuery", ex)
                                 Cpt -= 1
                                 ErrorMessage = ex.Message
