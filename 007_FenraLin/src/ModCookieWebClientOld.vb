@@ -238,9 +238,9 @@ Module ModCookieWebClientOld
     Public Function ParseResponse(resp As String, ByRef myOutput As Object) As Integer
         Try
             Dim s As String = Replace(resp, "&NBSP;", "")
-            s = Replace(resp, "&nbsp;", "")
+            s = Replace(s, "&nbsp;", "")
 
-            Dim HtmlObj As New ClsHtmlParser("", resp)
+            Dim HtmlObj As New ClsHtmlParser("", s)
             Dim myParamOut As Array = HtmlObj.GetSimpleHtml()
             ' An empty response or no parser output becomes a 1x2 array: the raw response at (0,0)
             ' and "" at (0,1).

@@ -99,6 +99,9 @@ Public Class PortalJobsTests
 
         Assert.Equal(0, ModCookieWebClientOld.WebLogin(ModInit.UserProfile.RootUrl & "xlconnection.jsp?username=demo&password=demo123&version=1_4", profile))
         Assert.Equal({"USER", "demo"}, {profile(0, 0), profile(0, 1)})
+        ' A non-breaking space of the answer, in either case, is dropped.
+        Assert.Equal(0, ModCookieWebClientOld.ParseResponse("<table><tr><td>&NBSP;</td><td>de&nbsp;mo</td></tr></table>", profile))
+        Assert.Equal({"", "demo"}, {profile(0, 0), profile(0, 1)})
 
         Dim first = New ClsSID().GetSID()
         Dim second = New ClsSID().GetSID()
