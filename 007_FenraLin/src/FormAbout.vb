@@ -23,7 +23,7 @@ Public Class FormAbout
 
             ' The force-update button is shown only while the update version is above the
             ' installed package version.
-            If (VersionPackage < VersionUpdate) Then
+            If (ModCommon.AsVersion(VersionPackage) < ModCommon.AsVersion(VersionUpdate)) Then
                 LabelVersionPackage.Text = "The version " + VersionUpdate + " is being installed." + vbNewLine + "To terminate the installation, please close all Excel sessions."
                 LabelVersionPackage.Visible = True
                 cmdForceUpdate.Visible = True

@@ -243,6 +243,12 @@ L0:
 
     End Function
 
+    ''' <summary>A version's text as a Version, so that "1.10.0" comes after "1.9.0"; empty or unreadable text is 0.0.</summary>
+    Public Function AsVersion(ByVal text As String) As Version
+        Dim parsed As Version = Nothing
+        Return If(Version.TryParse(text, parsed), parsed, New Version())
+    End Function
+
     ''' <summary>
     ''' A code of 2 to 5 digits is normalised before the 7-character check: it is left-padded with
     ''' zeros to 5 digits and "EE" is appended, so "123" becomes "00123EE". The normalised,

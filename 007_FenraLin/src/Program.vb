@@ -359,10 +359,10 @@ Module Program
                 End Using
             End If
 
-            If betaVersion.IsNotEmpty AndAlso betaVersion < lastestVersion Then
+            If betaVersion.IsNotEmpty AndAlso ModCommon.AsVersion(betaVersion) < ModCommon.AsVersion(lastestVersion) Then
                 updateFolder = updaterRoot
                 IsBetaPackage = False
-            ElseIf betaVersion.IsNotEmpty AndAlso betaVersion > lastestVersion Then
+            ElseIf betaVersion.IsNotEmpty AndAlso ModCommon.AsVersion(betaVersion) > ModCommon.AsVersion(lastestVersion) Then
                 updateFolder = updaterRootBeta
                 IsBetaPackage = True
             Else
@@ -415,7 +415,7 @@ Module Program
                     End If
                 Catch ex As Exception
                     Log.Error("AppUpdateAsync using UpdateManager", ex)
-                    If currentVersion.IsNotEmpty AndAlso lastestVersion.IsNotEmpty AndAlso currentVersion < lastestVersion Then
+                    If currentVersion.IsNotEmpty AndAlso lastestVersion.IsNotEmpty AndAlso ModCommon.AsVersion(currentVersion) < ModCommon.AsVersion(lastestVersion) Then
                         Log.Info($"Start new installation of : V.{lastestVersion}.")
                         StartNewInstallationMonitor(lastestVersion)
                     End If
