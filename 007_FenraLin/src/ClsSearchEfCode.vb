@@ -481,12 +481,8 @@ CodeLookUpFinished:
 
         Dim MyAnswer As String = ""
         Dim MatchLevelString As String
-        MatchLevelString = Format(MatchLevel, "0.0000")
-        ' Format follows the current culture, so 0.5 may come out as "0,5000". The server is
-        ' always sent "0.5000".
-        If ciClone.NumberFormat.NumberDecimalSeparator <> "." Then
-            MatchLevelString = MatchLevelString.Replace(ciClone.NumberFormat.NumberDecimalSeparator, ".")
-        End If
+        ' In the invariant culture, so the server is always sent "0.5000", never "0,5000".
+        MatchLevelString = MatchLevel.ToString("0.0000", Globalization.CultureInfo.InvariantCulture)
         If Len(OptionalField) > 0 Then MyAnswer = MyAnswer + "&optionalfield=" + UCase(OptionalField)
         ' In guess mode the server gets match=0 and MatchLevel is ignored.
         If ModeGuess = True Then

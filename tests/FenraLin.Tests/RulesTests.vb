@@ -192,6 +192,15 @@ Public Class RulesTests
         Assert.Equal({"10020", "11712"}, ids("profit per share"))
         Assert.Empty(ids("  "))
         Assert.Equal(0.0, ModKeywordSearch.FindKeywords({"-"}, "-"))
+
+        ' A company search sends its match level with a "." in any culture.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+            Assert.Equal("&match=0.6000&mode=nogues", New ClsSearchEfCode().GetEndParameter("", 0.6, False))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
 End Class
