@@ -166,13 +166,13 @@ Public Class ClsFieldInterimData
     '--------------------
     ' Nov 2011. Get Report and value of last or last but one report.
     Public Function GetInterimPeriodI(ByVal indice As Integer, ByRef LastReport As ClsPeriodReport, ByRef myQR As ClsQuickReport) As String
-        ' Indice 0 and 1 both give the latest report; indice 2 gives the next to last.
+        ' Indice is the offset of GetInterimValueI: 0 is the latest report, 1 the next to last.
         GetInterimPeriodI = myQR.QrOptions.GetDefaultValue
         sortTabReport()
         If indice = 0 Then
             GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(0, LastReport, myQR)
         Else
-            GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(indice - 1, LastReport, myQR)
+            GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(indice, LastReport, myQR)
         End If
     End Function
 

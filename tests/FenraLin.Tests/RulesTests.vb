@@ -114,6 +114,15 @@ Public Class RulesTests
         Assert.Equal(12, half.MonthNum)
         Assert.Equal(-1, half.compareReportTo(year))
         Assert.Equal(1, year.compareReportTo(june))
+
+        ' An interim field's value and its period ("LAST-R-1") take the same offset, latest first.
+        Dim qr As New ClsQuickReport With {.QrOptions = New ClsQrOption}
+        Dim interim As New ClsFieldInterimData
+        interim.clsFieldInterimData_SetInterimValue(qr, "2023marq", 1.5)
+        interim.clsFieldInterimData_SetInterimValue(qr, "2023junq", 2.5)
+        Dim report As ClsPeriodReport = Nothing
+        Assert.Equal(1.5, interim.GetInterimValueI(1, report))
+        Assert.Equal("2023-Q1", interim.GetInterimPeriodI(1, report, qr))
     End Sub
 
     <Fact>
