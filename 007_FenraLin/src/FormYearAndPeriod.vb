@@ -443,7 +443,7 @@ L0:
                 ' For evaluates its bounds once, so resetting StartPeriod only takes effect in the
                 ' next year's inner loop. "2022-Q2" to "2024-Q1" gives 2022-Q2 to Q4, all of 2023,
                 ' then 2024-Q1.
-                If (j = 4 And PeriodMode = "Q") Then
+                If (j = MaxPeriodByMode) Then
                     StartPeriod = 1
                 End If
             Next

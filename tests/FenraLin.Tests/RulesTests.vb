@@ -80,6 +80,7 @@ Public Class RulesTests
             Assert.Equal(s.Item3, twin.ReportAddPeriod(s.Item1, s.Item2))
         Next
         Assert.Equal("     ", ModInit.ReportAddPeriod("abcd", 1))
+        Assert.Equal({"2022-S2", "2023-S1", "2023-S2", "2024-S1"}, twin.FromToInterim("2022-S2", "2024-S1", "Half Years").Cast(Of String).ToArray())
     End Sub
 
     <Fact>
