@@ -220,7 +220,7 @@ Public Class ClsSearchEfCode
             FormCodeLookUp.xlOutputTable = xlOutputTable
             TheFormCodeLookUp.ModeGuess = False
 
-            TheFormCodeLookUp.chkExcludeInactive.Checked = Not ExcludeInactive
+            TheFormCodeLookUp.chkExcludeInactive.Checked = ExcludeInactive
             TheFormCodeLookUp.CompNameSearch.Text = "Company Name/EfCode/Isin/Ticker ..."
             For i = 1 To EfCodeList.Count()
                 Dim myString As String
