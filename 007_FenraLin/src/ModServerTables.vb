@@ -82,14 +82,9 @@ Module ModServerTables
     Private Function ServerTable(ByVal urlExt As String, ByRef cache As Collection) As Collection
         SyncLock LockTables
             If IsNothing(cache) Then
-                Dim table As Object = Nothing
-                Dim res As Integer = GetDataFromServer(UserProfile.RootUrl & urlExt, table)
-                If res < 0 Then
-                    Log.Warn("ServerTable " & urlExt & " : " & GetQueryError(res))
-                    Return New Collection
-                End If
-                If IsNumeric(table(0, 0)) AndAlso table(0, 0) = -1 Then
-                    Log.Warn("ServerTable " & urlExt & " : the server answered -1")
+                Dim table As Array = getData(UserProfile.RootUrl & urlExt)
+                If IsNothing(table) OrElse (IsNumeric(table(0, 0)) AndAlso table(0, 0) = -1) Then
+                    Log.Warn("ServerTable " & urlExt & " : no table, or the server answered -1")
                     Return New Collection
                 End If
                 Dim names As New List(Of String)
