@@ -104,6 +104,8 @@ namespace Lantetix.Libraries.Tests
 			int chainsFeed = comms.chainsFeed.Keys.Cast<int>().Single();
 			var list = Wait<ChainsData.ChainsDataItems>(cb => chains.getChainsList(chainsFeed, "", (items, user) => cb(items), 3));
 			Assert.Contains("LTXUK4", list.symbols.Select(c => c.chain_name));
+			// FormChainList compares the type of a chain, its node's tag, with 64 (feed data type of chains).
+			Assert.All(list.symbols, c => Assert.Equal("64", c.chain_type));
 			var members = Wait<ChainsData.ChainsDataItems>(cb => chains.getChainsDetails(chainsFeed, "LTXUK4", (items, user) => cb(items), 4));
 			Assert.Equal(4, members.symbols.Count);
 		}
