@@ -10,7 +10,7 @@
 //   magic?id=...       the user's lists and their companies, index and sector constituents
 //   api_internal       the same lists as JSON (mcstotal, mcsdataresults), for FenraLin's connection mode 4
 //   xlsearch.jsp       companies matching a text, best first
-//   logXLactivities.jsp, businesssummary.jsp   an activity report; a company's business summary page
+//   logXLactivities.jsp an activity report
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -19,6 +19,7 @@ using System.Linq;
 using System.Net;
 using System.Text;
 using System.Threading;
+using LantetixWebApi;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
@@ -44,8 +45,6 @@ namespace AnalyticsPortal
 				case "logXLactivities.jsp":
 					Console.WriteLine("activity of " + q["p0"] + ": " + q["p1"] + " | " + q["p2"] + " | " + q["p3"]);
 					return Table(Row(0, "logged"));
-				case "businesssummary.jsp":
-					return Summary(q["company_id"]);
 			}
 			if (session == null)
 				return Table(Row(-1, "Not connected"));
@@ -74,14 +73,14 @@ namespace AnalyticsPortal
 				string nonce = q["usr"] + "\n" + q["nonce"];
 				lock (nonces)
 				{
-					user = data.Users.FirstOrDefault(u => u.Name == q["usr"] && u.TerminalToken != null && u.TerminalToken == q["tkn"]);
+					user = data.Web.Users.FirstOrDefault(u => u.Name == q["usr"] && u.TerminalToken != null && u.TerminalToken == q["tkn"]);
 					if (string.IsNullOrEmpty(q["nonce"]) || !nonces.Add(nonce))
 						user = null;
 				}
 			}
 			else
 			{
-				user = data.Users.FirstOrDefault(u => PortalData.Same(u.Name, q["username"]) && u.Password == q["password"]);
+				user = data.Web.Users.FirstOrDefault(u => DataSet.Same(u.Name, q["username"]) && u.Password == q["password"]);
 			}
 			if (user == null)
 				return Table(Row(-1, "Not connected"));
@@ -89,10 +88,10 @@ namespace AnalyticsPortal
 		}
 
 		/// <summary>What FenraLin's ClsUserProfile.AssignKeywordLogin reads of the user's licence.</summary>
-		private static IEnumerable<object[]> Profile(User user)
+		private IEnumerable<object[]> Profile(User user)
 		{
 			yield return Row("USER", user.Name);
-			foreach (var entry in user.Profile)
+			foreach (var entry in data.Users[user.Name].Profile)
 				yield return Row(entry.Key, entry.Value);
 			yield return Row("FY0", DateTime.Today.Year);
 			yield return Row("TIMESTAMP", PortalData.ServerDate(DateTime.Now) + DateTime.Now.ToString(" HH:mm:ss", CultureInfo.InvariantCulture));
@@ -139,14 +138,14 @@ namespace AnalyticsPortal
 				string scope = scopes.FirstOrDefault(s => q[s] != null);
 				if (scope != null)
 				{
-					Company company = data.FindCompany(q[scope]);
+					Company company = data.Web.FindCompany(q[scope]);
 					if (company == null)
 						return Table(Row(-1, "Unknown company [" + q[scope] + "]"));
-					set.Companies.AddRange(data.Peers(company, Scope(scope)).Select(c => c.Code));
+					set.Companies.AddRange(data.Web.Peers(company, Scope(scope)).Select(c => c.Code));
 				}
 				else if (q["pg"] != null)
 				{
-					UserList list = data.FindList(user, q["pg"]);
+					WatchList list = data.FindList(user, q["pg"]);
 					if (list == null)
 						return Table(Row(-1, "Unknown list [" + q["pg"] + "]"));
 					set.Companies.AddRange(list.Companies);
@@ -183,7 +182,7 @@ namespace AnalyticsPortal
 			lock (set)
 			{
 				List<FieldDef> fields = set.Fields.Select(data.FindField).Where(f => f != null).ToList();
-				List<Company> companies = set.Companies.Select(data.FindCompany).Where(c => c != null).Distinct().ToList();
+				List<Company> companies = set.Companies.Select(data.Web.FindCompany).Where(c => c != null).Distinct().ToList();
 				if (set.Companies.Count == 0)
 					return new[] { Row(0, "NO DATA") };
 				if (set.Cursor >= companies.Count)
@@ -191,16 +190,16 @@ namespace AnalyticsPortal
 				Func<Company, IEnumerable<int>> years = c => c.Years.Keys.Where(y => y >= from).Union(c.Estimates.Keys.Where(y => y >= efrom)).Where(y => y <= to).OrderBy(y => y);
 				if (set.Cursor == 0)
 				{
-					rows.AddRange(fields.Where(f => !user.MayUse(f)).Select(f => Row(-8, f.Id)));
-					rows.AddRange(set.Companies.Where(code => data.FindCompany(code) == null).Select(code => Row(-7, code)));
+					rows.AddRange(fields.Where(f => !data.MayUse(user, f)).Select(f => Row(-8, f.Id)));
+					rows.AddRange(set.Companies.Where(code => data.Web.FindCompany(code) == null).Select(code => Row(-7, code)));
 					if (q["curtable"] != null)
 					{
 						var days = companies.SelectMany(c => years(c).Select(c.FiscalYearEnd)).Append(DateTime.Today).Distinct().OrderBy(d => d);
-						rows.AddRange(days.SelectMany(day => data.Currencies.Keys.Select(cur =>
-							Row(-11, cur + day.ToString("yyyyMMdd") + " " + Format(data.Rate(cur, "USD"))))));
+						rows.AddRange(days.SelectMany(day => data.Web.Currencies.Select(cur =>
+							Row(-11, cur.Code + day.ToString("yyyyMMdd") + " " + Format(data.Web.Rate(cur.Code, "USD"))))));
 					}
 				}
-				fields = fields.Where(user.MayUse).ToList();
+				fields = fields.Where(f => data.MayUse(user, f)).ToList();
 				foreach (Company company in companies.Skip(set.Cursor).Take(range))
 				{
 					rows.Add(Row(20000, company.Code));
@@ -233,10 +232,10 @@ namespace AnalyticsPortal
 		private Reply Peers(NameValueCollection q)
 		{
 			string scope = new[] { "dpg1", "dpg3", "dpg4" }.FirstOrDefault(s => q[s] != null);
-			Company company = scope == null ? null : data.FindCompany(q[scope]);
+			Company company = scope == null ? null : data.Web.FindCompany(q[scope]);
 			if (company == null)
 				return Table(Row(-1, "Unknown company [" + q[scope ?? "dpg1"] + "]"));
-			return Table(CodesAndNames(data.Peers(company, Scope(scope)).Select(c => c.Code)));
+			return Table(CodesAndNames(data.Web.Peers(company, Scope(scope)).Select(c => c.Code)));
 		}
 
 		/// <summary>
@@ -248,48 +247,58 @@ namespace AnalyticsPortal
 		{
 			string code = q["code"] ?? "", view = (q["view"] ?? "Q").ToUpperInvariant();
 			DateTime begin = Day(q["beg"]) ?? DateTime.MinValue, end = Day(q["end"]) ?? DateTime.Today;
-			List<Price> prices;
+			Series series;
+			Company company = null;
 			string name, currency;
 			if (q["type"] == "I")
 			{
-				IndexDef index = data.Indexes.FirstOrDefault(i => PortalData.Same(i.Name, code));
+				IndexDef index = data.Web.FindIndex(code);
 				if (index == null)
 					return Table(Row(-1, "Unknown index [" + code + "]"));
-				prices = data.IndexLevels(index, begin < index.BaseDate ? index.BaseDate : begin, end);
+				series = data.Web.IndexSeries(index);
 				name = index.Description;
 				currency = index.Currency;
 			}
 			else
 			{
-				Company company = data.Companies.FirstOrDefault(c => new[] { c.Code, c.Isin, c.Ticker, c.Ric }.Any(k => PortalData.Same(k, code)));
+				company = data.Web.Companies.FirstOrDefault(c => new[] { c.Code, c.Isin, c.Ticker, data.Companies[c.Code].Ric }.Any(k => DataSet.Same(k, code)));
 				if (company == null)
 					return Table(Row(-1, "Unknown company [" + code + "]"));
 				if (view[0] != 'Q' && view[0] != 'M')
 					return Table(Row(-1, "Unknown view [" + view + "]"));
-				prices = new List<Price>();
-				for (DateTime day = begin < company.Quotes.From ? company.Quotes.From : begin; day <= end && day <= DateTime.Today; day = day.AddDays(1))
-				{
-					Price p = company.Quotes.On(day);
-					if (p != null)
-						prices.Add(view[0] == 'M' ? new Price { Date = day, Close = p.Close * company.Shares } : p);
-				}
+				series = data.Web.CompanySeries(company, view[0] == 'M');
 				name = company.Name;
 				currency = company.QuoteCurrency;
 			}
 			string wanted = q["cur"] ?? currency;
-			if (!data.Currencies.ContainsKey(wanted))
+			if (data.Web.FindCurrency(wanted) == null)
 				return Table(Row(-1, "Unknown currency [" + wanted + "]"));
-			double rate = data.Rate(currency, wanted);
+			double rate = data.Web.Rate(currency, wanted);
 			string freq = (q["freq"] ?? "D").ToUpperInvariant();
-			Func<DateTime, string> bucket = d => freq == "W" ? d.AddDays(-(((int)d.DayOfWeek + 6) % 7)).ToString("yyyyMMdd")
-				: freq == "M" ? d.ToString("yyyyMM") : freq == "Y" ? d.ToString("yyyy") : d.ToString("yyyyMMdd");
-			var series = prices.GroupBy(p => bucket(p.Date)).Select(g => g.Last()).Select(p => new
-			{
-				date = p.Date.ToString("yyyy-MM-dd") + "T00:00:00", open = Convert(p.Open, rate), high = Convert(p.High, rate),
-				low = Convert(p.Low, rate), close = Convert(p.Close, rate), volume = p.Volume
-			}).ToList();
-			string json = JsonConvert.SerializeObject(new { companyCode = code, name, currencyOriginal = currency, currencyRequired = q["cur"], prices = series });
+			string frequency = freq == "W" ? "Weekly" : freq == "M" ? "Monthly" : freq == "Y" ? "Yearly" : "Daily";
+			var prices = series.Between(begin, end, frequency).Select(p => Price(view[0] == 'Q' ? company : null, series, p, rate)).ToList();
+			string json = JsonConvert.SerializeObject(new { companyCode = code, name, currencyOriginal = currency, currencyRequired = q["cur"], prices });
 			return new Reply(200, "application/json", json);
+		}
+
+		/// <summary>
+		/// A day's price: its close and, for a company's quotes, the open (the previous close), high
+		/// and low half a swing beyond them, and the volume (see portal-data.json).
+		/// </summary>
+		private object Price(Company company, Series series, KeyValuePair<DateTime, double> close, double rate)
+		{
+			string date = close.Key.ToString("yyyy-MM-dd") + "T00:00:00";
+			if (company == null)
+				return new { date, close = Convert(close.Value, rate) };
+			Quotes quotes = company.Quotes;
+			double open = series.OnOrBefore(close.Key.AddDays(-1))?.Value ?? quotes.Start;
+			int n = Quotes.Weekdays(quotes.From, close.Key);
+			return new
+			{
+				date, open = Convert(open, rate), high = Convert(Math.Round(Math.Max(open, close.Value) + quotes.Swing / 2, 2), rate),
+				low = Convert(Math.Round(Math.Min(open, close.Value) - quotes.Swing / 2, 2), rate), close = Convert(close.Value, rate),
+				volume = (long)(data.Companies[company.Code].Volume * (1 + (5 * n % 9) / 10.0))
+			};
 		}
 
 		private Reply Magic(NameValueCollection q, User user)
@@ -298,14 +307,14 @@ namespace AnalyticsPortal
 			{
 				case "peergroupwvb2":
 				{
-					UserList list = PortalData.Same(q["p0"], user.Name) ? data.FindList(user, q["p1"]) : null;
+					WatchList list = DataSet.Same(user.Name, q["p0"]) ? data.FindList(user, q["p1"]) : null;
 					return list == null ? Table(Row(-1, "Unknown list [" + q["p1"] + "]")) : Table(CodesAndNames(list.Companies));
 				}
 				case "peergroupuser2":
 				{
-					if (!PortalData.Same(q["p0"], user.Name))
+					if (!DataSet.Same(user.Name, q["p0"]))
 						return Table(Row(-1, "Unknown user [" + q["p0"] + "]", ""));
-					var lists = data.UserLists.Where(l => l.Owner == user.Name).Select(l => Row(l.Companies.Count, l.Name, l.Changed.ToString("yyyyMMdd")));
+					var lists = data.Web.UserLists.Where(l => l.Owner == user.Name).Select(l => Row(l.Companies.Count, l.Name, l.Changed.ToString("yyyyMMdd")));
 					return Table(new[] { Row(-3, " ", DateTime.Today.AddDays(1).ToString("yyyyMMdd")) }.Concat(lists));
 				}
 				case "getindexconstituant":
@@ -314,7 +323,7 @@ namespace AnalyticsPortal
 					return index == null ? Table(Row(-1, "Unknown index [" + q["p0"] + "]")) : Table(CodesAndNames(index.Members));
 				}
 				case "getallidxwithcomp":
-					return Table(data.Indexes.Select(i => Row(i.Name, i.Country)));
+					return Table(data.Web.Indexes.Select(i => Row(i.Name, i.CountryCode)));
 				case "getallsectors":
 					return Table(data.Sectors.Select(s => Row(s.Name, s.Members.Count)));
 				default:
@@ -339,16 +348,16 @@ namespace AnalyticsPortal
 					JToken universe = component["mcsuniverse"];
 					bool inactive = (bool?)universe?["mcsinactivecompanies"] ?? true;
 					companies = (universe?["mcsindex"]?["include"] ?? new JArray()).Select(n => data.FindIndex((string)n)).Where(i => i != null)
-						.SelectMany(i => i.Members).Distinct().Select(data.FindCompany).Where(c => c != null && (inactive || c.Active));
+						.SelectMany(i => i.Members).Distinct().Select(data.Web.FindCompany).Where(c => c != null && (inactive || c.Active));
 					break;
 				case 32 when (string)component["pgaction"] == "getpredef":
-					Company company = data.FindCompany((string)component["company"]);
-					string scope = (string)component["pgname"] == "EST_CTRY" ? "domestic" : (string)component["pgname"] == "EST_ZONE" ? "regional" : "international";
-					companies = company == null ? Enumerable.Empty<Company>() : data.Peers(company, scope);
+					Company company = data.Web.FindCompany((string)component["company"]);
+					string scope = (string)component["pgname"] == "EST_CTRY" ? "ByCountry" : (string)component["pgname"] == "EST_ZONE" ? "ByZone" : "Generic";
+					companies = company == null ? Enumerable.Empty<Company>() : data.Web.Peers(company, scope);
 					break;
 				case 32 when (string)component["pgaction"] == "getlist":
-					UserList list = data.FindList(user, (string)component["pgname"]);
-					companies = list == null ? Enumerable.Empty<Company>() : list.Companies.Select(data.FindCompany).Where(c => c != null);
+					WatchList list = data.FindList(user, (string)component["pgname"]);
+					companies = list == null ? Enumerable.Empty<Company>() : list.Companies.Select(data.Web.FindCompany).Where(c => c != null);
 					break;
 				default:
 					return new Reply(200, "application/json", JsonConvert.SerializeObject(new { error = "Unknown component" }));
@@ -368,32 +377,23 @@ namespace AnalyticsPortal
 			string text = q["searchco"] ?? "";
 			double level = double.TryParse(q["match"], NumberStyles.Float, CultureInfo.InvariantCulture, out double m) ? m : 0;
 			string country = q["optionalfield"];
-			var found = data.Companies.Select(c => new { c, score = PortalData.Match(c, text) })
-				.Where(x => x.score > 0 && x.score >= level && (string.IsNullOrEmpty(country) || PortalData.Same(country, x.c.Country)))
+			var found = data.Web.Companies.Select(c => new { c, l = data.Companies[c.Code], score = data.Match(c, text) })
+				.Where(x => x.score > 0 && x.score >= level && (string.IsNullOrEmpty(country) || DataSet.Same(x.c.Country, country)))
 				.OrderByDescending(x => x.score).ThenBy(x => x.c.Name).ToList();
 			if (found.Count == 0)
 				return Table(Row(-1, "No answers found"));
-			return Table(found.Select((x, i) => Row(i, x.c.Code, x.c.Isin, x.c.Name, x.c.Web, x.c.Country, x.c.Sector, x.c.SubSector,
-				x.c.Active ? "ACTIVE" : "INACTIVE", x.c.Ticker, x.c.Ric, x.c.Sedol, x.score.ToString("0.0000", CultureInfo.InvariantCulture), x.score == 1 ? "EXACT" : "NAME")));
-		}
-
-		private Reply Summary(string code)
-		{
-			Company company = data.FindCompany(code);
-			if (company == null)
-				return new Reply(404, "text/html", "<html><body>Unknown company " + WebUtility.HtmlEncode(code) + "</body></html>");
-			return new Reply(200, "text/html", "<html><head><title>" + WebUtility.HtmlEncode(company.Name) + "</title></head><body><h1>"
-				+ WebUtility.HtmlEncode(company.Name) + "</h1><p>" + WebUtility.HtmlEncode(company.Summary) + "</p><p>" + WebUtility.HtmlEncode(company.Sector + ", " + company.SubSector) + "</p></body></html>");
+			return Table(found.Select((x, i) => Row(i, x.c.Code, x.c.Isin, x.c.Name, x.l.Web, x.c.Country, x.l.Sector, x.l.SubSector,
+				x.c.Active ? "ACTIVE" : "INACTIVE", x.c.Ticker, x.l.Ric, x.l.Sedol, x.score.ToString("0.0000", CultureInfo.InvariantCulture), x.score == 1 ? "EXACT" : "NAME")));
 		}
 
 		private IEnumerable<object[]> CodesAndNames(IEnumerable<string> codes)
 		{
-			return codes.Select(code => Row(code, data.FindCompany(code)?.Name ?? ""));
+			return codes.Select(code => Row(code, data.Web.FindCompany(code)?.Name ?? ""));
 		}
 
 		private static string Scope(string dpg)
 		{
-			return dpg == "dpg4" ? "domestic" : dpg == "dpg3" ? "regional" : "international";
+			return dpg == "dpg4" ? "ByCountry" : dpg == "dpg3" ? "ByZone" : "Generic";
 		}
 
 		private static IEnumerable<string> Split(string list)

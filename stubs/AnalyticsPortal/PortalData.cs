@@ -1,12 +1,17 @@
-// Stand-in for the data behind the Lantetix Analytics portal (see Program.cs): the classes that
-// portal-data.json, shipped beside LantetixAnalyticsPortal.exe, is read into, and what is computed
-// from them alone: a field's value for a company and a year, the weekday prices of a company or an
-// index, currency rates, peers and the text search of companies.
+// Stand-in for the data behind the Lantetix Analytics portal (see Program.cs): the web API
+// stand-in's data set (stubs/WebApi/DataSet.cs, built in here, read from webapi-data.json: users,
+// currencies, companies with their quotes, figures and estimates, indexes, user lists, zones) and
+// what is the portal's own, read from portal-data.json (both shipped beside
+// LantetixAnalyticsPortal.exe): FenraLin's dictionary fields and how each is computed, the users'
+// licences, sectors, the companies' other codes and figures, the portfolio service's feeds and
+// portfolios. From them alone it computes a field's value for a company and a year and the text
+// search of companies.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using LantetixWebApi;
 using Newtonsoft.Json;
 
 namespace AnalyticsPortal
@@ -15,24 +20,19 @@ namespace AnalyticsPortal
 	{
 		private static readonly string[] Months = { "JAN", "FEB", "MAR", "APR", "MAY", "JUN", "JUL", "AUG", "SEP", "OCT", "NOV", "DEC" };
 
+		public DataSet Web { get; private set; }
 		public List<FieldDef> Fields { get; set; }
-		public List<User> Users { get; set; }
-		public Dictionary<string, double> Currencies { get; set; }
-		public Dictionary<string, string> Zones { get; set; }
-		public List<Company> Companies { get; set; }
-		public List<IndexDef> Indexes { get; set; }
+		public Dictionary<string, Licence> Users { get; set; }
 		public List<IndexDef> Sectors { get; set; }
-		public List<UserList> UserLists { get; set; }
+		public Dictionary<string, Listing> Companies { get; set; }
 		public List<Portfolio> Portfolios { get; set; }
 
-		public static PortalData Load(string path)
+		/// <summary>The data files webapi-data.json and portal-data.json of the folder.</summary>
+		public static PortalData Load(string folder)
 		{
-			return JsonConvert.DeserializeObject<PortalData>(File.ReadAllText(path));
-		}
-
-		public Company FindCompany(string code)
-		{
-			return Companies.FirstOrDefault(c => Same(c.Code, code));
+			PortalData data = JsonConvert.DeserializeObject<PortalData>(File.ReadAllText(Path.Combine(folder, "portal-data.json")));
+			data.Web = DataSet.Load(Path.Combine(folder, "webapi-data.json"));
+			return data;
 		}
 
 		public FieldDef FindField(string id)
@@ -43,35 +43,17 @@ namespace AnalyticsPortal
 		/// <summary>An index, or a sector (its constituents make a list too).</summary>
 		public IndexDef FindIndex(string name)
 		{
-			return Indexes.Concat(Sectors).FirstOrDefault(i => Same(i.Name, name));
+			return Web.Indexes.Concat(Sectors).FirstOrDefault(i => DataSet.Same(i.Name, name));
 		}
 
-		public UserList FindList(User user, string name)
+		public WatchList FindList(User user, string name)
 		{
-			return UserLists.FirstOrDefault(l => l.Owner == user.Name && Same(l.Name, name));
+			return Web.UserLists.FirstOrDefault(l => l.Owner == user.Name && DataSet.Same(l.Name, name));
 		}
 
-		/// <summary>The factor that turns an amount in one currency into the other (rates are per EUR).</summary>
-		public double Rate(string from, string to)
+		public bool MayUse(User user, FieldDef field)
 		{
-			return Currencies[to] / Currencies[from];
-		}
-
-		/// <summary>
-		/// The active companies of the company's template but itself: in its country (domestic), its
-		/// zone (regional) or anywhere (international).
-		/// </summary>
-		public IEnumerable<Company> Peers(Company company, string scope)
-		{
-			Func<Company, bool> near = scope == "domestic" ? c => c.Country == company.Country
-				: scope == "regional" ? c => ZoneOf(c) == ZoneOf(company)
-				: (Func<Company, bool>)(c => true);
-			return Companies.Where(c => c != company && c.Active && c.Template == company.Template && near(c));
-		}
-
-		private string ZoneOf(Company company)
-		{
-			return Zones.TryGetValue(company.Country, out string zone) ? zone : company.Country;
+			return Users[user.Name].Sources.Contains(field.Provider);
 		}
 
 		/// <summary>
@@ -85,38 +67,52 @@ namespace AnalyticsPortal
 			switch (field.Kind)
 			{
 				case "info":
-					return company.Info.TryGetValue(field.Id, out string info) ? info : null;
+					return typeof(Company).GetProperty(field.Source).GetValue(company);
 				case "close":
-					amount = company.Quotes.OnOrBefore(DateTime.Today, backDays)?.Close;
+					amount = Close(company, DateTime.Today, backDays)?.Value;
 					break;
 				case "marketcap":
-					amount = company.Quotes.OnOrBefore(DateTime.Today, backDays)?.Close * company.Shares;
+					amount = Close(company, DateTime.Today, backDays)?.Value * company.Shares;
 					break;
 				case "currency":
 					return hasYear ? company.Currency : null;
 				case "fye":
 					return hasYear ? ServerDate(company.FiscalYearEnd(year)) : null;
 				case "year":
-					if (hasYear && company.Years[year].TryGetValue(field.Id, out double reported))
-						amount = reported;
+					amount = hasYear ? Figure(company, year, field) : null;
 					break;
 				case "estimate":
-					if (hasYear && company.Estimates[year].TryGetValue(field.Id, out List<double> estimates) && estimates.Count > 0)
+					if (hasYear && company.Estimates[year].TryGetValue(field.Source, out List<double> estimates) && estimates.Count > 0)
 						amount = estimates.Average();
 					break;
 				case "margin":
-					if (hasYear && company.Years[year].TryGetValue("10001", out double sales) && company.Years[year].TryGetValue("10003", out double income) && sales != 0)
-						amount = Math.Round(100 * income / sales, 2);
+					double? sales = hasYear ? Figure(company, year, FindField("10001")) : null, income = hasYear ? Figure(company, year, FindField("10003")) : null;
+					if (sales != null && income != null && sales != 0)
+						amount = Math.Round(100 * income.Value / sales.Value, 2);
 					break;
 				case "closefye":
 				case "closefyedate":
-					Price price = hasYear && company.FiscalYearEnd(year) <= DateTime.Today ? company.Quotes.OnOrBefore(company.FiscalYearEnd(year), backDays) : null;
+					KeyValuePair<DateTime, double>? price = hasYear && company.FiscalYearEnd(year) <= DateTime.Today ? Close(company, company.FiscalYearEnd(year), backDays) : null;
 					if (field.Kind == "closefyedate")
-						return price == null ? null : ServerDate(price.Date);
-					amount = price?.Close;
+						return price == null ? null : ServerDate(price.Value.Key);
+					amount = price?.Value;
 					break;
 			}
 			return amount == null ? null : (object)(amount.Value / (field.Scale == 0 ? 1 : field.Scale));
+		}
+
+		/// <summary>A reported figure of the year: the web API's (the field's source) or the portal's own.</summary>
+		private double? Figure(Company company, int year, FieldDef field)
+		{
+			Dictionary<string, double> figures = field.Source != null ? company.Years[year] : Companies[company.Code].Years.TryGetValue(year, out var own) ? own : null;
+			return figures != null && figures.TryGetValue(field.Source ?? field.Id, out double value) ? value : (double?)null;
+		}
+
+		/// <summary>The close of the day, or of the last weekday before it (at most backDays before when backDays is set), with its day.</summary>
+		private KeyValuePair<DateTime, double>? Close(Company company, DateTime day, int backDays)
+		{
+			KeyValuePair<DateTime, double>? close = Web.CompanySeries(company, false).OnOrBefore(day);
+			return close != null && (backDays <= 0 || (day - close.Value.Key).Days <= backDays) ? close : null;
 		}
 
 		/// <summary>A day as the portal writes it: 31-DEC-24.</summary>
@@ -126,44 +122,15 @@ namespace AnalyticsPortal
 		}
 
 		/// <summary>
-		/// The weekday levels of an index: base times its members' closes in the index currency,
-		/// over the same sum on the base date, while every member has a close.
-		/// </summary>
-		public List<Price> IndexLevels(IndexDef index, DateTime from, DateTime to)
-		{
-			List<Company> members = index.Members.Select(FindCompany).ToList();
-			Func<DateTime, double?> sum = day =>
-			{
-				double total = 0;
-				foreach (Company c in members)
-				{
-					Price p = c.Quotes.On(day);
-					if (p == null)
-						return null;
-					total += p.Close * Rate(c.QuoteCurrency, index.Currency);
-				}
-				return total;
-			};
-			double? baseSum = sum(index.BaseDate);
-			var levels = new List<Price>();
-			for (DateTime day = from; day <= to && baseSum != null; day = day.AddDays(1))
-			{
-				double? total = sum(day);
-				if (total != null)
-					levels.Add(new Price { Date = day, Close = Math.Round(total.Value * index.Base / baseSum.Value, 2) });
-			}
-			return levels;
-		}
-
-		/// <summary>
 		/// How well a company answers a search, from 0 to 1: 1 when the text is its code, ISIN,
 		/// ticker, RIC, SEDOL or name; else the part of the text's words that begin a word of its name,
 		/// weighed by the part of its name that they cover.
 		/// </summary>
-		public static double Match(Company company, string text)
+		public double Match(Company company, string text)
 		{
 			text = text.Trim();
-			if (new[] { company.Code, company.Isin, company.Ticker, company.Ric, company.Sedol, company.Name }.Any(code => Same(code, text)))
+			Listing listing = Companies[company.Code];
+			if (new[] { company.Code, company.Isin, company.Ticker, listing.Ric, listing.Sedol, company.Name }.Any(code => DataSet.Same(code, text)))
 				return 1;
 			string[] words = Words(text), name = Words(company.Name);
 			if (words.Length == 0)
@@ -176,17 +143,13 @@ namespace AnalyticsPortal
 		{
 			return text.Split(new[] { ' ', '-', ',', '.', '&' }, StringSplitOptions.RemoveEmptyEntries);
 		}
-
-		public static bool Same(string a, string b)
-		{
-			return string.Equals(a?.Trim(), b?.Trim(), StringComparison.OrdinalIgnoreCase);
-		}
 	}
 
 	internal class FieldDef
 	{
 		public string Id { get; set; }
 		public string Kind { get; set; }
+		public string Source { get; set; }
 		public double Scale { get; set; }
 		public string Provider { get; set; } = "IN";
 		public bool Estimates { get; set; }
@@ -195,134 +158,23 @@ namespace AnalyticsPortal
 		public bool Yearly => Kind != "info" && Kind != "close" && Kind != "marketcap";
 	}
 
-	internal class User
+	/// <summary>The sources of fields a user may see, and what the portal tells FenraLin of the user's licence.</summary>
+	internal class Licence
 	{
-		public string Name { get; set; }
-		public string Password { get; set; }
-		public string TerminalToken { get; set; }
 		public List<string> Sources { get; set; }
 		public Dictionary<string, string> Profile { get; set; }
-
-		public bool MayUse(FieldDef field)
-		{
-			return Sources.Contains(field.Provider);
-		}
 	}
 
-	internal class Company
+	/// <summary>What the portal holds of a company beside the web API's data.</summary>
+	internal class Listing
 	{
-		public string Code { get; set; }
-		public string Isin { get; set; }
-		public string Ticker { get; set; }
 		public string Ric { get; set; }
 		public string Sedol { get; set; }
-		public bool Active { get; set; }
-		public string Template { get; set; }
 		public string Sector { get; set; }
 		public string SubSector { get; set; }
 		public string Web { get; set; }
-		public string Summary { get; set; }
-		public string Fye { get; set; }
-		public long Shares { get; set; }
-		public Quotes Quotes { get; set; }
-		public Dictionary<string, string> Info { get; set; }
-		public Dictionary<int, Dictionary<string, double>> Years { get; set; }
-		public Dictionary<int, Dictionary<string, List<double>>> Estimates { get; set; }
-
-		public string Name => Info["20002"];
-		public string Country => Info["11610"];
-		public string Currency => Info["12203"];
-		public string QuoteCurrency => Info["11821"];
-
-		public DateTime FiscalYearEnd(int year)
-		{
-			return DateTime.ParseExact(year.ToString("0000") + "-" + Fye, "yyyy-MM-dd", CultureInfo.InvariantCulture);
-		}
-	}
-
-	internal class Price
-	{
-		public DateTime Date { get; set; }
-		public double? Open { get; set; }
-		public double? High { get; set; }
-		public double? Low { get; set; }
-		public double Close { get; set; }
-		public long? Volume { get; set; }
-	}
-
-	/// <summary>
-	/// Weekday prices from From (to To, or today): for the n-th weekday, close = start + step*n +
-	/// swing*((3n mod 7) - 3)/3, open = the previous close (start on the first day), high and low
-	/// half a swing beyond them, volume = volume*(1 + (5n mod 9)/10).
-	/// </summary>
-	internal class Quotes
-	{
-		public DateTime From { get; set; }
-		public DateTime? To { get; set; }
-		public double Start { get; set; }
-		public double Step { get; set; }
-		public double Swing { get; set; }
 		public long Volume { get; set; }
-
-		public Price On(DateTime day)
-		{
-			if (day < From || day > (To ?? DateTime.Today) || day > DateTime.Today || day.DayOfWeek == DayOfWeek.Saturday || day.DayOfWeek == DayOfWeek.Sunday)
-				return null;
-			int n = Weekdays(From, day);
-			double close = Close(n), open = n == 0 ? Start : Close(n - 1);
-			return new Price
-			{
-				Date = day, Open = open, Close = close, High = Math.Round(Math.Max(open, close) + Swing / 2, 2),
-				Low = Math.Round(Math.Min(open, close) - Swing / 2, 2), Volume = (long)(Volume * (1 + (5 * n % 9) / 10.0))
-			};
-		}
-
-		/// <summary>The price of the day, or of the last weekday before it (at most backDays before when backDays is set).</summary>
-		public Price OnOrBefore(DateTime day, int backDays)
-		{
-			for (DateTime d = day.Date; d >= From && (backDays <= 0 || (day - d).Days <= backDays); d = d.AddDays(-1))
-			{
-				Price p = On(d);
-				if (p != null)
-					return p;
-			}
-			return null;
-		}
-
-		private double Close(int n)
-		{
-			return Math.Round(Start + Step * n + Swing * ((3 * n % 7) - 3) / 3.0, 2);
-		}
-
-		private static int Weekdays(DateTime from, DateTime to)
-		{
-			int weeks = (to - from).Days / 7, n = weeks * 5;
-			for (DateTime day = from.AddDays(weeks * 7); day < to; day = day.AddDays(1))
-			{
-				if (day.DayOfWeek != DayOfWeek.Saturday && day.DayOfWeek != DayOfWeek.Sunday)
-					n++;
-			}
-			return n;
-		}
-	}
-
-	internal class IndexDef
-	{
-		public string Name { get; set; }
-		public string Description { get; set; }
-		public string Country { get; set; }
-		public string Currency { get; set; }
-		public double Base { get; set; }
-		public DateTime BaseDate { get; set; }
-		public List<string> Members { get; set; }
-	}
-
-	internal class UserList
-	{
-		public string Name { get; set; }
-		public string Owner { get; set; }
-		public DateTime Changed { get; set; }
-		public List<string> Companies { get; set; }
+		public Dictionary<int, Dictionary<string, double>> Years { get; set; }
 	}
 
 	internal class Portfolio

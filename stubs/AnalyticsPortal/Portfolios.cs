@@ -10,6 +10,7 @@
 using System;
 using System.Linq;
 using System.Text;
+using LantetixWebApi;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
@@ -31,7 +32,7 @@ namespace AnalyticsPortal
 				return Json(401, new { error = "Unauthorized" });
 			lock (data.Portfolios)
 			{
-				Portfolio found = data.Portfolios.FirstOrDefault(p => p.Owner == user.Name && PortalData.Same(p.List, name));
+				Portfolio found = data.Portfolios.FirstOrDefault(p => p.Owner == user.Name && DataSet.Same(p.List, name));
 				switch (method)
 				{
 					case "GET" when name == null:
@@ -57,7 +58,7 @@ namespace AnalyticsPortal
 						string list = (string)request?["list"];
 						if (string.IsNullOrWhiteSpace(list) || string.IsNullOrWhiteSpace((string)request["currency"]))
 							return Json(400, new { error = "md_save_user_list_request needs a list and a currency" });
-						Portfolio existing = data.Portfolios.FirstOrDefault(p => p.Owner == user.Name && PortalData.Same(p.List, list));
+						Portfolio existing = data.Portfolios.FirstOrDefault(p => p.Owner == user.Name && DataSet.Same(p.List, list));
 						if (method == "POST" && existing != null)
 							return Json(409, new { error = "Portfolio [" + list + "] exists" });
 						if (method == "PUT" && existing == null)
@@ -90,7 +91,7 @@ namespace AnalyticsPortal
 			{
 				return null;
 			}
-			return pair.Length == 2 ? data.Users.FirstOrDefault(u => PortalData.Same(u.Name, pair[0]) && u.Password == pair[1]) : null;
+			return pair.Length == 2 ? data.Web.Users.FirstOrDefault(u => DataSet.Same(u.Name, pair[0]) && u.Password == pair[1]) : null;
 		}
 
 		private static JObject Content(Portfolio p)

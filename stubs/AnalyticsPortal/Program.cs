@@ -6,15 +6,17 @@
 // The portal's pages answer as FenraLin reads them (Mod_WebQuery.GetDataFromServer and
 // ModCookieWebClientOld.ParseResponse): an HTML table whose rows and cells FenraLin takes as an
 // array, or a text (JSON) that it takes whole. Portal.cs answers the portal's pages under /app/,
-// Portfolios.cs the portfolio service under /portfolio, from the data set portal-data.json
-// (PortalData.cs). A sign-in (xlconnection.jsp) opens a session, kept in the JSESSIONID cookie, and
-// ends the one it is made in; the pages of data answer "-1 | Not connected" without one.
+// Portfolios.cs the portfolio service under /portfolio, from the data sets webapi-data.json and
+// portal-data.json (PortalData.cs). A sign-in (xlconnection.jsp) opens a session, kept in the
+// JSESSIONID cookie, and ends the one it is made in; the pages of data answer "-1 | Not connected"
+// without one.
 using System;
 using System.Collections.Concurrent;
 using System.IO;
 using System.Net;
 using System.Text;
 using System.Threading;
+using LantetixWebApi;
 
 namespace AnalyticsPortal
 {
@@ -33,7 +35,7 @@ namespace AnalyticsPortal
 				Console.Error.WriteLine("usage: mono LantetixAnalyticsPortal.exe <port>");
 				return 2;
 			}
-			PortalData data = PortalData.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "portal-data.json"));
+			PortalData data = PortalData.Load(AppDomain.CurrentDomain.BaseDirectory);
 			portal = new Portal(data);
 			portfolios = new Portfolios(data);
 

@@ -43,6 +43,18 @@ namespace LantetixWebApi
             return Zones != null && Zones.TryGetValue(company.Country, out string zone) ? zone : company.Country;
         }
 
+        /// <summary>
+        /// The active companies of the company's template (its kind of business) but itself, in its
+        /// country (ByCountry), its zone (ByZone) or anywhere (any other scope).
+        /// </summary>
+        public IEnumerable<Company> Peers(Company company, string scope)
+        {
+            Func<Company, bool> near = Same("ByCountry", scope) ? c => c.Country == company.Country
+                : Same("ByZone", scope) ? c => ZoneOf(c) == ZoneOf(company)
+                : (Func<Company, bool>)(c => true);
+            return Companies.Where(c => c != company && c.Active && c.Template == company.Template && near(c));
+        }
+
         public IndexDef FindIndex(string name)
         {
             return Indexes.FirstOrDefault(i => Same(i.Name, name));
@@ -379,7 +391,7 @@ namespace LantetixWebApi
         /// <summary>
         /// The weekdays from one day (included) to another (excluded).
         /// </summary>
-        private static int Weekdays(DateTime from, DateTime to)
+        public static int Weekdays(DateTime from, DateTime to)
         {
             int weeks = (to - from).Days / 7;
             int n = weeks * 5;

@@ -179,11 +179,9 @@ namespace LantetixWebApi
             string code = call.Get("CompanyCode");
             Company company = data.FindCompany(code) ?? throw new ApiError(404, 3001, "Invalid Company Code [" + code + "]");
             string type = call.Get("PeerType") ?? "Generic";
-            Func<Company, bool> near = DataSet.Same("ByCountry", type) ? c => c.Country == company.Country
-                : DataSet.Same("ByZone", type) ? c => data.ZoneOf(c) == data.ZoneOf(company)
-                : DataSet.Same("Generic", type) ? (Func<Company, bool>)(c => true)
-                : throw new ApiError(400, 3030, "AdvParam : Invalid parameter [PeerType]");
-            return new { data = data.Companies.Where(c => c != company && c.Active && c.Template == company.Template && near(c)).Select(Peer).ToList() };
+            if (!new[] { "ByCountry", "ByZone", "Generic" }.Any(t => DataSet.Same(t, type)))
+                throw new ApiError(400, 3030, "AdvParam : Invalid parameter [PeerType]");
+            return new { data = data.Peers(company, type).Select(Peer).ToList() };
         }
 
         /// <summary>
