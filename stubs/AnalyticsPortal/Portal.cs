@@ -6,7 +6,7 @@
 //   sembis?cmd=sid     a new request set (sid); set: its fields (f) and companies (c, a user list pg,
 //                      an index or sector idx, or the peers of c: dpg1 international, dpg3 regional,
 //                      dpg4 domestic); export: its data (see Export); getlist: the peers of dpgN;
-//                      timeseries: a company's or an index's prices as JSON
+//                      timeseries: the series of a company, an index or a currency (see TimeSeries)
 //   magic?id=...       the user's lists and their companies, index and sector constituents
 //   api_internal       the same lists as JSON (mcstotal, mcsdataresults), for FenraLin's connection mode 4
 //   xlsearch.jsp       companies matching a text, best first
@@ -239,18 +239,29 @@ namespace AnalyticsPortal
 		}
 
 		/// <summary>
-		/// cmd=timeseries: the prices of a company (type C, or S by its ISIN, ticker or RIC) or the
-		/// levels of an index (type I) from beg to end, the last of each week, month or year for freq W,
-		/// M or Y, in the currency cur; views Q... give the quotes, M... the market capitalisation.
+		/// cmd=timeseries: the series of a company (type C, or S by its ISIN, ticker or RIC), of an index
+		/// (type I) or of a currency (type R, view FXH: its value in USD) from beg to end, the last of
+		/// each week, month or year for freq W, M or Y, in the currency cur. The quotes (views Q...) and
+		/// the currency come as JSON, a company's other views as a table (see Rows) that begins, with
+		/// mcache=yes, with the row 20000 | code | name | currency.
 		/// </summary>
 		private Reply TimeSeries(NameValueCollection q)
 		{
-			string code = q["code"] ?? "", view = (q["view"] ?? "Q").ToUpperInvariant();
+			string code = q["code"] ?? "", view = (q["view"] ?? "QSA").ToUpperInvariant();
 			DateTime begin = Day(q["beg"]) ?? DateTime.MinValue, end = Day(q["end"]) ?? DateTime.Today;
 			Series series;
 			Company company = null;
 			string name, currency;
-			if (q["type"] == "I")
+			if (q["type"] == "R")
+			{
+				CurrencyRate fx = view == "FXH" ? data.Web.FindCurrency(code) : null;
+				if (fx == null)
+					return Table(Row(-1, "Unknown currency [" + code + "]"));
+				series = new Series(data.Web.Companies.Min(c => c.Quotes.From), DateTime.Today, day => data.Web.Rate(fx.Code, "USD"));
+				name = fx.Code;
+				currency = "USD";
+			}
+			else if (q["type"] == "I")
 			{
 				IndexDef index = data.Web.FindIndex(code);
 				if (index == null)
@@ -264,26 +275,126 @@ namespace AnalyticsPortal
 				company = data.Web.Companies.FirstOrDefault(c => new[] { c.Code, c.Isin, c.Ticker, data.Companies[c.Code].Ric }.Any(k => DataSet.Same(k, code)));
 				if (company == null)
 					return Table(Row(-1, "Unknown company [" + code + "]"));
-				if (view[0] != 'Q' && view[0] != 'M')
-					return Table(Row(-1, "Unknown view [" + view + "]"));
-				series = data.Web.CompanySeries(company, view[0] == 'M');
+				series = data.Web.CompanySeries(company, view == "MSNA");
 				name = company.Name;
-				currency = company.QuoteCurrency;
+				// Dividends and estimates are in the reporting currency, prices in the quote currency.
+				currency = view[0] == 'D' || view.EndsWith("ESA") || view.EndsWith("EFA") ? company.Currency : company.QuoteCurrency;
 			}
+			if (view[0] != 'Q' && view != "FXH" && company == null)
+				return Table(Row(-1, "Unknown view [" + view + "]"));
 			string wanted = q["cur"] ?? currency;
 			if (data.Web.FindCurrency(wanted) == null)
 				return Table(Row(-1, "Unknown currency [" + wanted + "]"));
 			double rate = data.Web.Rate(currency, wanted);
 			string freq = (q["freq"] ?? "D").ToUpperInvariant();
 			string frequency = freq == "W" ? "Weekly" : freq == "M" ? "Monthly" : freq == "Y" ? "Yearly" : "Daily";
-			var prices = series.Between(begin, end, frequency).Select(p => Price(view[0] == 'Q' ? company : null, series, p, rate)).ToList();
-			string json = JsonConvert.SerializeObject(new { companyCode = code, name, currencyOriginal = currency, currencyRequired = q["cur"], prices });
-			return new Reply(200, "application/json", json);
+			if (view[0] == 'Q' || view == "FXH")
+			{
+				var prices = series.Between(begin, end, frequency).Select(p => Price(company, series, p, rate)).ToList();
+				string json = JsonConvert.SerializeObject(new { companyCode = code, name, currencyOriginal = currency, currencyRequired = q["cur"], prices });
+				return new Reply(200, "application/json", json);
+			}
+			// DSNA gives the rate to the asked currency in a column of its own, which FenraLin applies.
+			bool rateColumn = view == "DSNA" && q["cur"] != null;
+			List<object[]> rows = Rows(company, view, series, begin, end, frequency, rate, rateColumn);
+			if (rows == null)
+				return Table(Row(-1, "Unknown view [" + view + "]"));
+			string shown = rateColumn ? currency : wanted;
+			if (view != "ETB")
+				rows = rows.Select(r => r.Append(shown).ToArray()).ToList();
+			// FenraLin's table reader (ClsHtmlParser) sizes the table by its last row: no wider row may come first.
+			if (q["mcache"] == "yes" && (rows.Count == 0 || rows[0].Length >= 4))
+				rows.Insert(0, Row(20000, company.Code, name, shown));
+			return Table(rows);
+		}
+
+		/// <summary>
+		/// The rows of a company's view: one a day of the grid (the weekdays of its quotes; for views
+		/// D... the ex-dates of its dividends), the last of each period, each the day (yyyyMMdd) then the
+		/// columns of FenraLin's ClsTimeSeries layout for the view, empty where the data sets hold
+		/// nothing for them; amounts times rate, but for DSNA with a rate column. Null for another view.
+		///   MSNA       close times shares
+		///   DSA, DFA   the dividend per share (10021) of a fiscal year, ex on the first weekday three
+		///              months after its end; DSNA: the dividend, the adjustment factor 1, the rate
+		///   ESA, RESA  the analysts' estimates of EPS for the first fiscal year with estimates that
+		///              ends after the day: mean, median, high, low, count, standard deviation
+		///   EFA, REFA  the same six for EPS, sales and net income
+		///   TSA, TFA   the mean of the analysts' target prices for the first fiscal year with targets
+		///              that ends after the day; TFA: then the same six
+		///   ETB        the E, S and G scores of the day's year
+		/// </summary>
+		private List<object[]> Rows(Company company, string view, Series series, DateTime begin, DateTime end, string frequency, double rate, bool rateColumn)
+		{
+			Func<DateTime, double, object[]> cells;
+			switch (view)
+			{
+				case "MSNA":
+					cells = (day, cap) => Row(Convert(cap, rate), null, null);
+					break;
+				case "DSA":
+				case "DFA":
+				case "DSNA":
+					FieldDef dps = data.FindField("10021");
+					series = new Series(series.First, series.Last, day => company.Years.Keys.Where(y => ExDate(company, y) == day).Select(y => data.Figure(company, y, dps)).FirstOrDefault());
+					cells = (day, dividend) => view == "DSA" ? Row(Convert(dividend, rate)) : view == "DFA" ? Row(Convert(dividend, rate), null, null, null, null, null)
+						: rateColumn ? Row(dividend, 1, rate) : Row(dividend, 1);
+					break;
+				case "ESA":
+				case "RESA":
+				case "EFA":
+				case "REFA":
+					string[] figures = view.EndsWith("ESA") ? new[] { "EPS" } : new[] { "EPS", "SALES", "NETINCOME" };
+					cells = (day, close) =>
+					{
+						Dictionary<string, List<double>> estimates = Ahead(company.Estimates, company, day);
+						return estimates == null ? null : figures.SelectMany(f => Statistics(estimates.TryGetValue(f, out var list) ? list : null, rate))
+							.Concat(new object[figures.Length == 1 ? 0 : 8]).ToArray();
+					};
+					break;
+				case "TSA":
+				case "TFA":
+					cells = (day, close) =>
+					{
+						List<double> targets = Ahead(data.Companies[company.Code].Targets, company, day);
+						return targets == null ? null : new object[] { Convert(targets.Average(), rate) }.Concat(view == "TFA" ? Statistics(targets, rate) : new object[0]).ToArray();
+					};
+					break;
+				case "ETB":
+					cells = (day, close) => company.Esg.TryGetValue(day.Year, out var scores) ? Row(scores["E"], scores["S"], scores["G"], null, null, null, null) : null;
+					break;
+				default:
+					return null;
+			}
+			return series.Between(begin, end, frequency).Select(p => cells(p.Key, p.Value)?.Prepend(p.Key.ToString("yyyyMMdd")).ToArray()).Where(r => r != null).ToList();
+		}
+
+		/// <summary>The first weekday three months after the end of the fiscal year.</summary>
+		private static DateTime ExDate(Company company, int year)
+		{
+			DateTime day = company.FiscalYearEnd(year).AddMonths(3);
+			while (!Quotes.IsWeekday(day))
+				day = day.AddDays(1);
+			return day;
+		}
+
+		/// <summary>The figures of the first fiscal year that ends after the day; null if none.</summary>
+		private static T Ahead<T>(Dictionary<int, T> byYear, Company company, DateTime day) where T : class
+		{
+			return byYear?.Where(y => company.FiscalYearEnd(y.Key) > day).OrderBy(y => y.Key).Select(y => y.Value).FirstOrDefault();
+		}
+
+		/// <summary>Mean, median, high, low, count and standard deviation, amounts times rate; empty cells without values.</summary>
+		private static object[] Statistics(List<double> values, double rate)
+		{
+			if (values == null || values.Count == 0)
+				return new object[6];
+			Dictionary<string, double> s = Company.Statistics(values);
+			return Row(Convert(s["MEAN"], rate), Convert(s["MEDIAN"], rate), Convert(s["HIGH"], rate), Convert(s["LOW"], rate), values.Count, Convert(s["STDDEV"], rate));
 		}
 
 		/// <summary>
 		/// A day's price: its close and, for a company's quotes, the open (the previous close), high
-		/// and low half a swing beyond them, and the volume (see portal-data.json).
+		/// and low half a swing beyond them, the volume (see portal-data.json) and the rate applied.
 		/// </summary>
 		private object Price(Company company, Series series, KeyValuePair<DateTime, double> close, double rate)
 		{
@@ -297,7 +408,7 @@ namespace AnalyticsPortal
 			{
 				date, open = Convert(open, rate), high = Convert(Math.Round(Math.Max(open, close.Value) + quotes.Swing / 2, 2), rate),
 				low = Convert(Math.Round(Math.Min(open, close.Value) - quotes.Swing / 2, 2), rate), close = Convert(close.Value, rate),
-				volume = (long)(data.Companies[company.Code].Volume * (1 + (5 * n % 9) / 10.0))
+				volume = (long)(data.Companies[company.Code].Volume * (1 + (5 * n % 9) / 10.0)), currencyRate = rate
 			};
 		}
 

@@ -3,9 +3,9 @@
 // currencies, companies with their quotes, figures and estimates, indexes, user lists, zones) and
 // what is the portal's own, read from portal-data.json (both shipped beside
 // LantetixAnalyticsPortal.exe): FenraLin's dictionary fields and how each is computed, the users'
-// licences, sectors, the companies' other codes and figures, the portfolio service's feeds and
-// portfolios. From them alone it computes a field's value for a company and a year and the text
-// search of companies.
+// licences, sectors, the companies' other codes, figures and target prices, the portfolio
+// service's portfolios. From them alone it computes a field's value for a company and a year and
+// the text search of companies.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -102,7 +102,7 @@ namespace AnalyticsPortal
 		}
 
 		/// <summary>A reported figure of the year: the web API's (the field's source) or the portal's own.</summary>
-		private double? Figure(Company company, int year, FieldDef field)
+		public double? Figure(Company company, int year, FieldDef field)
 		{
 			Dictionary<string, double> figures = field.Source != null ? company.Years[year] : Companies[company.Code].Years.TryGetValue(year, out var own) ? own : null;
 			return figures != null && figures.TryGetValue(field.Source ?? field.Id, out double value) ? value : (double?)null;
@@ -175,6 +175,7 @@ namespace AnalyticsPortal
 		public string Web { get; set; }
 		public long Volume { get; set; }
 		public Dictionary<int, Dictionary<string, double>> Years { get; set; }
+		public Dictionary<int, List<double>> Targets { get; set; }
 	}
 
 	internal class Portfolio

@@ -113,27 +113,28 @@ Public Class TimeSeriesJobTests
     ''' <summary>
     ''' As ClsJob.MainTSThread: the job's options, its codes and the data of each series; its OutputWrite
     ''' stops here at ModCommon.setSeparator (WPF), behind which each series of a vertical table writes
-    ''' its rows, newest first.
+    ''' its rows, newest first: the weekly quotes, then each other data type of two companies.
     ''' </summary>
     <Fact>
-    Public Sub TimeSeriesJobLoadsWeeklyQuotesAndWritesTheirRows()
+    Public Sub TimeSeriesJobLoadsWeeklyQuotesAndEachDataTypeAndWritesTheirRows()
         ' The HTTP client's connection mode and a session, as the settings and the sign-in give them.
         ModInit.UserProfile.ConnectionMode = 4
         Dim profile As Object = Nothing
         Assert.Equal(0, ModCookieWebClientOld.WebLogin(ModInit.UserProfile.RootUrl & "xlconnection.jsp?username=demo&password=demo123&version=x_4", profile))
 
         Dim job As New ClsJob(0, "TS")
-        job.myOptionString = "Lantetix Analytics Time Series" & vbCrLf & "Data Type:<QSA>" & vbCrLf & "Start Period:<20240102>" & vbCrLf &
-            "End Period:<20240131>" & vbCrLf & "Frequency:<Weekly>" & vbCrLf & "Currency:<LOCAL>" & vbCrLf & "Layout:<Vertical>" & vbCrLf
-        job.EfCodeList.Add("C1001EF")
         job.Outputfile = IO.Path.GetTempFileName()
-
-        Dim ts As New ClsTimeSeries(job)
-        ts.SetOption(job.myOptionString)
-        ts.SetEfCode(job.EfCodeList)
-        ts.GetData()
-
-        Dim quotes As TSQuotes = ts.ColOneTS(1)
+        Dim run = Function(model As String, period As String, frequency As String) As ClsTimeSeries
+                      job.myOptionString = "Lantetix Analytics Time Series" & vbCrLf & "Data Type:<" & model & ">" & vbCrLf & period &
+                          "Frequency:<" & frequency & ">" & vbCrLf & "Currency:<LOCAL>" & vbCrLf & "Layout:<Vertical>" & vbCrLf
+                      Dim ts As New ClsTimeSeries(job)
+                      ts.SetOption(job.myOptionString)
+                      ts.SetEfCode(job.EfCodeList)
+                      ts.GetData()
+                      Return ts
+                  End Function
+        job.EfCodeList.Add("C1001EF")
+        Dim quotes As TSQuotes = run("QSA", "Start Period:<20240102>" & vbCrLf & "End Period:<20240131>" & vbCrLf, "Weekly").ColOneTS(1)
         Assert.False(quotes.IsDataComError)
         Assert.Equal("Lantetix Holdings plc", quotes.TSName)
         Assert.Equal("GBP", quotes.OriginalTSCurrency)
@@ -144,6 +145,26 @@ Public Class TimeSeriesJobTests
         Dim expected = quotes.Prices.AsEnumerable().Reverse().Select(Function(p) "Lantetix Holdings plc@" & p.Date.ToString("yyyyMMdd") & "@" &
             p.Close.Value.ToString(Globalization.CultureInfo.InvariantCulture) & "@GBP").ToArray()
         Assert.Equal(expected, IO.File.ReadAllLines(job.Outputfile))
+
+        ' Each other data type of the wizard, monthly over half a year, on two companies: the newest row of
+        ' each holds its day and its own first value, in the columns of its layout.
+        job.EfCodeList.Add("C1002EF")
+        Dim newest As New Dictionary(Of String, String()) From {
+            {"MSNA", {"20250630@11296500000", "20250630@7840000000"}}, {"DSA DSNA DFA", {"20250331@0.24", "20250630@0.098"}},
+            {"ESA EFA", {"20250630@0.6975", "20250630@0.1797"}}, {"TSA TFA", {"20250630@15.375", "20250630@6.1333"}}, {"ETB", {"20250630@69", "20250630@76"}}}
+        For Each group In newest
+            For Each dataType In group.Key.Split(" "c)
+                Dim ts = run(dataType, "Start Period:<20250101>" & vbCrLf & "End Period:<20250630>" & vbCrLf, "Monthly")
+                For i = 1 To 2
+                    Dim oneTs As ClsOneTS = ts.ColOneTS(i)
+                    IO.File.WriteAllText(job.Outputfile, "")
+                    oneTs.WriteVerticalTs(job.Outputfile)
+                    Dim cells = IO.File.ReadLines(job.Outputfile).First().Split("@"c)
+                    Assert.Equal(group.Value(i - 1), cells(1) & "@" & cells(2))
+                    Assert.Equal(oneTs.TSmy1Title.Length + 1, cells.Length)
+                Next
+            Next
+        Next
         IO.File.Delete(job.Outputfile)
     End Sub
 
