@@ -4,8 +4,8 @@
 // what is the portal's own, read from portal-data.json (both shipped beside
 // LantetixAnalyticsPortal.exe): FenraLin's dictionary fields and how each is computed, the users'
 // licences, sectors, the companies' other codes, figures and target prices, the portfolio
-// service's portfolios. From them alone it computes a field's value for a company and a year and
-// the text search of companies.
+// service's feeds and portfolios. From them alone it computes a field's value for a company and a
+// year and the text search of companies.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -25,6 +25,7 @@ namespace AnalyticsPortal
 		public Dictionary<string, Licence> Users { get; set; }
 		public List<IndexDef> Sectors { get; set; }
 		public Dictionary<string, Listing> Companies { get; set; }
+		public Dictionary<int, string> Feeds { get; set; }
 		public List<Portfolio> Portfolios { get; set; }
 
 		/// <summary>The data files webapi-data.json and portal-data.json of the folder.</summary>

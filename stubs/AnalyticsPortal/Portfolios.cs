@@ -2,7 +2,8 @@
 // Program.cs), at /portfolio, with Basic authentication by a user and password of the data set (the
 // terminal's login that FenraLin keeps as lantetixLogin and lantetixPwd):
 //   GET                the user's portfolios: {"md_list_all_response": [{list, description}]}
-//   GET ?list=name     one portfolio: {"md_get_user_list_response": {list, currency, positions, cash, other}}
+//   GET ?list=name     one portfolio: {"md_get_user_list_response": {list, currency, positions, cash, other}},
+//                      each position's instrument with its type (see Content)
 //   POST               a new portfolio, the body {"md_save_user_list_request": {list, currency, positions, cash, other}}
 //   PUT                the same body, replacing a portfolio of that name
 //   DELETE ?list=name  removes a portfolio
@@ -94,9 +95,19 @@ namespace AnalyticsPortal
 			return pair.Length == 2 ? data.Web.Users.FirstOrDefault(u => DataSet.Same(u.Name, pair[0]) && u.Password == pair[1]) : null;
 		}
 
-		private static JObject Content(Portfolio p)
+		/// <summary>
+		/// A portfolio as the service gives it. A position stored without an instrument type takes the
+		/// catalogue's: an instrument (feed code:ticker) that a company of the data set lists is a share.
+		/// </summary>
+		private JObject Content(Portfolio p)
 		{
 			var content = new JObject { ["list"] = p.List, ["currency"] = p.Currency };
+			foreach (JObject instrument in p.Positions?.Select(position => position["instrument"]).OfType<JObject>() ?? Enumerable.Empty<JObject>())
+			{
+				string code = data.Feeds.TryGetValue((int?)instrument["feed"] ?? 0, out string feed) ? feed + ":" + instrument["ticker"] : null;
+				if (instrument["instrument_type"] == null && data.Web.Companies.Any(c => c.InstrumentCodes.Contains(code)))
+					instrument["instrument_type"] = "share";
+			}
 			if (p.Positions != null)
 				content["positions"] = p.Positions;
 			if (p.Cash != null)

@@ -192,6 +192,9 @@ Public Class PortalJobsTests
             Dim upload = JObject.Parse("{""request_data"": ""Pass through"", ""md_save_user_list_request"": {""list"": ""R&D"", ""is_portfolio"": true, ""currency"": ""EUR"", ""positions"": [{""instrument"": {""feed"": 101, ""ticker"": ""AUR""}, ""volume"": 10}]}}")
             Assert.True(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
             Assert.False(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
+            ' Sent without its instrument type, the position comes back with the service's.
+            Dim growth = ClsLantetixPortfolios.GetDetailPortfolio(job, ClsLantetixPortfolios.Get1Portfolio(job, "Growth"))
+            Assert.Equal({"101:AUR", "share", "10"}, {growth(4, 0), growth(4, 1), growth(4, 2)}.Select(Function(cell) cell.ToString()).ToArray())
             Assert.Equal(3, ClsLantetixPortfolios.GetPortfolios().GetLength(0))
             ' A name with "&" is sent encoded.
             Assert.NotNull(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
