@@ -193,8 +193,8 @@ Public Class PortalJobsTests
             Assert.True(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
             Assert.False(ClsLantetixPortfolios.UploadPortfolio(upload).IsSuccessStatusCode)
             ' Sent without its instrument type, the position comes back with the service's.
-            Dim growth = ClsLantetixPortfolios.GetDetailPortfolio(job, ClsLantetixPortfolios.Get1Portfolio(job, "Growth"))
-            Assert.Equal({"101:AUR", "share", "10"}, {growth(4, 0), growth(4, 1), growth(4, 2)}.Select(Function(cell) cell.ToString()).ToArray())
+            Dim uploaded = ClsLantetixPortfolios.GetDetailPortfolio(job, ClsLantetixPortfolios.Get1Portfolio(job, CStr(upload("md_save_user_list_request")("list"))))
+            Assert.Equal({"101:AUR", "share", "10"}, {uploaded(4, 0), uploaded(4, 1), uploaded(4, 2)}.Select(Function(cell) cell.ToString()).ToArray())
             Assert.Equal(3, ClsLantetixPortfolios.GetPortfolios().GetLength(0))
             ' A name with "&" is sent encoded.
             Assert.NotNull(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
