@@ -169,11 +169,7 @@ Public Class ClsFieldInterimData
         ' Indice is the offset of GetInterimValueI: 0 is the latest report, 1 the next to last.
         GetInterimPeriodI = myQR.QrOptions.GetDefaultValue
         sortTabReport()
-        If indice = 0 Then
-            GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(0, LastReport, myQR)
-        Else
-            GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(indice, LastReport, myQR)
-        End If
+        GetInterimPeriodI = clsFieldInterimData_GetLastReportPeriod(indice, LastReport, myQR)
     End Function
 
     ''' <summary>

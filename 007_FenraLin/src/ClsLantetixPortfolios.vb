@@ -98,8 +98,6 @@ Public Class ClsLantetixPortfolios
     ''' <param name="myPortfolioName">Name of the portfolio, url encoded here</param>
     Public Shared Function Get1Portfolio(myJob As ClsJob, myPortfolioName As String) As Object
         Try
-            Dim myEncoder As UTF8Encoding = New UTF8Encoding(True)
-            Dim inputBytes As Byte() = myEncoder.GetBytes(myPortfolioName)
             Dim myEncoded As String = Net.WebUtility.UrlEncode(myPortfolioName)
 
             ServerService()
@@ -364,8 +362,6 @@ Public Class ClsLantetixPortfolios
             ServerService()
             _Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
             _Client.DefaultRequestHeaders.Authorization = GetAuthentificationHeader()
-            Dim myEncoder As UTF8Encoding = New UTF8Encoding(True)
-            Dim inputBytes As Byte() = myEncoder.GetBytes(myPortfolioName)
             Dim myEncoded As String = Net.WebUtility.UrlEncode(myPortfolioName)
 
             ' The response is returned without a status check.
