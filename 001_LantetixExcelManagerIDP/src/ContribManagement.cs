@@ -130,6 +130,9 @@ namespace Lantetix.Excel.Manager.IDP
         {
             lock (ContribQueue)
             {
+                int existing = ContribQueue.IndexOfValue(Elt);
+                if (existing >= 0)
+                    ContribQueue.RemoveAt(existing);
                 DateTime updateTime= Elt.NextUpdateTime;
                 while (ContribQueue.ContainsKey(updateTime))
                 {
