@@ -32,7 +32,6 @@ namespace Lantetix.Excel.Manager.IDP
 
         private static readonly ILog log = LogManager.GetLogger("file");
 
-        private static byte[] _buffer = new byte[65536];
         const int BUFFER_SIZE = 65536;
         public static byte[] msgSeparator = new byte[] { 0x80, 0x81 };
 
@@ -70,14 +69,18 @@ namespace Lantetix.Excel.Manager.IDP
         {
             Socket socket = _serverSocket.EndAccept(AR);
             _clientsSockets.Add(socket);
-            socket.BeginReceive(_buffer, 0, BUFFER_SIZE, SocketFlags.None, new AsyncCallback(ReceiveCallBack), socket);
+            byte[] buffer = new byte[BUFFER_SIZE];
+            socket.BeginReceive(buffer, 0, BUFFER_SIZE, SocketFlags.None, new AsyncCallback(ReceiveCallBack), Tuple.Create(socket, buffer, new List<byte>()));
             _serverSocket.BeginAccept(new AsyncCallback(AcceptCallBack), BUFFER_SIZE);
         }
 
         private static void ReceiveCallBack(IAsyncResult AR)
         {
             int received;
-            Socket socket = (Socket)AR.AsyncState;
+            Tuple<Socket, byte[], List<byte>> state = (Tuple<Socket, byte[], List<byte>>)AR.AsyncState;
+            Socket socket = state.Item1;
+            byte[] buffer = state.Item2;
+            List<byte> pending = state.Item3;
             
             try
             {
@@ -90,11 +93,19 @@ namespace Lantetix.Excel.Manager.IDP
                 return;
             }
 
-            if (received == 0 || _buffer[received-1] != 125)
+            if (received == 0)
                 return;
 
-            byte[] dataBuff = new byte[received];
-            Array.Copy(_buffer, dataBuff, received);
+            for (int k = 0; k < received; k++)
+                pending.Add(buffer[k]);
+            if (pending[pending.Count - 1] != 125)
+            {
+                socket.BeginReceive(buffer, 0, buffer.Length, SocketFlags.None, new AsyncCallback(ReceiveCallBack), state);
+                return;
+            }
+
+            byte[] dataBuff = pending.ToArray();
+            pending.Clear();
 
             string text = Encoding.UTF8.GetString(dataBuff);
             string text2;
@@ -132,7 +143,7 @@ namespace Lantetix.Excel.Manager.IDP
                 else
                     break;
             }
-            socket.BeginReceive(_buffer, 0, _buffer.Length, SocketFlags.None, new AsyncCallback(ReceiveCallBack), socket); 
+            socket.BeginReceive(buffer, 0, buffer.Length, SocketFlags.None, new AsyncCallback(ReceiveCallBack), state); 
         }
 
 
@@ -140,7 +151,14 @@ namespace Lantetix.Excel.Manager.IDP
         {
 
             Socket socket = (Socket)AR.AsyncState;
-            socket.EndSend(AR);
+            try
+            {
+                socket.EndSend(AR);
+            }
+            catch (Exception ex)
+            {
+                log.Debug("SendCallBack", ex);
+            }
         }
 
         public static void SendText(string text, Socket socket)

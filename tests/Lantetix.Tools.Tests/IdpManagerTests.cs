@@ -56,13 +56,19 @@ namespace Lantetix.Tools.Tests
 		}
 
 		// Sends raw text as one write and reads until the given number of JSON objects came back.
-		private static JObject[] Exchange(string text, int replies)
+		private static JObject[] Exchange(string text, int replies, string rest = null)
 		{
 			using (var socket = new TcpClient("127.0.0.1", RegEfFull.GetIDPSocketPort(false)))
 			{
 				NetworkStream stream = socket.GetStream();
 				byte[] bytes = Encoding.UTF8.GetBytes(text);
 				stream.Write(bytes, 0, bytes.Length);
+				if (rest != null)
+				{
+					Thread.Sleep(300);
+					bytes = Encoding.UTF8.GetBytes(rest);
+					stream.Write(bytes, 0, bytes.Length);
+				}
 				var read = new StringBuilder();
 				var buffer = new byte[65536];
 				var found = new System.Collections.Generic.List<JObject>();
@@ -91,13 +97,16 @@ namespace Lantetix.Tools.Tests
 		}
 
 		[Fact]
-		public void BackToBackRequestsInOneWriteAreEachAnswered()
+		public void RequestsInOneWriteOrSplitOverTwoAreEachAnswered()
 		{
 			JObject[] replies = Exchange("{\"query_type\":\"ping\",\"query_id\":901}{\"query_type\":\"code_search\",\"input\":\"lantetix\",\"max_results\":5,\"query_id\":902}", 2);
 			JObject pong = replies.Single(r => (int)r["query_id"] == 901);
 			Assert.NotNull(pong["pong_date"]);
 			JObject search = replies.Single(r => (int)r["query_id"] == 902);
 			Assert.Equal("LTX", (string)search["results"].Single()["symbol"]);
+
+			JObject split = Exchange("{\"query_type\":\"ping\",", 1, "\"query_id\":904}").Single();
+			Assert.Equal(904, (int)split["query_id"]);
 		}
 
 		[Fact]

@@ -51,12 +51,12 @@ namespace Lantetix.Tools.Tests
 		}
 
 		[Fact]
-		public void LocalFileIsMovedIntoTheWatchedFolder()
+		public void LocalFileIsCopiedIntoTheWatchedFolder()
 		{
 			string file = Path.Combine(Path.GetTempPath(), "local-job.json");
 			File.WriteAllText(file, "{\"local\":true}");
 			Assert.Equal("{\"local\":true}", Run("lantetixXL://localfile=" + file + "/"));
-			Assert.False(File.Exists(file));
+			Assert.True(File.Exists(file));
 		}
 
 		[Fact]
