@@ -187,7 +187,10 @@ namespace Lantetix
 			ChainsDataResultAggregator cb;
 			// Replies arriving after the aggregator has delivered and unregistered its references
 			// are ignored here.
-			if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			lock (resultHandlers)
+			{
+				if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			}
 			ChainsDataItems symbolItems = new ChainsDataItems();
 			
 			foreach (DecodeIDS id in decoders)
@@ -272,7 +275,10 @@ namespace Lantetix
 		private void ResponseChainsList(ref LantetixComms.ClientServerHeader header, ref LinkedList<DecodeIDS> decoders)
 		{
 			ChainsDataResultAggregator cb;
-			if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			lock (resultHandlers)
+			{
+				if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			}
 			ChainsDataItems symbolItems = new ChainsDataItems();
 			
 			foreach (DecodeIDS id in decoders)
@@ -405,8 +411,11 @@ namespace Lantetix
 		
 		public void AddRequest(int reqId)
 		{
-			requestIds.Add(reqId);
-			resultHandlers.Add(reqId, this);
+			lock (resultHandlers)
+			{
+				requestIds.Add(reqId);
+				resultHandlers.Add(reqId, this);
+			}
 		}
 		
 		private void Agregate()
@@ -418,9 +427,12 @@ namespace Lantetix
 			
 			// References are removed only after the callback has run, so a reply that arrives
 			// during the callback is still added to the result.
-			foreach(int i in requestIds)
+			lock (resultHandlers)
 			{
-				resultHandlers.Remove(i);
+				foreach(int i in requestIds)
+				{
+					resultHandlers.Remove(i);
+				}
 			}
 		}
 	}
