@@ -188,7 +188,10 @@ namespace Lantetix
 		private void ResponseSymbols(ref LantetixComms.ClientServerHeader header, ref LinkedList<DecodeIDS> decoders)
 		{
 			LookUpResultAggregator cb;
-			if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			lock (resultHandlers)
+			{
+				if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			}
 			
 			GalsatoSymbolLookupItems symbolItems = new GalsatoSymbolLookupItems();
 			
@@ -274,8 +277,11 @@ namespace Lantetix
 		
 		public void AddRequest(int reqId)
 		{
-			requestIds.Add(reqId);
-			resultHandlers.Add(reqId, this);
+			lock (resultHandlers)
+			{
+				requestIds.Add(reqId);
+				resultHandlers.Add(reqId, this);
+			}
 		}
 		
 		private void Agregate()
@@ -283,9 +289,12 @@ namespace Lantetix
 			synchronizer.Wait(waitTime);
 			callback.Invoke(result, userId);
 			
-			foreach(int i in requestIds)
+			lock (resultHandlers)
 			{
-				resultHandlers.Remove(i);
+				foreach(int i in requestIds)
+				{
+					resultHandlers.Remove(i);
+				}
 			}
 		}
 	}
