@@ -65,12 +65,13 @@ namespace Lantetix
                 cb = c;
                 waitTime = timeout;
                 userId = user;
+                new Thread(RespondTimeout) { IsBackground = true }.Start();
             }
 
             private void RespondTimeout()
             {
-                Thread.Sleep(waitTime);
-                cb(-1, null, new HistoryItems(), userId);
+                if (!source.Token.WaitHandle.WaitOne(waitTime))
+                    cb(-1, null, new HistoryItems(), userId);
             }
 
             public void Respond(int feed, string ticker, HistoryItems items)
@@ -152,8 +153,11 @@ namespace Lantetix
         private void ResponseDaily(ref LantetixComms.ClientServerHeader header, ref LinkedList<DecodeIDS> decoders)
         {
             DailyCallbackItem item;
-            if (!dailyCallbacks.TryGetValue(header.refData, out item))
-                return;
+            lock (crit)
+            {
+                if (!dailyCallbacks.TryGetValue(header.refData, out item))
+                    return;
+            }
 
             int respFeed = -1;
             string respTicker="";
@@ -313,10 +317,11 @@ namespace Lantetix
                 }
             }
 
-            // The callback runs before the entry is removed, and neither step happens under the
+            // The callback runs before the entry is removed; the removal happens under the
             // lock used by GetDaily.
             item.Respond(respFeed, respTicker, items);
-            dailyCallbacks.Remove(header.refData);
+            lock (crit)
+                dailyCallbacks.Remove(header.refData);
         }
 
         private void ClientServer(ref LantetixComms.ClientServerHeader header, ref LinkedList<DecodeIDS> decoders)
