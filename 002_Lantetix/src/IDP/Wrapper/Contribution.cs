@@ -69,7 +69,7 @@ namespace Lantetix.IDP.Wrapper
             foreach (System.Collections.Generic.KeyValuePair<int, object> field in data)
             {
                 // A null value throws here; types other than int, long, double, float and string
-                // send nothing and are checked against the previous call's result.
+                // send nothing and fail the set.
                 Type type = field.Value.GetType();
                 if (type.Equals(typeof(int)) || type.Equals(typeof(long)))
                 {
@@ -84,6 +84,10 @@ namespace Lantetix.IDP.Wrapper
                     ptr_symbol = Marshal.StringToCoTaskMemAnsi((string)field.Value);
                     result = LantetixDSDll.IDSContributeSetString(field.Key, ptr_symbol);
                     Marshal.FreeCoTaskMem(ptr_symbol);
+                }
+                else
+                {
+                    result = false;
                 }
                 // On failure the session stays open and nothing is logged or flushed for this
                 // call.
