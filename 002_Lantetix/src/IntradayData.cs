@@ -72,12 +72,13 @@ namespace Lantetix
                 cb = c;
                 waitTime = timeout;
                 userId = user;
+                new Thread(RespondTimeout) { IsBackground = true }.Start();
             }
 
             private void RespondTimeout()
             {
-                Thread.Sleep(waitTime);
-                cb(-1, null, new HistoryItems(), userId);
+                if (!source.Token.WaitHandle.WaitOne(waitTime))
+                    cb(-1, null, new HistoryItems(), userId);
             }
 
             public void Respond(int feed, string ticker, HistoryItems items)
@@ -190,12 +191,15 @@ namespace Lantetix
            ref ClientServerHeader header,
             ref LinkedList<DecodeIDS> decoders)
         {
+            IntraDayCallbackItem intraDayCallback = null;
             try
             {
-                IntraDayCallbackItem intraDayCallback = null;
-                if (!IntraDayCallbacks.TryGetValue(header.refData, out intraDayCallback))
+                lock (crit)
                 {
-                    return;
+                    if (!IntraDayCallbacks.TryGetValue(header.refData, out intraDayCallback))
+                    {
+                        return;
+                    }
                 }
                 int feed = -1;
                 var f = new Feed() { };
@@ -357,12 +361,30 @@ namespace Lantetix
                     }
                 }
 
-                intraDayCallback.Respond(feed, ticker, items);
-                IntraDayCallbacks.Remove(header.refData);
+                lock (crit)
+                {
+                    IntraDayCallbacks.Remove(header.refData);
+                }
+                var responder = intraDayCallback;
+                intraDayCallback = null;
+                responder.Respond(feed, ticker, items);
             }
             catch (Exception)
             {
-
+                if (intraDayCallback != null)
+                {
+                    lock (crit)
+                    {
+                        IntraDayCallbacks.Remove(header.refData);
+                    }
+                    try
+                    {
+                        intraDayCallback.Respond(-1, null, new HistoryItems());
+                    }
+                    catch (Exception)
+                    {
+                    }
+                }
             }
         }
 
