@@ -89,6 +89,8 @@ namespace Lantetix
 			{
 				// Copies the value in native byte order, which is little-endian on the x86 and x64
 				// platforms .NET Framework runs on.
+				if (bufpos + 4 > buf.Length)
+					throw new IndexOutOfRangeException();
 				fixed (byte* bufPtr = &(buf[bufpos])) {
 					*(Int32*)bufPtr = data;
 					bufpos += 4;
@@ -102,6 +104,8 @@ namespace Lantetix
 			buf[bufpos++] = (byte)0x1a;
 			AddIdsInt(8);
 			unsafe {
+				if (bufpos + 8 > buf.Length)
+					throw new IndexOutOfRangeException();
 				fixed (byte* bufPtr = &(buf[bufpos])) {
 					*(Int64*)bufPtr = data;
 					bufpos += 8;
@@ -134,6 +138,8 @@ namespace Lantetix
 			AddIdsInt(tag);
 			buf[bufpos++] = (byte)0x02;
 			unsafe {
+				if (bufpos + 8 > buf.Length)
+					throw new IndexOutOfRangeException();
 				fixed (byte* bufPtr = &(buf[bufpos])) {
 					*(Double*)bufPtr = data;
 					bufpos += 8;
