@@ -129,6 +129,7 @@ namespace Lantetix
 			spoolTimeout = new HashSet<SpoolTimeout>();
 
 			thread = new Thread(Run);
+			thread.IsBackground = true;
 			// Start the polling thread last so that hosts, ps and spoolTimeout already exist when
 			// Run reads them.
 			thread.Start();
