@@ -37,13 +37,17 @@ namespace Lantetix
 			public string feed_description;
 
 			/// <summary>
-			/// Ordering uses sort alone, highest first. Because SortedSet treats items that compare
-			/// as 0 as duplicates, a second hit with an equal sort value is dropped.
+			/// Ordering uses sort, highest first, then feed and symbol, so hits with an equal sort
+			/// value are kept apart in a SortedSet.
 			/// </summary>
 			public int CompareTo(SymbolItem other) 
 			{
 				// Let's decide that a higher sort should be first
-				return this.sort.CompareTo(other.sort) * -1;
+				int c = this.sort.CompareTo(other.sort) * -1;
+				if (c != 0) return c;
+				c = this.feed.CompareTo(other.feed);
+				if (c != 0) return c;
+				return string.CompareOrdinal(this.symbol, other.symbol);
 			}
 		}
 		
@@ -84,12 +88,13 @@ namespace Lantetix
 		{
 			lock(crit)	
 			{
+				ResultAggregator aggregator = null;
 				try
 				{
-					// The exception from GetPsfs is swallowed by the empty catch, so with no
-					// accessible feed the callback is simply never invoked.
+					// When no aggregator could be set up, for example with no accessible feed,
+					// the callback is invoked with an empty result.
 					var psfs = GetPsfs(feedId);
-					var aggregator = new ResultAggregator(cb, psfs.Count, waitTime, query.resultLimit, resultHandlers, userId);
+					aggregator = new ResultAggregator(cb, psfs.Count, waitTime, query.resultLimit, resultHandlers, userId);
 
 					foreach (var kv in psfs)
 					{
@@ -98,7 +103,10 @@ namespace Lantetix
 				}
 				catch(Exception)
 				{
-
+					if (aggregator == null)
+					{
+						cb(new SymbolItems(), userId);
+					}
 				}
 			}
 		}
@@ -193,7 +201,10 @@ namespace Lantetix
 		private void ResponseSymbols(ref LantetixComms.ClientServerHeader header, ref LinkedList<DecodeIDS> decoders)
 		{
 			ResultAggregator cb;
-			if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			lock(resultHandlers)
+			{
+				if (!resultHandlers.TryGetValue(header.refData, out cb)) return;
+			}
 			
 			SymbolItems symbolItems = new SymbolItems();
 			
@@ -299,9 +310,12 @@ namespace Lantetix
 		
 		public void AddResult(SymbolSearch.SymbolItems items, bool isLast)
 		{
-			// Because of SymbolItem.CompareTo, UnionWith drops a hit whose sort value equals one
-			// already stored, even when it comes from another server.
-			result.symbols.UnionWith(items.symbols);
+			// Because of SymbolItem.CompareTo, UnionWith drops only a hit whose sort, feed and
+			// symbol equal one already stored.
+			lock(result)
+			{
+				result.symbols.UnionWith(items.symbols);
+			}
 			if (isLast) 
 			{
 				synchronizer.Signal();
@@ -310,8 +324,11 @@ namespace Lantetix
 		
 		public void AddRequest(int reqId)
 		{
-			requestIds.Add(reqId);
-			resultHandlers.Add(reqId, this);
+			lock(resultHandlers)
+			{
+				requestIds.Add(reqId);
+				resultHandlers.Add(reqId, this);
+			}
 		}
 		
 		private void Agregate()
@@ -321,21 +338,27 @@ namespace Lantetix
 			// The limit is applied again after merging, since each server honours it on its own;
 			// for example, a limit of 10 with three servers can bring up to 30 hits, and the 10
 			// with the highest sort values are kept.
-			if(limit > 0 && result.symbols.Count > 0)
+			lock(result)
 			{
-				SymbolSearch.SymbolItems items = new SymbolSearch.SymbolItems();
-				items.symbols.UnionWith(result.symbols.Take(limit));
-				callback.Invoke(items, userId);
-			}
-			else
-			{
-				callback.Invoke(result, userId);
+				if(limit > 0 && result.symbols.Count > 0)
+				{
+					SymbolSearch.SymbolItems items = new SymbolSearch.SymbolItems();
+					items.symbols.UnionWith(result.symbols.Take(limit));
+					callback.Invoke(items, userId);
+				}
+				else
+				{
+					callback.Invoke(result, userId);
+				}
 			}
 			
 			
-			foreach(int i in requestIds)
+			lock(resultHandlers)
 			{
-				resultHandlers.Remove(i);
+				foreach(int i in requestIds)
+				{
+					resultHandlers.Remove(i);
+				}
 			}
 		}
 	}

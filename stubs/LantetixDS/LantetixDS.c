@@ -754,8 +754,7 @@ static void do_search(const Provider *p, const unsigned char *q, int qlen, Reply
         else if (!strncasecmp(x->ticker, whole, strlen(whole))) score = 700;
         else if (!strncasecmp(x->name, whole, strlen(whole))) score = 500;
         else score = 300;
-        /* distinct sort values: SymbolSearch keeps hits in a set ordered by sort alone */
-        hits[nh].idx = i; hits[nh].sort = score * 1000 + (999 - i % 1000); nh++;
+        hits[nh].idx = i; hits[nh].sort = score; nh++;
     }
     qsort(hits, nh, sizeof *hits, hit_cmp);
     if (limit > 0 && nh > limit) nh = limit;
