@@ -88,9 +88,8 @@ namespace Lantetix.Excel.Common.Business
 				case "REF":
 					return "Reference";
 				default:
-					// Returns null for an unknown code, so the .Name access then throws
-					// NullReferenceException.
-					return getCurrencyItemBycode(codeUp).Name;
+					// Returns null for an unknown code, in which case the code itself is shown.
+					return getCurrencyItemBycode(codeUp)?.Name ?? code;
 			}
 		}
 
