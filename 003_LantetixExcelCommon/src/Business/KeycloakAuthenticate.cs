@@ -53,14 +53,14 @@ namespace Lantetix.Excel.Common.Business
                     // cached token.
                     if (string.IsNullOrEmpty(Access_token)) { getAccessToken(); }
 
-                }
-
-                // Runs the lifetime check and may refresh; the exception is only thrown when no
-                // token could be obtained.
-                if (!CheckTokenLifeTime() && Access_token == null) { throw new Exception("TOKEN REVOKED"); }
-                else
-                {
-                    return Access_token;
+                    // Runs the lifetime check and may refresh; the exception is only thrown when no
+                    // token could be obtained.
+                    CheckTokenLifeTime();
+                    if (Access_token == null) { throw new Exception("TOKEN REVOKED"); }
+                    else
+                    {
+                        return Access_token;
+                    }
                 }
 
             }
@@ -110,9 +110,9 @@ namespace Lantetix.Excel.Common.Business
                     new KeyValuePair<string, string>("grant_type", "password"),
                     new KeyValuePair<string, string>("client_id", "<client-id>")
                 });
-                // Adds to the shared client's default headers on every call, so the Accept list
-                // grows with each request.
-                ServerService.Client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded"));
+                // Adds the Accept header to the shared client's default headers only when it is
+                // not already present.
+                if (!ServerService.Client.DefaultRequestHeaders.Accept.Contains(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded"))) { ServerService.Client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded")); }
                 // Blocks on the async call with .Result; a non-HTTP failure surfaces as an
                 // AggregateException not caught here.
                 ParseResponse(ServerService.Client.PostAsync(keycloak_url_prodution, content).Result);
@@ -140,7 +140,7 @@ namespace Lantetix.Excel.Common.Business
                                 new KeyValuePair<string, string>("refresh_token", Refresh_token),
                                 new KeyValuePair<string, string>("client_id", "<test-client-id>")
                             });
-                ServerService.Client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded"));
+                if (!ServerService.Client.DefaultRequestHeaders.Accept.Contains(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded"))) { ServerService.Client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/x-www-form-urlencoded")); }
                 ParseResponse(ServerService.Client.PostAsync(keycloak_url_prodution, content).Result);
             }
             catch (HttpRequestException e)
