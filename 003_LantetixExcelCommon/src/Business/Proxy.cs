@@ -49,6 +49,15 @@ namespace Lantetix.Excel.Common.Business
             catch (WebException e)
             {
                 log.Info("isProxyUsed", e);
+                HttpWebResponse errorResponse = e.Response as HttpWebResponse;
+                if (errorResponse != null && errorResponse.StatusCode == HttpStatusCode.ProxyAuthenticationRequired)
+                {
+                    proxyUsed = true;
+                }
+                if (e.Response != null)
+                {
+                    e.Response.Close();
+                }
                 return proxyUsed;
             }
             catch (Exception e)
