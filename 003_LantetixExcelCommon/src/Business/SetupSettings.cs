@@ -258,12 +258,13 @@ namespace Lantetix.Excel.Common.Business
 						{
 							found = true;
 							key.DeleteValue(keyName);
+							break;
 						}
 						//we want to remove all open keys
 						else if (keyName.StartsWith("OPEN", StringComparison.InvariantCultureIgnoreCase) && keyName.Length < 7)
 						{
 							string p = key.GetValue(keyName).ToString();
-							if (p.ContainsIgnoreCase(app))
+							if (applications.Any(a => p.ContainsIgnoreCase(a)))
 							{
 								found = true;
 							}
@@ -272,6 +273,7 @@ namespace Lantetix.Excel.Common.Business
 								excelOpenKeys.Add(p);
 							}
 							key.DeleteValue(keyName);
+							break;
 						}
 					}
 				}
