@@ -153,6 +153,8 @@ namespace Lantetix.Excel.Common.IDP
                 return String.Empty;
             if (status == 3)
                 return companyCode;
+            if (feed == null && !string.IsNullOrEmpty(galsato_key))
+                return galsato_key;
             return String.Format("{0}{1}{2}", feedCode, ':', Ticker);
         }
 
