@@ -22,6 +22,7 @@ namespace Lantetix.Excel.Common.Utils
                 BitmapImage bmpImage = new BitmapImage();
 
                 image.Save(ms, ImageFormat.Png);
+                ms.Position = 0;
 
                 bmpImage.BeginInit();
                 bmpImage.StreamSource = ms;
