@@ -79,7 +79,7 @@ namespace Lantetix.Excel.URL.Protocol
                                 }
                                 WriteLog("pathFrom : "+pathfrom);
                                 WriteLog("pathTo : "+pathto);
-                                System.IO.File.Move(pathfrom, pathto);
+                                System.IO.File.Copy(pathfrom, pathto);
                             }
                         }
                         catch (Exception ex) { WriteLog("Error : "+ex.Message + Environment.NewLine +ex.StackTrace); }
