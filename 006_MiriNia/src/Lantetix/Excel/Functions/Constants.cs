@@ -116,7 +116,7 @@ namespace Lantetix.Excel.Functions
         /// </summary>
         public const string ROOT_URL_REPORTING = "https://reports.analytics-portal.example/piwik/reportingObj/ia-function-report.php?user=";
         public const string ROOT_URL_REPORTING_ACTIVITY = "https://reports.analytics-portal.example/piwik/reportingObj/ia-function-report-activity.php?user=";
-        public const string ROOT_URL_REPORTING_CRASH = "http://reports.analytics-portal.example/piwik/reportingObj/addin-crash-report.php?user=";
+        public const string ROOT_URL_REPORTING_CRASH = "https://reports.analytics-portal.example/piwik/reportingObj/addin-crash-report.php?user=";
 
 
         // --------------- YOUTUBE ---------------------
