@@ -163,7 +163,8 @@ namespace MiriNia
             {
                 key = CacheInfArrays.GetKey(inputCode, field.FieldId, myAdvParamStr, periodsList, true);
             }
-            if (callerId == CacheItemCaller.INFGETHIST && custom_field != null && custom_field.IsNotEmpty())
+            if (callerId == CacheItemCaller.INFGETHIST && custom_field != null && custom_field.IsNotEmpty()
+                && (_advParamDictionary != null || _myAdvParamStr.IsEmpty() || JsonWrapper.IsValidJson(_myAdvParamStr)))
             {
                 if (this.advParamDictionary == null || !this.advParamDictionary.ContainsKey("currency"))
                 {
