@@ -53,7 +53,7 @@ namespace MiriNia
         {
             if (fullErase || (DateTime.Now - localCacheStartTime).TotalHours >= CACHE_DURATION_HOURS ||
                 InfGetMatrixCacheValues.Count >= CACHE_MAX_ELEMENT)
-                lock (InfGetMatrixCacheValues)
+                lock (this)
                 {
                     if (fullErase)
                     {
