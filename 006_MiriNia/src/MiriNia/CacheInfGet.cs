@@ -14,7 +14,7 @@ namespace MiriNia
     public class CacheInfGet
     {
         /// <summary>
-        /// Age and size thresholds checked by ClearCache; 8 hours since the last full erase, or
+        /// Age and size thresholds checked by ClearCache; 8 hours since the last erase or eviction, or
         /// 8,000,000 entries.
         /// </summary>
         public const int CACHE_DURATION_HOURS = 8;
@@ -43,11 +43,11 @@ namespace MiriNia
         /// <param name="fullErase">true if total erase wanted</param>
         public void ClearCache(bool fullErase = false)
         {
-            // The age and size checks only decide whether to take the lock; inside, only a full
-            // erase removes anything, so reaching the limits alone clears nothing here.
+            // The age and size checks decide whether to take the lock; inside, a full erase clears
+            // everything, otherwise entries not used since the current cycle started are evicted.
             if (fullErase || (DateTime.Now - localCacheStartTime).TotalHours >= CACHE_DURATION_HOURS ||
                 InfGetCacheValues.Count >= CACHE_MAX_ELEMENT)
-                lock (InfGetCacheValues)
+                lock (this)
                 {
                     if (fullErase)
                     {
@@ -58,6 +58,11 @@ namespace MiriNia
                         // The advanced-parameter validation cache is reset together with this one
                         // so both start from the same state.
                         CacheAdvParamValidation.ClearCache(true);
+                        localCacheStartTime = DateTime.Now;
+                    }
+                    else
+                    {
+                        DeleteOldEntries(localCacheStartTime);
                         localCacheStartTime = DateTime.Now;
                     }
                 }
