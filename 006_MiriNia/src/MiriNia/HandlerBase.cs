@@ -139,7 +139,7 @@ namespace MiriNia
                             // A protected sheet, a CL file or a cancelled request leaves the file
                             // where it is, so the next scan will see it again.
                             if (rh == null || headerCsv.RequestCancel
-                                || rh.GetSheet().ProtectContents) continue;
+                                || rh.GetSheet()?.ProtectContents == true) continue;
                             {
                                 // The calculation mode is saved before being switched to manual so
                                 // that finally can restore it; screen updating and recalculation
@@ -196,7 +196,7 @@ namespace MiriNia
                 // value.
                 var comment = ExcelWrapper.GetCommentStr(status);
 
-                if (headerCsv.CancelMessage.IsNotEmpty() || headerCsv.CancelMessage != null)
+                if (headerCsv.CancelMessage != null && headerCsv.CancelMessage.IsNotEmpty())
                 {
                     status.Value = headerCsv.CancelMessage;
                     status.Font.Bold = false;
@@ -308,7 +308,7 @@ namespace MiriNia
 
             // The anchor is cleared only while it still shows one of the in-progress tags, so user
             // content there is never wiped.
-            if (IsCommandTag(ReportCellAnchor.Value))
+            if (IsCommandTag(ReportCellAnchor.Value as string))
             {
                 ReportCellAnchor.ClearContents();
                 ReportCellAnchor.Interior.ColorIndex = 0;
@@ -416,9 +416,9 @@ namespace MiriNia
         public void ClearData(Microsoft.Office.Interop.Excel.Range myRange, int NbLine, int NbCol)
         {
             dynamic sheet = myRange.Parent;
-            // The end cell is taken relative to myRange, so the row index adds myRange.Row - 1.
+            // The end cell is taken relative to myRange, so the row index is NbLine.
             // The width is NbCol + 1 columns.
-            Microsoft.Office.Interop.Excel.Range rToClear = sheet.Range[myRange.Cells[1, 1], myRange.Cells[NbLine + myRange.Row - 1, NbCol + 1]];
+            Microsoft.Office.Interop.Excel.Range rToClear = sheet.Range[myRange.Cells[1, 1], myRange.Cells[NbLine, NbCol + 1]];
             rToClear.ClearContents();
             rToClear.ClearFormats();
         }
@@ -458,7 +458,7 @@ namespace MiriNia
                 {
                     b.Delete();
                 }
-                if (b.TopLeftCell.Row == cell1.Row && b.TopLeftCell.Column == cell1.Column &&
+                else if (b.TopLeftCell.Row == cell1.Row && b.TopLeftCell.Column == cell1.Column &&
                     b.Text.ToUpper() == "REFRESH")
                 {
                     b.Delete();
