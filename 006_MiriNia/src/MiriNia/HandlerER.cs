@@ -33,7 +33,7 @@ namespace MiriNia
             // The message is the second entry of linesCol, so the reply needs at least two
             // entries.
             ReportAnchor.Value = (string)linesCol[1];
-            ReportAnchor.Font.ColorIndex = RGBtoInt(245, 75, 75);
+            ReportAnchor.Font.Color = RGBtoInt(245, 75, 75);
         }
     }
 }
