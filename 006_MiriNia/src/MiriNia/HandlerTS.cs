@@ -116,7 +116,7 @@ namespace MiriNia
 
                 TopLefCell.set_Value(System.Reflection.Missing.Value, "Time Series");
                 TopLefCell.Cells[2, 2].Value = ((string[])linesCol[3])[0];
-                ReportCellAnchor.get_Offset(1, 0).set_Value(System.Reflection.Missing.Value, String.Format("Updated: {0:G}",DateTime.Now));
+                TopLefCell.get_Offset(1, 0).set_Value(System.Reflection.Missing.Value, String.Format("Updated: {0:G}",DateTime.Now));
 
                 // linesCol[1] holds one format code per column. It is applied from sheet row 5,
                 // which is the first data row in this layout.
