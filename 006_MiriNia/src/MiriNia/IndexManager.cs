@@ -124,16 +124,22 @@ namespace MiriNia
         }
         internal static bool isValidIndex(string index)
         {
-            if (!getIndexes().Any()) { return false; }
-            if (string.IsNullOrWhiteSpace(index)) { return false; }
-            if (IndexDico.ContainsKey(index.ToUpper())) { return true; }
-            return false;
+            lock (IndexDico)
+            {
+                if (!getIndexes().Any()) { return false; }
+                if (string.IsNullOrWhiteSpace(index)) { return false; }
+                if (IndexDico.ContainsKey(index.ToUpper())) { return true; }
+                return false;
+            }
         }
         internal static string getIndexName(string indexID)
         {
-            if (!getIndexes().Any()) { return string.Empty; }
-            if (IndexDico.ContainsKey(indexID.ToUpper())) { return IndexDico[indexID.ToUpper()].IndexName; }
-            return string.Empty;
+            lock (IndexDico)
+            {
+                if (!getIndexes().Any()) { return string.Empty; }
+                if (IndexDico.ContainsKey(indexID.ToUpper())) { return IndexDico[indexID.ToUpper()].IndexName; }
+                return string.Empty;
+            }
         }
         public static Dictionary<string, Index> getIndexes()
         {
