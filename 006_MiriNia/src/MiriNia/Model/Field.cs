@@ -85,7 +85,7 @@ namespace MiriNia.Model
 
         public override int GetHashCode()
         {
-            return FieldId.GetHashCode();
+            return StringComparer.OrdinalIgnoreCase.GetHashCode(FieldId);
         }
 
         /// <summary>
