@@ -63,6 +63,17 @@ namespace MiriNia.Tests
 		}
 
 		[Fact]
+		public void ContributionTakesTheCellsOfARowRange()
+		{
+			var sheet = (Excel.Worksheet)FunctionsAddin.XLapp.ActiveWorkbook.Worksheets[1];
+			sheet.Range["A8"].Value = "LAST";
+			sheet.Range["B8"].Value = "BID";
+			var sheetId = ((ExcelReference)XlCall.Excel(XlCall.xlSheetId, "[" + FunctionsAddin.XLapp.ActiveWorkbook.Name + "]" + sheet.Name)).SheetId;
+			var fields = Validator.getContributionList(new ExcelReference(7, 7, 0, 1, sheetId), false);
+			Assert.Equal(new[] { "LAST", "BID" }, ((List<object>)fields).ConvertAll(f => f.ToString()));
+		}
+
+		[Fact]
 		public void SymbolTypeTellsCompanyCodesAndRejectsNone()
 		{
 			Assert.Equal("CompanyCode", Functions.InfGetSymbolType("A1234BC", false));

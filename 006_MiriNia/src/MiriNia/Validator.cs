@@ -280,9 +280,10 @@ namespace MiriNia
 
             dynamic inputObject = null;
             Type oType = InputArray.GetType();
-            if (oType.Name.Equals("Range"))
+            if (InputArray is Excel.Range)
             {
                 inputObject = ((Excel.Range)InputArray).get_Value(System.Type.Missing);
+                oType = ((object)inputObject)?.GetType() ?? oType;
             }
             else
             {
@@ -310,8 +311,8 @@ namespace MiriNia
 
                 // Only one row or one column passes. With zero-based bounds, a 1x5 array (bounds 0
                 // and 4) passes and a 2x5 array (bounds 1 and 4) fails.
-                if (vertical && firstUpperBound > 0) { return "#Err 2005 - Contribution : Invalid Array"; }
-                if (!vertical && secondUpperBound > 0) { return "#Err 2005 - Contribution : Invalid Array"; }
+                if (vertical && firstUpperBound > twoDimensionalArray.GetLowerBound(0)) { return "#Err 2005 - Contribution : Invalid Array"; }
+                if (!vertical && secondUpperBound > lowerBound) { return "#Err 2005 - Contribution : Invalid Array"; }
 
                 for (int i = twoDimensionalArray.GetLowerBound(vertical ? 1 : 0); i <= upperBound; ++i)
                 {
