@@ -399,7 +399,7 @@ namespace MiriNia.View
                 if (Instrument.IsValidCode(valueLabel))
                 {
                     // Blocks on the asynchronous lookup, because edit loading runs synchronously.
-                    var lookupResult = SearchCompanies(valueLabel, CancellationToken.None).Result;
+                    var lookupResult = Task.Run(() => SearchCompanies(valueLabel, CancellationToken.None)).Result;
                     company = lookupResult?.FirstOrDefault();
                 }
                 else if (IndexManager.isValidIndex(valueLabel))
