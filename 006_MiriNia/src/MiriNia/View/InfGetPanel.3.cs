@@ -184,7 +184,8 @@ namespace MiriNia.View {
             // the mouse enter and leave handlers use.
             if (cmbPeriod.Text.IsEmpty() && !cmbPeriod.IsMouseOver) {
                 periodSample.Visibility = Visibility.Visible;
-            } else {
+            }
+            {
                 if (cmbPeriod.Text.IsEmpty()) {
                     // An empty period is taken out of the main parameters before validation, so
                     // the preview shows the placeholder "period, ".
