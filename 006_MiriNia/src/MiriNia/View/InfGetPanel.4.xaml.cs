@@ -30,13 +30,13 @@ namespace MiriNia.View
 				this.EnableDurationParameter();
 
 				this.AddToListParameters("calculation", cmbCalculation.Text.Trim(), this.ListMainParameters);
-				Field fld = FieldManager.getFieldById(ListMainParameters["field"]);
+				Field fld = ListMainParameters.ContainsKey("field") ? FieldManager.getFieldById(ListMainParameters["field"]) : null;
 				
                 // Only AVG, CAGR and GROWTH adjust the period list; any other calculation keeps
                 // the current period settings.
                 if (cmbCalculation.Text.Equals("AVG") || cmbCalculation.Text.Equals("CAGR") || cmbCalculation.Text.Equals("GROWTH"))
                 {
-	                if (FieldManager.isTimeSeriesField(fld))
+	                if (fld != null && FieldManager.isTimeSeriesField(fld))
                     {
                         SetPeriodTitle(fld);
                     }
