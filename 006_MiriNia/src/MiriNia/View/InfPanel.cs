@@ -208,6 +208,7 @@ namespace MiriNia.View
 			for (var i = 0; i < _controlList.Length; i++)
 			{
 				var ctrl = _controlList[i];
+				runInError = false;
 				if (ctrl is InfComboBox)
 				{
 					if (resetErrors)
@@ -216,8 +217,8 @@ namespace MiriNia.View
 					}
 					if (_resultError != null && ctrl.Name.ContainsIgnoreCase(_resultError))
 					{
-						// runInError is never cleared, so every control after the first whose name
-						// contains the error text is also refreshed as failing.
+						// runInError is cleared for each control, so only a control whose name
+						// contains the error text is refreshed as failing.
 						runInError = true;
 					}
 					((InfComboBox)ctrl).RefreshControl(runInError);
