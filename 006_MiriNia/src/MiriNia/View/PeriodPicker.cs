@@ -41,8 +41,8 @@ namespace MiriNia.View
         private static readonly PointCollection OPEN_POINTS = GetOpenPoints();
         private static readonly PointCollection CLOSE_POINTS = GetClosePoints();
         /// <summary>
-        /// Fill read from the first target cell in the constructor and never refreshed, so every
-        /// later cell gets this same fill back when it stops being the active cell.
+        /// Fill read from the target cell in the constructor and again whenever Apply moves to a
+        /// new cell, so each cell gets its own fill back when it stops being the active cell.
         /// </summary>
         private dynamic COLOR_INTERIOR;
         /// <summary>
@@ -179,6 +179,9 @@ namespace MiriNia.View
                 _CellTarget = _CellTarget.get_Offset(1, 0);
                 _CellTarget.Select();
             }
+
+            COLOR_INTERIOR = _CellTarget.Interior.Color;
+            COLOR_INDEX = _CellTarget.Interior.ColorIndex;
 
             lblCellName.Text = _CellTarget.get_Address(false, false, XlReferenceStyle.xlA1);
             // The next cell is checked for its own field, which may switch the mode toggles and
@@ -641,6 +644,11 @@ namespace MiriNia.View
         private void datePicker_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
             // SelectedDate is null when the picker is cleared, and .Value would then throw.
+            if (dpRefDate.SelectedDate == null)
+            {
+                return;
+            }
+
             cmbPeriod.Text = dpRefDate.SelectedDate.Value.ToShortDateString();
             lblDescription.Visibility = Visibility.Collapsed;
             lblDate.Visibility = Visibility.Visible;
