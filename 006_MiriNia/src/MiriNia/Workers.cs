@@ -66,17 +66,24 @@ namespace MiriNia
 						{
 							cacheItem.Status = CacheItemStatus.PENDING;
 							cacheItem.LastRequestTime = DateTime.Now;
-							cacheItem.RequestData();
-							// "#GETTINGDATA" means the answer is still on its way, so the cell is
-							// not updated and the item is not counted.
-							if (cacheItem.Result.ToString() != "#GETTINGDATA")
+							try
 							{
-								cacheItem.Observer.OnNext(cacheItem.Result);
-								Interlocked.Add(ref NbQueriesPerSecond, 1);
+								cacheItem.RequestData();
+								// "#GETTINGDATA" means the answer is still on its way, so the cell is
+								// not updated and the item is not counted.
+								if (cacheItem.Result.ToString() != "#GETTINGDATA")
+								{
+									cacheItem.Observer.OnNext(cacheItem.Result);
+									Interlocked.Add(ref NbQueriesPerSecond, 1);
+								}
+								else
+								{
+									cacheItem.Status = CacheItemStatus.PENDING;
+								}
 							}
-							else
+							catch (Exception e)
 							{
-								cacheItem.Status = CacheItemStatus.PENDING;
+								ServerService.sendCrashReport(e);
 							}
 						}
 					}
@@ -132,15 +139,22 @@ namespace MiriNia
 						{
 							cacheItem.Status = CacheItemStatus.PENDING;
 							cacheItem.LastRequestTime = DateTime.Now;
-							cacheItem.RequestData();
-							if (cacheItem.Result.ToString() != "#GETTINGDATA")
+							try
 							{
-								cacheItem.Observer.OnNext(cacheItem.Result);
-								Interlocked.Add(ref NbQueriesPerSecond, 1);
+								cacheItem.RequestData();
+								if (cacheItem.Result.ToString() != "#GETTINGDATA")
+								{
+									cacheItem.Observer.OnNext(cacheItem.Result);
+									Interlocked.Add(ref NbQueriesPerSecond, 1);
+								}
+								else
+								{
+									cacheItem.Status = CacheItemStatus.PENDING;
+								}
 							}
-							else
+							catch (Exception e)
 							{
-								cacheItem.Status = CacheItemStatus.PENDING;
+								ServerService.sendCrashReport(e);
 							}
 						}
 					}
@@ -203,6 +217,7 @@ namespace MiriNia
 								cacheItem.Result = "#Err - IDP Server not active"
 								+ " - " + SocketClient.Status.ToString();
 								cacheItem.Observer.OnNext(cacheItem.Result);
+								cacheItem = null;
 								continue;
 							}
 							cacheItem.Status = CacheItemStatus.PENDING;
