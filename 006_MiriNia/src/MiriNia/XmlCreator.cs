@@ -996,7 +996,8 @@ namespace MiriNia
 			{
 
 				WriteToIndir(GetXml_TS(refreshCell, tagName, postMacro, timeout), "TS");
-				UpdatingStatus(refreshCell, tagName);
+				if (IfEngine.LaunchEngine())
+					UpdatingStatus(refreshCell, tagName);
 			}
 			catch (Exception e)
 			{
@@ -1029,7 +1030,7 @@ namespace MiriNia
 				XElement xml = GetXml_QR(refreshCell, tagName, postMacro, out update, timeout);
 
 				WriteToIndir(xml, "QR");
-				if (update)
+				if (update && IfEngine.LaunchEngine())
 				{
 					UpdatingStatus(refreshCell, tagName);
 				}
@@ -1149,7 +1150,8 @@ namespace MiriNia
 
 				// Cells are marked only after the job file has been written, so a failure while
 				// writing leaves every cell unchanged.
-				rangeToUpdate.ForEach(rng => XmlCreator.UpdatingStatus(rng, "Updating Report In Progress ..."));
+				if (IfEngine.LaunchEngine())
+					rangeToUpdate.ForEach(rng => XmlCreator.UpdatingStatus(rng, "Updating Report In Progress ..."));
 
 
 			}
