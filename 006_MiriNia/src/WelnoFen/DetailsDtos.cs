@@ -313,7 +313,7 @@ namespace WelnoFen
         public string Title { get; set; }
 
         [JsonProperty(NullValueHandling = NullValueHandling.Ignore)]
-        public new string Id { get; set; }
+        public new string Id { get { return base.Id; } set { base.Id = value; } }
 
         /// <summary>
         /// Columns: 1 Title, 2 Name; Rank is available only through getValue.
