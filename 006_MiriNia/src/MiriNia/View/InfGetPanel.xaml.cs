@@ -10,6 +10,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Net.Http.Headers;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
@@ -399,7 +400,7 @@ namespace MiriNia.View
 
                 ListCompanyViewModel code;
                 if (Instrument.IsValidCode(c))
-                    code = SearchCompanies(c, CancellationToken.None).Result?.FirstOrDefault();
+                    code = Task.Run(() => SearchCompanies(c, CancellationToken.None)).Result?.FirstOrDefault();
                 else if (IndexManager.isValidIndex(c))
                     code = SearchIndex(c)?.FirstOrDefault();
                 else
