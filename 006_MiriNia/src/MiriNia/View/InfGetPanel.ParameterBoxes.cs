@@ -185,96 +185,94 @@ namespace MiriNia.View {
             if (cmbPeriod.Text.IsEmpty() && !cmbPeriod.IsMouseOver) {
                 periodSample.Visibility = Visibility.Visible;
             }
-            {
-                if (cmbPeriod.Text.IsEmpty()) {
-                    // An empty period is taken out of the main parameters before validation, so
-                    // the preview shows the placeholder "period, ".
-                    RemoveFromListParameters("period", ListMainParameters, false);
-                    lblElementPeriod.Text = "period, ";
-                    cmbPeriod.SetError(false);
-                    searchResult.Visibility = Visibility.Collapsed;
-                    ValidateParameters();
-                    DisplayResult();
-                    // if the period is empty and the period's title is Duration and there is a duration
-                    // we send the duration for a error validation
-                    if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
+            if (cmbPeriod.Text.IsEmpty()) {
+                // An empty period is taken out of the main parameters before validation, so
+                // the preview shows the placeholder "period, ".
+                RemoveFromListParameters("period", ListMainParameters, false);
+                lblElementPeriod.Text = "period, ";
+                cmbPeriod.SetError(false);
+                searchResult.Visibility = Visibility.Collapsed;
+                ValidateParameters();
+                DisplayResult();
+                // if the period is empty and the period's title is Duration and there is a duration
+                // we send the duration for a error validation
+                if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
+                    cmbDuration.IsEnabled = true;
+                    AddToListParameters("duration", cmbDuration.Text, ListAdvParameters, _validators["duration"]);
+                }
+                return;
+            }
+
+            periodSample.Visibility = Visibility.Hidden;
+
+            ResultValidation validation = new ResultValidation();
+
+            Dictionary<string, ResultValidation> reponses;
+
+            if (ListMainParameters.ContainsKey("field")) {
+                // CHECK THAT REQUEST PERIOD VALIDATION (AND IT'S FIELD) ARE VALID 
+                Field field = FieldManager.getFieldById(ListMainParameters["field"]);
+                // A field that is already chosen is passed in, so the period can be checked
+                // against that field.
+                reponses = isValidPeriod(cmbPeriod.Text, field.FieldId, validation);
+            } else {
+                reponses = isValidPeriod(cmbPeriod.Text, null, validation);
+            }
+
+            //taking the first validation in the list. 
+            validation = reponses.First().Value;
+
+            // if a grayed error is present we don't display a visible one. But we keep the info
+            if (isAPeriodError(validation.Text)) {
+                cmbPeriod.SetError(!validation.IsValid);
+            }
+
+
+            // if the period is not valid and the period's title is Duration and there is a duration
+            // we send the duration for a error validation
+            // if the period is valid and the period's title is Duration and there is a duration
+            // we remove the duration for it's validation (we don't have error if it is valid)                
+            if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
+                // if it is a keyword (so an entire period like 'one_year') we disable the Duration box
+                if (cmbPeriod.Items.Contains(new Period { Id = reponses.First().Key, Description = "" })) {
+                    // A keyword period such as 'one_year' already holds the whole span, so
+                    // duration no longer applies and its validator is set to valid.
+                    cmbDuration.IsEnabled = false;
+                    SetValidators(new Dictionary<string, bool> { { "duration", true } });
+
+                    // if it's not a keyword (so a period like 'one') we check the duration
+                } else if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
+                    if (!cmbPeriod.Items.Contains(new Period { Id = reponses.First().Key, Description = "" })) {
                         cmbDuration.IsEnabled = true;
                         AddToListParameters("duration", cmbDuration.Text, ListAdvParameters, _validators["duration"]);
+                        cmbPeriod.SetError(false);
                     }
+                }
+            }
+
+            // A formula with ":" is a range. Only a single-cell reference is accepted, so the
+            // period is flagged with error 3040 and nothing else runs.
+            if (cmbPeriod.Text.StartsWith("=") && cmbPeriod.Text.ContainsIgnoreCase(":")) {
+                cmbPeriod.SetError(true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + cmbPeriod.Text + "]");
+                myPanel.RefreshControl(cmbPeriod, false);
+                return;
+            } else {
+                cmbPeriod.SetError(false, null, "");
+
+                // Validators are reset, stat/estimate options refreshed, then the parameters
+                // validated, in this order, so the preview is built from the updated state.
+                SetValidators(new Dictionary<string, bool> { { "period", true } });
+
+                RefreshStatEstOption();
+                ValidateParameters();
+                DisplayResult();
+
+                myPanel.RefreshControl(cmbPeriod, false);
+
+                // An invalid period stops here, so the reference-period comparison below runs
+                // only for valid values.
+                if (!validation.IsValid) {
                     return;
-                }
-
-                periodSample.Visibility = Visibility.Hidden;
-
-                ResultValidation validation = new ResultValidation();
-
-                Dictionary<string, ResultValidation> reponses;
-
-                if (ListMainParameters.ContainsKey("field")) {
-                    // CHECK THAT REQUEST PERIOD VALIDATION (AND IT'S FIELD) ARE VALID 
-                    Field field = FieldManager.getFieldById(ListMainParameters["field"]);
-                    // A field that is already chosen is passed in, so the period can be checked
-                    // against that field.
-                    reponses = isValidPeriod(cmbPeriod.Text, field.FieldId, validation);
-                } else {
-                    reponses = isValidPeriod(cmbPeriod.Text, null, validation);
-                }
-
-                //taking the first validation in the list. 
-                validation = reponses.First().Value;
-
-                // if a grayed error is present we don't display a visible one. But we keep the info
-                if (isAPeriodError(validation.Text)) {
-                    cmbPeriod.SetError(!validation.IsValid);
-                }
-
-
-                // if the period is not valid and the period's title is Duration and there is a duration
-                // we send the duration for a error validation
-                // if the period is valid and the period's title is Duration and there is a duration
-                // we remove the duration for it's validation (we don't have error if it is valid)                
-                if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
-                    // if it is a keyword (so an entire period like 'one_year') we disable the Duration box
-                    if (cmbPeriod.Items.Contains(new Period { Id = reponses.First().Key, Description = "" })) {
-                        // A keyword period such as 'one_year' already holds the whole span, so
-                        // duration no longer applies and its validator is set to valid.
-                        cmbDuration.IsEnabled = false;
-                        SetValidators(new Dictionary<string, bool> { { "duration", true } });
-
-                        // if it's not a keyword (so a period like 'one') we check the duration
-                    } else if (periodTitle.Text.EqualsIgnoreCase("duration") && cmbDuration.Text.IsNotEmpty()) {
-                        if (!cmbPeriod.Items.Contains(new Period { Id = reponses.First().Key, Description = "" })) {
-                            cmbDuration.IsEnabled = true;
-                            AddToListParameters("duration", cmbDuration.Text, ListAdvParameters, _validators["duration"]);
-                            cmbPeriod.SetError(false);
-                        }
-                    }
-                }
-
-                // A formula with ":" is a range. Only a single-cell reference is accepted, so the
-                // period is flagged with error 3040 and nothing else runs.
-                if (cmbPeriod.Text.StartsWith("=") && cmbPeriod.Text.ContainsIgnoreCase(":")) {
-                    cmbPeriod.SetError(true, null, "#Err 3040 - Multiple cells selection : you can only select one cell [" + cmbPeriod.Text + "]");
-                    myPanel.RefreshControl(cmbPeriod, false);
-                    return;
-                } else {
-                    cmbPeriod.SetError(false, null, "");
-
-                    // Validators are reset, stat/estimate options refreshed, then the parameters
-                    // validated, in this order, so the preview is built from the updated state.
-                    SetValidators(new Dictionary<string, bool> { { "period", true } });
-
-                    RefreshStatEstOption();
-                    ValidateParameters();
-                    DisplayResult();
-
-                    myPanel.RefreshControl(cmbPeriod, false);
-
-                    // An invalid period stops here, so the reference-period comparison below runs
-                    // only for valid values.
-                    if (!validation.IsValid) {
-                        return;
-                    }
                 }
             }
 

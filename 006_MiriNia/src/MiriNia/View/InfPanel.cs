@@ -203,12 +203,10 @@ namespace MiriNia.View
 
 		public void RefreshPanel(bool resetErrors = false)
 		{
-			var runInError = false;
-
 			for (var i = 0; i < _controlList.Length; i++)
 			{
 				var ctrl = _controlList[i];
-				runInError = false;
+				var runInError = false;
 				if (ctrl is InfComboBox)
 				{
 					if (resetErrors)
