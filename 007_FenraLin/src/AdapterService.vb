@@ -63,6 +63,7 @@ Public Class AdapterService
     Public Function GetUserList(ByVal listId As String) As UserListDto
         Dim url As String = Mod_Constants.ENGINE_ROOT_URL & "/api/v1/get-user-list"
         Dim result As DataItemDto = DownloadDataWithoutErrorHandling(Of DataItemDto)(url, Newtonsoft.Json.JsonConvert.SerializeObject(New UserListRequest(listId)))
+        If result Is Nothing Then Return Nothing
         Return result.Node
     End Function
 
