@@ -41,9 +41,18 @@ Public Class ClsAuthenticate
                 End SyncLock
             End If
             If CheckTokenLifeTime() = False Then
-                RequestToken()
+                SyncLock lockRefreshToken
+                    If CheckTokenLifeTime() = False Then
+                        RequestToken()
+                    End If
+                End SyncLock
             End If
-            Return jwtSecurityToken.RawData
+            Dim currentToken = jwtSecurityToken
+            If currentToken Is Nothing Then
+                log.Info("CONNECTION ADS: no token available")
+                Throw New Exception("#Err 1008 - Connection Error")
+            End If
+            Return currentToken.RawData
         End Get
     End Property
 
@@ -98,7 +107,7 @@ Public Class ClsAuthenticate
                     If "#Err 1008 - Connection Error".EqualsIgnoreCase(urlAuth) Then
                         log.Info("CONNECTION ADS: failed")
                         Throw New Exception("#Err 1008 - Connection Error")
-                    Else
+                    ElseIf Not Client.DefaultRequestHeaders.Contains("X-Accept-Version") Then
                         Client.DefaultRequestHeaders.Add("X-Accept-Version", "2")
                     End If
 
@@ -178,7 +187,7 @@ Public Class ClsAuthenticate
                     Dim nonce As String = System.Web.HttpUtility.ParseQueryString(uri.Query).Get("nonce")
                     username = userNameFromUrl
 
-                    Dim urlAuth As String = ENGINE_ROOT_URL + "/api/v1/directaccess?tkn=" + token + "&usr=" & userNameFromUrl & "&nonce=" & nonce & "&Random=" & New Random().Next(0, 100000)
+                    Dim urlAuth As String = ENGINE_ROOT_URL + "/api/v1/directaccess?tkn=" + System.Web.HttpUtility.UrlEncode(token) + "&usr=" & System.Web.HttpUtility.UrlEncode(userNameFromUrl) & "&nonce=" & System.Web.HttpUtility.UrlEncode(nonce) & "&Random=" & New Random().Next(0, 100000)
                     Return urlAuth
                 End If
             End If
@@ -275,7 +284,7 @@ Public Class ClsAuthenticate
         Dim result As ResultValidation
 
         Try
-            Dim response = Client.PostAsync(url, formEncodedContent).Result
+            Dim response = Client.PostAsync(url, formEncodedContent).GetAwaiter().GetResult()
             result = ParseTokenFromResponse(response)
 
             ' If the connection has been done with the plain text info coming from the login popup 
