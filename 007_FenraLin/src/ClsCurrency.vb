@@ -142,12 +142,16 @@ Public Class ClsCurrency
         IsCentsAdjustmentCurrency(cur)
         Dim myCurrency As ClsCurrency
 
-        If Not CurrenciesCollection.ContainsKey(cur) Then Return "#Err Rate"
-        myCurrency = CurrenciesCollection.Item(cur)
+        SyncLock CurrenciesCollection
+            If Not CurrenciesCollection.ContainsKey(cur) Then Return "#Err Rate"
+            myCurrency = CurrenciesCollection.Item(cur)
+        End SyncLock
 
-        Dim myTs As ClsTimeSeries = myCurrency.myTs
-        Dim myOnets As ClsOneTS = CType(myTs.ColOneTS(1), ClsOneTS)
-        Return myOnets.getPoint(myDate, 30, ClsOneTS.tsFormat.tsfmtLast)
+        SyncLock myCurrency
+            Dim myTs As ClsTimeSeries = myCurrency.myTs
+            Dim myOnets As ClsOneTS = CType(myTs.ColOneTS(1), ClsOneTS)
+            Return myOnets.getPoint(myDate, 30, ClsOneTS.tsFormat.tsfmtLast)
+        End SyncLock
 
     End Function
 
