@@ -91,7 +91,7 @@ Public Class ClsDirWatch
         Log.Debug("------------------------------------------->>> SyncLock RequestList")
         For Each file In fiArr
             ' Whole seconds, so a file created 14 s ago is queued and one created 15 s ago is not.
-            If DateDiff(DateInterval.Second, file.CreationTime, Now) < MAX_INTERVAL Then
+            If DateDiff(DateInterval.Second, file.CreationTime, Now) < MAX_INTERVAL AndAlso (UCase(Right(file.Name, 4)) = ".XML" OrElse UCase(Right(file.Name, 5)) = ".JSON") Then
                 XmlFilesQueue.Enqueue(file.FullName)
             End If
         Next
