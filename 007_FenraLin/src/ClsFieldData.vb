@@ -163,7 +163,7 @@ Public Class ClsFieldData
 
         ' Second, find the data associated to this Last year
         For X = 0 To MAX_TAB_YEAR
-            If TabYear(0, X) = LastYear - YearOffset Then
+            If TabYear(0, X) = LastYear - YearOffset AndAlso TabYear(0, X) <> -1 Then
                 Return TabYear(1, X)
             End If
         Next
