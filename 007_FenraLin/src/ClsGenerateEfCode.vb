@@ -76,6 +76,8 @@ Public Class ClsGenerateEfCode
                 End If
                 If GenerateEfcode.ConfidenceLevelSel = True Then
                     myString = myString & "Confidence Level"
+                Else
+                    myString = myString.Substring(0, Len(myString) - Len(myJob.OutputListSeparator))
                 End If
                 myString = myString & vbCrLf
             End If
