@@ -147,6 +147,8 @@ Public Class ClsHtmlParser
             Dim qTable As Integer = -1
             Dim qRow As Integer = -1
             Dim qCell As Integer = -1
+            Dim qCellMax As Integer = -1
+            Dim TableStack As New System.Collections.Generic.Stack(Of Integer)
             Dim myReader As New SIMPLE_READER
             myReader.PosSart = 0
             myReader.PosEnd = 0
@@ -162,13 +164,14 @@ Public Class ClsHtmlParser
                             Balise = myReader.Balise
                             Select Case Balise
                                 Case "TABLE", "TBODY"
+                                    TableStack.Push(pTable)
                                     pTable = Level
                                 Case "TR"
                                     ' A TR counts only when it sits directly under the table
                                     ' or tbody level, and a TD only when it sits directly
                                     ' under a counted row. qCell restarts at each row, so the
-                                    ' array width comes from the cell count of the last row
-                                    ' read.
+                                    ' array width comes from the largest cell count of any
+                                    ' row read.
                                     If Level = pTable + 1 Then
                                         pRow = Level
                                         qRow = qRow + 1
@@ -178,6 +181,7 @@ Public Class ClsHtmlParser
                                     If Level = pRow + 1 Then
                                         pCell = Level
                                         qCell = qCell + 1
+                                        If qCell > qCellMax Then qCellMax = qCell
                                     End If
                                 Case Else
                                     ' A tag directly inside a cell is folded into the cell's
@@ -208,9 +212,9 @@ Public Class ClsHtmlParser
                         Case 3
                             Select Case myReader.Balise
                                 Case "TABLE"
-                                    pTable = 0
+                                    If TableStack.Count > 0 Then pTable = TableStack.Pop() Else pTable = 0
                                 Case "TBODY"
-                                    pTable = 0
+                                    If TableStack.Count > 0 Then pTable = TableStack.Pop() Else pTable = 0
                                 Case "TR"
                                     If Level = pTable + 1 Then
                                         pRow = 0
@@ -234,7 +238,7 @@ Public Class ClsHtmlParser
                     Exit While
                 End If
                 If IsFirst Then
-                    SimpleHtml = Array.CreateInstance(GetType(Object), qRow + 1, qCell + 1)
+                    SimpleHtml = Array.CreateInstance(GetType(Object), qRow + 1, qCellMax + 1)
                     IsFirst = False
                 Else
                     Return SimpleHtml

@@ -302,7 +302,7 @@ namespace AnalyticsPortal
 			string shown = rateColumn ? currency : wanted;
 			if (view != "ETB")
 				rows = rows.Select(r => r.Append(shown).ToArray()).ToList();
-			// FenraLin's table reader (ClsHtmlParser) sizes the table by its last row: no wider row may come first.
+			// The marker row comes only before rows at least as wide, so that the table keeps the width of its data rows.
 			if (q["mcache"] == "yes" && (rows.Count == 0 || rows[0].Length >= 4))
 				rows.Insert(0, Row(20000, company.Code, name, shown));
 			return Table(rows);

@@ -189,6 +189,16 @@ Public Class RulesTests
         Assert.Equal({"LOCAL", "LOCINF", "REF"}, {"loc", "Ref", "reference"}.Select(Function(c) ModCurrency.transformLocalCurrencies(c)).ToArray())
     End Sub
 
+    ''' <summary>A portal answer's table is read whole, as ModCookieWebClientOld.ParseResponse reads it (which
+    ''' cannot load here: ModMain): a last row narrower than the first, and the rows after a table nested in a cell.</summary>
+    <Fact>
+    Public Sub PortalAnswerTablesKeepEveryRow()
+        Dim table As Array = New ClsHtmlParser("", "<table><tr><td>a</td><td>b</td></tr><tr><td>c</td></tr></table>").GetSimpleHtml()
+        Assert.Equal({"a", "b", "c", Nothing}, table.Cast(Of Object)().ToArray())
+        table = New ClsHtmlParser("", "<table><tr><td><table><tr><td>x</td></tr></table></td></tr><tr><td>c</td></tr></table>").GetSimpleHtml()
+        Assert.Equal("c", table(UBound(table), 0))
+    End Sub
+
     <Fact>
     Public Sub KeywordSearchByIdNameAndAlias()
         LoadDictionary()
