@@ -184,7 +184,8 @@ Public Class ClsJob
 
 
                         'check for LTM or QTR and add to fieldID
-                        If myColumn.PeriodCode.Contains("/") AndAlso ModVirtualFields.isLTM(myColumn.FieldID) Then
+                        If Not IsNothing(myColumn.PeriodCode) AndAlso myColumn.PeriodCode.Contains("/") _
+                            AndAlso ModVirtualFields.isLTM(myColumn.FieldID) Then
                             myColumn.FieldID = Trim(myColumn.PeriodCode.Trim(ChrW(10)))
                         End If
                         ' The field list is keyed by FieldID. Checking first stops Collection.Add
