@@ -23,10 +23,13 @@ Public Class ClsListViewItemCompare
         ' Compare the two items.
         Try
             ' Descending swaps the operands, which also moves missing subitems to the other end.
-            If sortOrder = SortOrder.Ascending Then
-                If IsNothing(valueX.SubItems(col)) Then
+            ' Two items that both lack the column count as equal.
+            If valueX.SubItems.Count <= col AndAlso valueY.SubItems.Count <= col Then
+                lvResult = 0
+            ElseIf sortOrder = SortOrder.Ascending Then
+                If valueX.SubItems.Count <= col OrElse IsNothing(valueX.SubItems(col)) Then
                     lvResult = -1
-                ElseIf IsNothing(valueY.SubItems(col)) Then
+                ElseIf valueY.SubItems.Count <= col OrElse IsNothing(valueY.SubItems(col)) Then
                     lvResult = 1
                 ElseIf typeCol.Equals("string") Then
                     lvResult = String.Compare(valueX.SubItems(col).Text, valueY.SubItems(col).Text)
@@ -41,9 +44,9 @@ Public Class ClsListViewItemCompare
                     lvResult = 0
                 End If
             Else
-                If IsNothing(valueX.SubItems(col)) Then
+                If valueX.SubItems.Count <= col OrElse IsNothing(valueX.SubItems(col)) Then
                     lvResult = 1
-                ElseIf IsNothing(valueY.SubItems(col)) Then
+                ElseIf valueY.SubItems.Count <= col OrElse IsNothing(valueY.SubItems(col)) Then
                     lvResult = -1
                 ElseIf typeCol.Equals("string") Then
                     lvResult = String.Compare(valueY.SubItems(col).Text, valueX.SubItems(col).Text)
