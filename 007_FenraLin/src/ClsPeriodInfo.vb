@@ -94,7 +94,7 @@ Public Class ClsPeriodInfo
 
 		' Any explicit currency needs the currency table.
 		If FieldCurrency <> "" AndAlso FieldCurrency <> "LOCAL" Then
-			myQR.QrOptions.NeedCurrTable = True
+			If myQR.QrOptions IsNot Nothing Then myQR.QrOptions.NeedCurrTable = True
 		End If
 
 		FieldScaleFactor = oPeriod.FScaleFactor
