@@ -60,7 +60,10 @@ Public Class ClsPeriodReport
                 Throw New ClsSydatixException(False, "Invalid Period Code")
             End If
         Catch e As Exception
-
+            Year = 0
+            lastMonth = ""
+            MonthNum = 0
+            Period_SQ = ""
         End Try
     End Sub
     Public Function GetUserPeriod() As String
@@ -86,12 +89,21 @@ Public Class ClsPeriodReport
     Friend Function FillPeriodCol(ByVal ReportStart As String, ByVal ReportEnd As String) As Collection
         Dim ReportSt As New ClsPeriodReport
         Dim ReportSt1 As New ClsPeriodReport
+        Dim StepM As Integer
 
         FillPeriodCol = New Collection
         ReportSt.InitUserPeriod(ReportStart)
         ReportSt1.InitUserPeriod(ReportEnd)
-        Do While True
+        If ReportSt.Period_SQ = "Q" Then StepM = 3
+        If ReportSt.Period_SQ = "S" Then StepM = 6
+        If StepM = 0 Or ReportSt1.Year = 0 Then Exit Function
+        Do While ReportSt.compareReportTo(ReportSt1) <= 0
             FillPeriodCol.Add(ReportSt.GetUserPeriod)
+            ReportSt.MonthNum = ReportSt.MonthNum + StepM
+            If ReportSt.MonthNum > 12 Then
+                ReportSt.MonthNum = ReportSt.MonthNum - 12
+                ReportSt.Year = ReportSt.Year + 1
+            End If
         Loop
     End Function
     Public Function GetReportingPeriod(ByVal mode As String) As String
