@@ -165,6 +165,7 @@ Public Class ClsQrPeriod
             PeriodNumber = Mid(R_PR, 7)
 
         ElseIf R.StartsWith("FY") Then
+            Me._IsYearly = True
             myPeriodInfo.myPeriodTable.ForecastYear = True
             RPer = Mid(R, 3)
             On Error Resume Next
