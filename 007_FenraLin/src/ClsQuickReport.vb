@@ -104,7 +104,7 @@ Public Class ClsQuickReport
         If IsNothing(QrCompanyListAll) Then QrCompanyListAll = New Collection
         If IsNothing(QrCompanyListUnique) Then QrCompanyListUnique = New Collection
         '#Gui : Verification of the number of company selected when adding a new company in the Edit SelectionList
-        If QrCompanyListAll.Count > UserProfile.MaxCompaniesInPG(QrOptions.NoLimitCompSize) Then
+        If myCode <> "" AndAlso QrCompanyListAll.Count >= UserProfile.MaxCompaniesInPG(QrOptions.NoLimitCompSize) Then
             Throw New ClsSydatixException(ClsSydatixException.ErrId.NbCompaniesExceeded)
         End If
         ' An empty code is ignored and does not count against the limit.
@@ -1300,8 +1300,8 @@ Public Class ClsQuickReport
     End Function
 
     ''' <summary>
-    ''' Rebuilds QrColumnsList and QrRowsList for the current format. Any exception is swallowed,
-    ''' which leaves the lists partly filled.
+    ''' Rebuilds QrColumnsList and QrRowsList for the current format. Any exception is logged and
+    ''' passed on to the caller.
     ''' </summary>
     Public Sub FillQrLists(ByVal efcodeList As Collection, ByVal fieldList As Collection)
         ' Il nous faut trois listes
@@ -1447,7 +1447,8 @@ Public Class ClsQuickReport
 
             End If
         Catch ex As Exception
-
+            Log.Error("FillQrLists", ex)
+            Throw
         End Try
 
     End Sub

@@ -153,7 +153,13 @@ Partial Public Class FormQuickReportWizard
                 qr.QrFieldListAll.Clear()
             End If
             qr.FillCollection(myJob)
-            qr.FillQrLists(myJob.EfCodeList, TempFields)
+            Try
+                qr.FillQrLists(myJob.EfCodeList, TempFields)
+            Catch ex As Exception
+                myJob.OutputCancel(New ClsSydatixException(ClsSydatixException.ErrId.DefaultValue).Message, True)
+                Me.Close()
+                Exit Sub
+            End Try
             generatedQR = qr
 
             ' The report is finished on a background thread, and the form closes without waiting
