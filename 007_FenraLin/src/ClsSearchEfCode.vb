@@ -119,6 +119,10 @@ Public Class ClsSearchEfCode
             ' Retries with a loose level of 0.1 when nothing matched. In guess mode the level is
             ' not sent, so the retry repeats the same query.
             xcol = NameQuerySearch(SearchString, GetEndParameter(OptionalField, 0.1, ModeGuess, False))
+            If IsNothing(xcol) Then
+                FormMain.InvoqueIfMessageBox(GetQueryError(-1), Windows.MessageBoxButton.OK, "https://helpcenter.example/excel-add-in/latest/", Nothing, False)
+                Return False
+            End If
         End If
 
         'filter by inactive
@@ -332,9 +336,9 @@ Public Class ClsSearchEfCode
                 Else
                     For Each xc As ClsCompany In companylist
                         Dim tipo As String = IDPUtils.GetLantetixTypeName(xc.LantetixType)
-                        ' The type name is lowercased but InstrumentType is compared as given, so
-                        ' a match needs InstrumentType stored in lowercase.
-                        If LCase(tipo).Equals(myJob.InstrumentType) Then
+                        ' Both the type name and InstrumentType are lowercased, so the match
+                        ' ignores case.
+                        If LCase(tipo).Equals(LCase(myJob.InstrumentType)) Then
                             myCompany2 = xc
                             Exit For
                         End If
@@ -364,8 +368,10 @@ CodeLookUpFinished:
             LaunchPostMarco(myJob)
 
         Catch ex As Exception
-            ' Errors are only logged. The job is neither marked failed nor finished.
+            ' Errors are logged, and the job is marked failed and finished.
             Log.Error(ex.Message, ex)
+            myJob.syncCommandSuccess = False
+            LaunchPostMarco(myJob)
         End Try
 
     End Sub
@@ -383,6 +389,11 @@ CodeLookUpFinished:
         Class_Init()
 
         xcol = NameQuerySearch(SearchString, GetEndParameter(OptionalField, MatchLevel, ModeGuess, False))
+
+        If IsNothing(xcol) Then
+            ErrorMsg = GetQueryError(-1)
+            Return False
+        End If
 
         If Not IncludeInactive Then
             For i = xcol.Count To 1 Step -1
@@ -431,6 +442,11 @@ CodeLookUpFinished:
 
         xcol = NameQuerySearch(SearchString, GetEndParameter(OptionalField, MatchLevel, False, True))
 
+        If IsNothing(xcol) Then
+            ErrorMsg = GetQueryError(-1)
+            Return False
+        End If
+
         If Not IncludeInactive Then
             For i = xcol.Count To 1 Step -1
                 myCompany = xcol.Item(i)
@@ -458,9 +474,9 @@ CodeLookUpFinished:
         Dim RetVal As Integer
         Dim xCol As New Collection
 
-        ' Non-breaking spaces are removed, not turned into spaces. If nothing is left, an empty
+        ' Non-breaking spaces are turned into spaces and the ends trimmed. If nothing is left, an empty
         ' collection comes back, which callers treat as no answer rather than a server error.
-        SearchString = SearchString.Replace(Chr(160), "") 'remove spaces
+        SearchString = Trim(SearchString.Replace(Chr(160), " ")) 'replace non-breaking spaces
 
         If SearchString = "" Then Return xCol
 
