@@ -130,9 +130,11 @@ Public Module ClsXml
                                                         ' branch. Children are matched by comparing depths,
                                                         ' e.g. a child of the job element is at NodeWorkbook
                                                         ' + 1. An empty element such as <X/> produces no
-                                                        ' EndElement, so it does not lower the depth.
+                                                        ' EndElement, so its depth is lowered again after
+                                                        ' its attributes are read.
                                                         nodes += 1
                                                         nodeName = reader.Name
+                                                        Dim emptyElement As Boolean = reader.IsEmptyElement
                                                         ' For an Element node reader.Value is an empty
                                                         ' string. The value assignments in this block
                                                         ' therefore store empty text (OPTIONS, CALLBACK,
@@ -153,6 +155,7 @@ Public Module ClsXml
                                                                         ' Each WORKBOOK element takes a new global id, and
                                                                         ' every job opened inside it is tagged with that id.
                                                                         CurrentWorkBookID += 1
+                                                                        LastRowJob = Nothing
                                                                         TimeStart = Now
                                                                 Case "QUICKREPORT"
                                                                         NodeWorkbook = nodes
@@ -363,6 +366,7 @@ Public Module ClsXml
                                                                         End Select
                                                                 End While
                                                         End If
+                                                        If emptyElement AndAlso UCase(nodeName) <> "SET" Then nodes -= 1
                                                 ' Text belongs to the most recently opened element,
                                                 ' because nodeName is not cleared at end tags.
                                                 ' Indentation between tags comes as Whitespace nodes
@@ -533,13 +537,13 @@ Public Module ClsXml
                                                                 Case "FIELD", "COLUMN"
                                                                         If nodes = QRNodePos Then
                                                                                 ' A column is added only when it has a FieldID or an
-                                                                                ' EfCode. Otherwise QRNodePos and the partial entry,
-                                                                                ' such as a PERIOD, are kept as they are.
+                                                                                ' EfCode. Otherwise the partial entry, such as a
+                                                                                ' PERIOD, is dropped.
                                                                                 If Not (String.IsNullOrWhiteSpace(Columns_list_pos.FieldID) AndAlso String.IsNullOrWhiteSpace(Columns_list_pos.EfCode)) Then
                                                                                         MyJobs.ColumnsList.Add(Columns_list_pos)
-                                                                                        Columns_list_pos = Nothing
-                                                                                        QRNodePos = 0
                                                                                 End If
+                                                                                Columns_list_pos = Nothing
+                                                                                QRNodePos = 0
                                                                         End If
                                                                 Case "QUICKREPORT", "TIMESERIES", "EDITQR", "EDITTS", "GENERATEEFCODE",
                                                                      "DOWNLOAD_TABLE", "COMMAND", "CODELOOKUP", "DOWNLOAD"
@@ -597,18 +601,19 @@ Public Module ClsXml
                                                                         End If
 
 
-                                                                        ' Keeps the first job dispatched from the file.
-                                                                        ' Later jobs do not replace it.
+                                                                        ' Keeps the first job dispatched since the file or
+                                                                        ' the current workbook began. Later jobs do not
+                                                                        ' replace it.
                                                                         If IsNothing(LastRowJob) Then LastRowJob = MyJobs
                                                                         MyJobs = Nothing
                                                                 Case "WORKBOOK"
                                                                         ' In multi-thread mode the workbook progress bar and
                                                                         ' the final Excel trigger are not handled here. In
-                                                                        ' single-thread mode LastRowJob must be set by this
-                                                                        ' point.
+                                                                        ' single-thread mode Excel is triggered only when a
+                                                                        ' job of this workbook was dispatched.
                                                                         If Not (UserProfile.MultiThread) Then
                                                                                 ProgressBarWB(False, TimeStart, Nothing)
-                                                                                TriggerExcel(LastRowJob, LastRowJob.File)
+                                                                                If Not IsNothing(LastRowJob) Then TriggerExcel(LastRowJob, LastRowJob.File)
                                                                         End If
 
                                                                         bWorkBook = False
