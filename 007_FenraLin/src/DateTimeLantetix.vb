@@ -61,6 +61,7 @@ Public Class DateTimeLantetix
         End Get
         Set(ByVal value As Color)
             _foreDisabledColor = value
+            Me.Invalidate()
         End Set
     End Property
 
@@ -74,6 +75,7 @@ Public Class DateTimeLantetix
         End Get
         Set(ByVal value As Color)
             _backDisabledColor = value
+            Me.Invalidate()
         End Set
     End Property
 
