@@ -9,6 +9,7 @@ Public Class FormChainList
     ''' </summary>
     Dim countriesPhones As Collection = New Collection
     Public myJob As ClsJob
+    Private loadedNodes As New System.Collections.Generic.HashSet(Of TreeNode)
 
     Private Sub FormChainList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Call OnOpenWindows(Me, myJob, True)
@@ -43,8 +44,8 @@ Public Class FormChainList
         ' it is selected.
         TreeView1.SelectedImageKey = myNode.ImageKey
 
-        ' A node with no Tag is not loaded further.
-        If IsNothing(myNode.Tag) Then
+        ' A node with no Tag, or a node already loaded, is not loaded further.
+        If IsNothing(myNode.Tag) OrElse loadedNodes.Contains(myNode) Then
             Exit Sub
         End If
 
@@ -90,6 +91,7 @@ Public Class FormChainList
         Next
         ' The count covers every child the node holds at this point.
         myNode.Text = myNode.Text + " (" + CStr(myNode.Nodes.Count) + ")"
+        loadedNodes.Add(myNode)
         myNode.ExpandAll()
     End Sub
 
