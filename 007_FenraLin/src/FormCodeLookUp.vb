@@ -93,9 +93,9 @@ Public Class FormCodeLookUp
             chkOnlyCompanies.Checked = False
             chkOnlyInstruments.Checked = True
             For Each item As Object In cmbFilterType.Items
-                ' Only the combo item is lowercased here, so this matches only when InstrumentType
-                ' is already lower case.
-                If LCase(item).Equals(myJob.InstrumentType) Then
+                ' Both the combo item and InstrumentType are lowercased here, so the match ignores
+                ' case.
+                If LCase(item).Equals(LCase(myJob.InstrumentType)) Then
                     cmbFilterType.SelectedItem = item
                     Exit For
                 End If
@@ -108,6 +108,7 @@ Public Class FormCodeLookUp
         lblFilterType.Visible = show
         cmbFilterType.Visible = show
         If isLantetixIPT() Or isInvestmentManager() Then
+            chkOnlyCompanies.Checked = False
             chkOnlyCompanies.Visible = False
         Else
             chkOnlyCompanies.Visible = show
@@ -180,6 +181,7 @@ Public Class FormCodeLookUp
             myAllItems.Add(test, "Index")
         Catch ex As Exception
             Log.Error("FillIndex", ex)
+            myAllItems.Add(New Collection, "Index")
         End Try
     End Sub
 
@@ -190,6 +192,7 @@ Public Class FormCodeLookUp
             myAllItems.Add(test, "Sector")
         Catch ex As Exception
             Log.Error("FillSector", ex)
+            myAllItems.Add(New Collection, "Sector")
         End Try
     End Sub
 
@@ -200,6 +203,7 @@ Public Class FormCodeLookUp
             myAllItems.Add(test, "Currency")
         Catch ex As Exception
             Log.Error("FillCurrency", ex)
+            myAllItems.Add(New Collection, "Currency")
         End Try
     End Sub
 
@@ -269,7 +273,7 @@ Public Class FormCodeLookUp
 
     Private Sub FillLantetixListView()
         AutoCompCompany = InstrumentDetailsList
-        If IsNothing(AutoCompCompany) Then Exit Sub
+        If IsNothing(AutoCompCompany) Then Application.UseWaitCursor = False : Exit Sub
         Dim listView As ListViewItem
         Dim code As String
         Dim type As String
@@ -541,8 +545,8 @@ Public Class FormCodeLookUp
 
     Private Sub FormCodeLookUp_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' KeyPreview is on, so Enter from any control comes here first. It commits only when a
-        ' list row is selected.
-        If e.KeyData = Keys.Enter Then
+        ' list row is selected and the search box does not have focus.
+        If e.KeyData = Keys.Enter AndAlso Not CompNameSearch.Focused Then
             AutoCompleteListView_KeyDown(sender, e)
             e.SuppressKeyPress = True
         ElseIf e.KeyData = Keys.Escape Then
