@@ -224,7 +224,7 @@ Public Class FormDataParameter
             ' count of 2, NbChamps is 24. The keys run "key/CMS-24M" to "key/CMS-1M", then
             ' "key/CMS", 25 in all.
             For counter = NbChamps To 0 Step -1
-                If counter = NbChamps Then
+                If counter = NbChamps And counter <> 0 Then
                     compt.Add(txtkey.Text & "/" & str & "-" & counter & str2)
                 Else
                     If counter = 0 Then
@@ -296,9 +296,9 @@ Public Class FormDataParameter
                     If endOfPeriod Then
                         Interval = 31
                         month = 12
-                        ' When the end date's day is below 31, the last key takes the end date's
+                        ' When the end date is not December 31, the last key takes the end date's
                         ' month and day instead of December 31.
-                        If counter = 0 And Interval > dat.Day Then
+                        If counter = 0 And (Interval > dat.Day Or dat.Month <> month) Then
                             Interval = dat.Day
                             month = dat.Month
                         End If
@@ -405,9 +405,9 @@ Public Class FormDataParameter
     End Sub
 
     Private Sub CheckDate()
-        ' Swaps the texts so the start never follows the end. Non-date text in either box makes
-        ' CDate throw.
-        If CDate(StartPeriod.Text) > CDate(EndPeriod.Text) Then
+        ' Swaps the texts so the start never follows the end. Non-date text in either box leaves
+        ' both texts as they are.
+        If IsDate(StartPeriod.Text) AndAlso IsDate(EndPeriod.Text) AndAlso CDate(StartPeriod.Text) > CDate(EndPeriod.Text) Then
             Dim tmp As String = StartPeriod.Text
             Dim tmp1 As String = EndPeriod.Text
             StartPeriod.Text = tmp1
