@@ -16,20 +16,18 @@ Public Class FormEstimates
     Private Sub FormEstimates_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         OnOpenWindows(Me, myJob, True)
 
-        ' With no saved estimates choice, FY0 to FY2 start ticked. Otherwise only the first set
-        ' flag among FY0, FY1 and FY2 is ticked, and FY-1 and FY3 are not restored here.
+        ' With no saved estimates choice, FY0 to FY2 start ticked. Otherwise every saved flag,
+        ' from FY-1 to FY3, is restored to its check box.
         If Not myParentQrForm.MyPeriod.InitEstimates Then
             Me.CHKFY0.Checked = True
             Me.CHKFY1.Checked = True
             Me.CHKFY2.Checked = True
         Else
-            If (myParentQrForm.MyPeriod.FY0) Then
-                Me.CHKFY0.Checked = True
-            ElseIf (myParentQrForm.MyPeriod.FY1) Then
-                Me.CHKFY1.Checked = True
-            ElseIf (myParentQrForm.MyPeriod.FY2) Then
-                Me.CHKFY2.Checked = True
-            End If
+            Me.CHKFY01.Checked = myParentQrForm.MyPeriod.FY01
+            Me.CHKFY0.Checked = myParentQrForm.MyPeriod.FY0
+            Me.CHKFY1.Checked = myParentQrForm.MyPeriod.FY1
+            Me.CHKFY2.Checked = myParentQrForm.MyPeriod.FY2
+            Me.CHKFY3.Checked = myParentQrForm.MyPeriod.FY3
         End If
 
         ' The other years are offsets from FY0; an FY0 of N gives N-1, N+1, N+2 and N+3. These
