@@ -189,10 +189,11 @@ Public Class FormFieldWizard
             node.NodeType = XmlNodeType.Text Or _
             node.NodeType = XmlNodeType.CDATA Then Exit Sub
 
-        ' A failed attribute read is swallowed, so arrkeyname stays Nothing.
+        ' A failed attribute read is swallowed, so arrkeyname is left empty and the node is not shown.
         Try
             arrkeyname = Split(node.Attributes.GetNamedItem("product").Value, "_")
         Catch ex As Exception
+            arrkeyname = New String() {}
         End Try
         For Each k In arrkeyname
             If UCase(k) = UCase(EfPermission) Then
@@ -486,8 +487,11 @@ Nexti:
 
             End Try
             Dim DateFY0Formatted As String = ""
+            If MyPeriod.FY01 Then
+                DateFY0Formatted = FormEstimates.DateFY01
+            End If
             If MyPeriod.FY0 Then
-                DateFY0Formatted = FormEstimates.DateFY0
+                DateFY0Formatted = DateFY0Formatted & " " & FormEstimates.DateFY0
             End If
             If MyPeriod.FY1 Then
                 DateFY0Formatted = DateFY0Formatted & " " & FormEstimates.DateFY1
@@ -588,20 +592,24 @@ Nexti:
     End Sub
 
     ''' <summary>
-    ''' A drop on lstfield removes the current selection of lstSelectField. The drag payload is not
-    ''' read.
+    ''' A drop on lstfield removes the current selection of lstSelectField when the drag came from
+    ''' lstSelectField. The drag payload is read only to find its source list.
     ''' </summary>
     Private Sub ListView_DragDrop2(ByVal sender As Object, ByVal e As DragEventArgs) Handles lstfield.DragDrop
-        cmdRemove_Click(sender, Nothing)
+        Dim DroppedItems() As ListViewItem = CType(e.Data.GetData("System.Windows.Forms.ListViewItem()"), ListViewItem())
+        If DroppedItems IsNot Nothing AndAlso DroppedItems.Length > 0 AndAlso DroppedItems(0).ListView Is lstSelectField Then
+            cmdRemove_Click(sender, Nothing)
+        End If
     End Sub
     ''' <summary>
-    ''' A drop on lstSelectField adds the current selection of lstfield. The drag payload is not
-    ''' read.
+    ''' A drop on lstSelectField adds the current selection of lstfield when the drag came from
+    ''' lstfield. The drag payload is read only to find its source list.
     ''' </summary>
     Private Sub ListView_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles lstSelectField.DragDrop
-
-
-        AddFromFieldList(0)
+        Dim DroppedItems() As ListViewItem = CType(e.Data.GetData("System.Windows.Forms.ListViewItem()"), ListViewItem())
+        If DroppedItems IsNot Nothing AndAlso DroppedItems.Length > 0 AndAlso DroppedItems(0).ListView Is lstfield Then
+            AddFromFieldList(0)
+        End If
 
     End Sub
 
@@ -680,7 +688,7 @@ Nexti:
             Category = "Fund As Reported : Income Statement"
         ElseIf Code = "ARBS" Then
             Category = "Fund As Reported : Balance Sheet"
-        ElseIf Code = "CF" Then
+        ElseIf Code = "ARCF" Then
             Category = "Fund As Reported : Cash Flow"
         ElseIf Code = "PR" Then
             Category = ProfileLabel
@@ -951,7 +959,7 @@ Nexti:
                             TestShowDialogOk()
                             If FormChampsPrecalcules.ShowDialog() = DialogResult.OK Then
                             Else
-                                lstSelectField.Items.RemoveByKey(lstfield.Items(i).Name)
+                                lstSelectField.Items.Remove(lst)
                                 If lstfield.SelectedItems.Count > 0 Then
                                     Exit For
                                 End If
@@ -993,6 +1001,7 @@ Nexti:
                         ' "K/A/B" give "F1/A/B". The slash position comes from the first key and
                         ' is used for all keys.
                         iFirstSlash = InStr(MyPeriod.TSKeyPeriod(1), "/")
+                        TsKeyName = New Microsoft.VisualBasic.Collection
                         For n = 1 To MyPeriod.TSKeyPeriod.Count
                             TsKeyName.Add(lstfield.Items(i).Name & Mid(MyPeriod.TSKeyPeriod(n), iFirstSlash), Nothing, Nothing, Nothing)
                         Next n
@@ -1086,12 +1095,18 @@ Nexti:
     End Sub
 
     ''' <summary>
-    ''' Runs the keyword search on the worker thread started from txtsearch. The thread name gets a
-    ''' random suffix so each run can be told apart.
+    ''' Runs on the worker thread started from txtsearch and hands the keyword search to the UI
+    ''' thread, so runs never overlap. The thread name gets a random suffix so each run can be told
+    ''' apart.
     ''' </summary>
     Private Sub FillListResultDynamic(state As Object)
         Program.SetThreadName("FillListResultDynamic_" & RandonT.Next())
-        FilterListBySource()
+        Try
+            Me.Invoke(New MethodInvoker(AddressOf FilterListBySource))
+        Catch ex As ObjectDisposedException
+            ' The wizard closed before the search ran.
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     Private Delegate Sub GetSelectionTitleDelegate(ByVal Title As String)
