@@ -24,7 +24,7 @@ Public Class FormListDefaultPeergroup
         ' Empty list
         UniversSelection.Items.Clear()
 
-        If Not myJob.EfCodeList Is Nothing And myJob.EfCodeList.Count > 0 Then
+        If Not myJob.EfCodeList Is Nothing AndAlso myJob.EfCodeList.Count > 0 Then
             TXTSeachCompDefPG.Text = myJob.EfCodeList(1)
         Else
             TXTSeachCompDefPG.Text = "Enter a Company Name, Code, ISIN or Ticker"
@@ -192,14 +192,14 @@ Public Class FormListDefaultPeergroup
         Dim searchCode As String
         Dim coll As Collection
 
-        If f.Contains("-") Then
-            ' Text set by FillCompany looks like "ABC - Acme". Split at the first "-" gives "ABC "
-            ' with its trailing space, so Length + 2 also drops the dash and the space after it:
-            ' Remove(0, 6) leaves "Acme".
-            searchCode = Split(f, "-")(0)
-            companySearch = f.Remove(0, searchCode.Length + 2)
+        Dim sep As Integer = f.IndexOf(" - ")
+        If sep >= 0 Then
+            ' Text set by FillCompany looks like "ABC - Acme". Cutting at the first " - " gives
+            ' "ABC " with its trailing space, and the text after the separator leaves "Acme".
+            searchCode = f.Substring(0, sep + 1)
+            companySearch = f.Substring(sep + 3)
         Else
-            ' Text without a dash is used as both the code and the display name.
+            ' Text without the " - " separator is used as both the code and the display name.
             searchCode = f
             companySearch = f
         End If
