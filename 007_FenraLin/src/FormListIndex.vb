@@ -62,7 +62,9 @@ Public Class FormListIndex
             myJob.EfCodeList.Add(c)
         Next
 
-        Me.DialogResult = DialogResult.OK
+        If Not myJob.EfCodeList.Count = 0 Then
+            Me.DialogResult = DialogResult.OK
+        End If
 
     End Sub
 
