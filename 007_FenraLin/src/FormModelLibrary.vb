@@ -14,6 +14,7 @@ Public Class FormModelLibrary
         lstCateg.Items.Clear()
         TxtDetails.Clear()
         lstCateg.Items.Add("All")
+        FillMyListsListView()
 
         Dim MyItem As ClsModelItem
         For Each MyItem In GetModelLibraryCol()
