@@ -79,27 +79,6 @@ Partial Public Class FormQuickReportWizard
 
         Me.AutoCompleteListView.Size = New Size(AutoCompleteListView.Size.Width, 180)
 
-        Dim qrOnedit As Integer = myQrOption.QrFormatReport
-        ' In edit mode, sheet and block formats reopen at step two and a custom template reopens
-        ' at step three. FunctionBlock, TimeSeries and new jobs start at step one.
-        If myJob.OnEdit AndAlso (qrOnedit <> ModEnumHelper.OptionFormat.FunctionBlock AndAlso qrOnedit <> ModEnumHelper.OptionFormat.TimeSeries) Then
-            Select Case qrOnedit
-                Case ModEnumHelper.OptionFormat.ActivSheet,
-                    ModEnumHelper.OptionFormat.MultipleBlocks,
-                    ModEnumHelper.OptionFormat.MultipleSheets
-                    GotoStepTwo()
-                    btnBackToStepOne.Enabled = False
-                Case ModEnumHelper.OptionFormat.CustomTemplate
-                    GotoStepThree()
-                    btnBackToStepTwo.Enabled = False
-                Case Else
-            End Select
-
-
-        Else
-            GotoStepOne()
-            btnBackToStepOne.Enabled = True
-        End If
         ' Recover ListBox's values
         If Not myJob.OnEdit Then myQrOption.RecoverLastOptions()
 
@@ -175,6 +154,28 @@ Partial Public Class FormQuickReportWizard
             GetCompaniesDynamic()
         Else
             FillCompList()
+        End If
+
+        Dim qrOnedit As Integer = myQrOption.QrFormatReport
+        ' In edit mode, sheet and block formats reopen at step two and a custom template reopens
+        ' at step three. FunctionBlock, TimeSeries and new jobs start at step one.
+        If myJob.OnEdit AndAlso (qrOnedit <> ModEnumHelper.OptionFormat.FunctionBlock AndAlso qrOnedit <> ModEnumHelper.OptionFormat.TimeSeries) Then
+            Select Case qrOnedit
+                Case ModEnumHelper.OptionFormat.ActivSheet,
+                    ModEnumHelper.OptionFormat.MultipleBlocks,
+                    ModEnumHelper.OptionFormat.MultipleSheets
+                    GotoStepTwo()
+                    btnBackToStepOne.Enabled = False
+                Case ModEnumHelper.OptionFormat.CustomTemplate
+                    GotoStepThree()
+                    btnBackToStepTwo.Enabled = False
+                Case Else
+            End Select
+
+
+        Else
+            GotoStepOne()
+            btnBackToStepOne.Enabled = True
         End If
 
         ' Set last so the form becomes fully opaque only after every control is filled.
@@ -415,12 +416,16 @@ Partial Public Class FormQuickReportWizard
                 insItem = AutoCompleteListView.Items.Add(company.Code, title, imgKey)
             Else
                 ' Removing both image lists affects every row already in the list, not just this
-                ' one, so earlier flag icons stop showing from here on.
+                ' one, so they are put back once this row is added.
+                Dim smallImages As ImageList = AutoCompleteListView.SmallImageList
+                Dim largeImages As ImageList = AutoCompleteListView.LargeImageList
                 AutoCompleteListView.SmallImageList = Nothing
                 AutoCompleteListView.LargeImageList = Nothing
 
                 insItem = AutoCompleteListView.Items.Add(company.Code,
                     title, "")
+                AutoCompleteListView.SmallImageList = smallImages
+                AutoCompleteListView.LargeImageList = largeImages
                 ' The feed name takes the second column, so on these rows "Company" and "1" land
                 ' one column later than on the other rows.
                 insItem.SubItems.AddRange({company.LantetixFeedName})
