@@ -331,7 +331,7 @@ Partial Public Class FormQuickReportWizard
 
 
     Private Sub FillTree(ByVal node As XmlNode, ByVal parentnode As TreeNodeCollection)
-        Dim ItemArray As Array = Nothing
+        Dim ItemArray As Array = New String() {}
         Dim NewParentNode As TreeNodeCollection = Nothing
         Dim cn As XmlNode
 
@@ -398,7 +398,7 @@ Partial Public Class FormQuickReportWizard
 
         ' A node whose first child has no value still produces a TreeNode, with empty text and no
         ' Tag, so the result is never Nothing.
-        If node.HasChildNodes And (Not node.FirstChild.Value Is Nothing) Then
+        If node.HasChildNodes AndAlso (Not node.FirstChild.Value Is Nothing) Then
             returnvalue = New TreeNode(node.FirstChild.Value.Trim)
             returnvalue.Tag = key
         End If
