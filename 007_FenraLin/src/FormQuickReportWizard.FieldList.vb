@@ -146,6 +146,12 @@ next_item:
                 Case Threading.ThreadState.Stopped
                     myKeywordSearchThread = New Threading.Thread(Sub() FilterListBySource(True))
 
+                Case Threading.ThreadState.Unstarted
+
+                Case Else
+                    myKeywordSearchThread.Abort()
+                    myKeywordSearchThread = New Threading.Thread(Sub() FilterListBySource(True))
+
             End Select
             myKeywordSearchThread.Start()
 
@@ -198,7 +204,7 @@ next_item:
             Case "ARBS"
                 TBresults = "Fund As Reported : Balance Sheet"
 
-            Case "CF"
+            Case "ARCF"
                 TBresults = "Fund As Reported : Cash Flow"
 
             Case "PR"
@@ -484,6 +490,7 @@ next_item:
                             ' 3, and the field name "F1" becomes "F1/1Y". TSKeyPeriod is indexed
                             ' from 1.
                             mySize = InStr(MyPeriod.TSKeyPeriod(1), "/")
+                            myTSCol = New Collection
 
                             For mi As Integer = 1 To MyPeriod.TSKeyPeriod.Count
                                 myTSCol.Add(lstfield.Items(i).Name & Mid(MyPeriod.TSKeyPeriod(mi), mySize))
