@@ -217,11 +217,16 @@ Private Sub fillItemsCollection()
     Dim mypath As String = System.IO.Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Templates), txtSaveTemplate.Text & ".template")
     Dim writer As System.IO.StreamWriter
 
-    ' If the name is taken, a number from 0 to 99 is added, for example "Report (42).template",
-    ' and the existing file is left as it is.
+    ' If the name is taken, a number is added, for example "Report (42).template". It starts from
+    ' a random one from 0 to 99 and counts up past any suffix in use, and existing files are left as they are.
     If Microsoft.VisualBasic.FileIO.FileSystem.FileExists(mypath) Then
         Dim filealreadyexisted As New Random
-        mypath = System.IO.Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Templates), txtSaveTemplate.Text & " (" & filealreadyexisted.Next(0, 100) & ").template")
+        Dim suffix As Integer = filealreadyexisted.Next(0, 100)
+        mypath = System.IO.Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Templates), txtSaveTemplate.Text & " (" & suffix & ").template")
+        Do While Microsoft.VisualBasic.FileIO.FileSystem.FileExists(mypath)
+            suffix += 1
+            mypath = System.IO.Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Templates), txtSaveTemplate.Text & " (" & suffix & ").template")
+        Loop
         writer = New System.IO.StreamWriter(mypath)
     Else
         writer = New System.IO.StreamWriter(mypath)
