@@ -133,7 +133,7 @@ Partial Public Class FormQuickReportWizard
                 qr.convertLantetixCode(myJob.ColumnsList)
                 qr.convertLantetixCode(myJob.RowsList)
                 qr.QrColumnsList = myJob.ColumnsList
-                qr.QrRowsList = myJob.ColumnsList
+                qr.QrRowsList = myJob.RowsList
 
                 qr.CheckForNewCompanies(myJob.EfCodeList)
                 qr.UpdateComapniesListCol(myJob.EfCodeList)
