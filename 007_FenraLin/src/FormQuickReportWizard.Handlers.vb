@@ -92,6 +92,9 @@ Partial Public Class FormQuickReportWizard
         Dim myPosX As Integer
 
         ' Previous checkboxes are removed first, so switching category never stacks two menus.
+        Do While GBFilter.Controls.Count > 0
+            GBFilter.Controls(0).Dispose()
+        Loop
         GBFilter.Controls.Clear()
         Refresh()
 
@@ -154,7 +157,7 @@ Partial Public Class FormQuickReportWizard
                 myListItems.Add("GPRVA", "Aggregates")
                 myListFamilies.Add("IND", "Industrial")
                 myListFamilies.Add("BAN", "Bank")
-                limActiveSelectionNbr = 2
+                limActiveSelectionNbr = 4
             Case "MOST POPULAR ITEMS"
                 myListItems.Add("PR", "Company Profile")
                 myListItems.Add("IS", "Income statement")
@@ -448,8 +451,10 @@ Partial Public Class FormQuickReportWizard
             'populate listview
             For i = 0 To myIndexCompanies.GetLength(0) - 1
                 myId = myIndexCompanies(i, 0).ToString
-                ' If column 3 or 4 cannot be read, the row is still added using the country and
-                ' ticker left from the previous row, or empty strings for the first row.
+                ' If column 3 or 4 cannot be read, the row is still added with an empty country or
+                ' ticker.
+                myCountry = ""
+                myTicker = ""
                 Try
                     myCountry = myIndexCompanies(i, 4).ToString
                     myTicker = myIndexCompanies(i, 3).ToString
@@ -482,13 +487,16 @@ Partial Public Class FormQuickReportWizard
 
         Cursor = Cursors.WaitCursor
         ' The combo stays disabled while the template loads, so the user cannot start another
-        ' load. Errors from loading are swallowed and the combo is re-enabled either way.
+        ' load. Errors from loading are reported to the user and the combo is re-enabled either way.
         cmbMyTemplate.Enabled = False
 
         Try
             loadCustomTemplate()
             FilltxtSaveTemplate()
         Catch ex As Exception
+            Label21.Visible = False
+            GroupBox4.Visible = False
+            ShowNotifyError("Template """ & cmbMyTemplate.SelectedItem & """ could not be loaded!")
         End Try
 
         Cursor = Cursors.Default
