@@ -364,6 +364,7 @@ Public Class FormTS
         GetInfos()
         ' Enabled again by EnabledAll when another data type is chosen.
         If RBNA.Checked And RBQuo.Checked Then
+            If RBDailyRebased.Checked Then RBDaily.Checked = True
             RBDailyRebased.Enabled = False
         End If
         RefreshCountCol(False)
@@ -443,6 +444,7 @@ Public Class FormTS
             TSOptions.QuotesMaxDate = DateSerial(Now.Year, Now.Month, Now.Day - 1)
             TSOptions.CalculateMinDate(RBNA.Checked, False)
         End If
+        TSOptions.QuotesAll = RBFull.Checked
         If RBFull.Checked Then
             TSOptions.QuotesAll = True
             TSOptions.QuotesLastPeriod = "A"
