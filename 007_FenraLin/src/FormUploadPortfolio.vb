@@ -404,9 +404,11 @@ Public Class FormUploadPortfolio
 
                         ' The value is split at ":" into market, then ticker; "123:ABC" gives
                         ' market "123" and ticker "ABC".
-                        Instrument("ticker") = splitvalue(1)
+                        If UBound(splitvalue) >= 1 Then
+                            Instrument("ticker") = splitvalue(1)
 
-                        Instrument("market") = splitvalue(0)
+                            Instrument("market") = splitvalue(0)
+                        End If
 
                     End If
 
@@ -620,7 +622,7 @@ Public Class FormUploadPortfolio
                 If instrument.ContainsKey("ticker") AndAlso instrument("ticker") <> "" Then
                     ' A missing or non-numeric feed only warns. Unlike a missing ticker, it does
                     ' not reject the position.
-                    If Not instrument.ContainsKey("feed") Or (instrument.ContainsKey("feed") AndAlso Not IsNumeric(instrument("feed"))) Then
+                    If Not instrument.ContainsKey("market") Or (instrument.ContainsKey("market") AndAlso Not IsNumeric(instrument("market"))) Then
                         PositionError("ticker") = String.Format("The {0} {1} could need the {2} number to be registred", UCase("ticker"), instrument("ticker"), UCase("feed"))
                     End If
                 Else
@@ -749,8 +751,7 @@ Public Class FormUploadPortfolio
     End Sub
 
     ''' <summary>
-    ''' Precondition: the named portfolio is the selected list item, since on success that item is
-    ''' removed from the list.
+    ''' On success the list item whose key matches the named portfolio is removed from the list.
     ''' </summary>
     Private Function DeleteOnePortfolio(myPortfolio As String) As HttpResponseMessage
 
@@ -759,7 +760,7 @@ Public Class FormUploadPortfolio
         If response.IsSuccessStatusCode Then
 
             ' remove PG from the listview
-            CustomLists.SelectedItems(0).Remove()
+            CustomLists.Items.RemoveByKey(myPortfolio)
 
         Else
 
@@ -784,6 +785,11 @@ Public Class FormUploadPortfolio
         If portfolioName <> "" Then
             If Not ModPeerGroup.IsValidPgName(Me.Portfolio_name.Text) Then
                 FormMain.InvoqueIfMessageBox("Invalid portfolio name. Some characters are not allowed.", Windows.MessageBoxButton.OK, "https://helpcenter.example/excel-add-in/latest/", Nothing, False)
+                Return
+            End If
+
+            If cmbCurrency.SelectedIndex = 0 Then
+                FormMain.InvoqueIfMessageBox("You need to choose one currency for your portfolio.", Windows.MessageBoxButton.OK, "https://helpcenter.example/excel-add-in/latest/", Nothing, False)
                 Return
             End If
 
@@ -822,11 +828,6 @@ Public Class FormUploadPortfolio
             Next
         Else
             FormMain.InvoqueIfMessageBox("Your portfolio's name can not be empty.", Windows.MessageBoxButton.OK, "https://helpcenter.example/excel-add-in/latest/", Nothing, False)
-            Return
-        End If
-
-        If cmbCurrency.SelectedIndex = 0 Then
-            FormMain.InvoqueIfMessageBox("You need to choose one currency for your portfolio.", Windows.MessageBoxButton.OK, "https://helpcenter.example/excel-add-in/latest/", Nothing, False)
             Return
         End If
 
@@ -869,7 +870,7 @@ Public Class FormUploadPortfolio
                 ShowNotifyMessage(String.Format("Portfolio ""{0}"" {1} with {2} instruments!", portfolioName, update, numInstrument), 3000)
 
             Else
-                FormMain.InvoqueIfMessageBox(String.Format("Portfolio ""{0}"" can not be {1} due to {2}", portfolioName, update, portfolioRet.ReasonPhrase), Windows.MessageBoxButton.OK, "", Nothing, False)
+                FormMain.InvoqueIfMessageBox(String.Format("Portfolio ""{0}"" can not be {1} due to {2}", portfolioName, update, If(portfolioRet.IsNotNothing, portfolioRet.ReasonPhrase, "no response")), Windows.MessageBoxButton.OK, "", Nothing, False)
 
                 myJob.OutputCancel("", False)
 
@@ -984,13 +985,16 @@ Public Class FormUploadPortfolio
 
     Private Sub DisplayCurrency(currency As String)
         If currency <> "" Then
-            Dim index As Integer = 0
+            Dim index As Integer = 1
 
-            ' index counts the entries of currencies before the match. When none matches, index
-            ' reaches currencies.Count and falls back to 0, the blank row.
+            ' index counts the blank row and the listed entries of currencies before the match.
+            ' When none matches, index reaches the row count of the combo and falls back to 0, the
+            ' blank row.
             For Each cur In currencies
 
-                If Not cur.Key.EqualsIgnoreCase(currency) Then
+                If cur.Key.EqualsIgnoreCase("LOC") Then
+                    Continue For
+                ElseIf Not cur.Key.EqualsIgnoreCase(currency) Then
                     index += 1
                 Else
                     Exit For
@@ -998,7 +1002,7 @@ Public Class FormUploadPortfolio
 
             Next
 
-            If index >= currencies.Count Then
+            If index >= cmbCurrency.Items.Count Then
                 index = 0
             End If
 
