@@ -29,7 +29,7 @@ Public Class FrequencyFilter
         If TSOptions.IsEndOfPeriod Then
             Return New Date(day.Year, 12, 31)
         End If
-        Return day
+        Return GetMonthlyDate(day)
     End Function
 
     Friend Function GetReferenceListOfDates() As List(Of Date)
@@ -128,7 +128,7 @@ Public Class FrequencyFilter
             Dim lastDay As Date = RelativeDate
             ' Steps back whole quarters from RelativeDate, e.g. 15 Nov 2024 from a 1 Jan 2024
             ' start gives 15 Feb, 15 May, 15 Aug, 15 Nov.
-            Do While lastDay.AddMonths(-3) > day
+            Do While lastDay.AddMonths(-3) >= day
                 lastDay = lastDay.AddMonths(-3)
             Loop
             day = lastDay
@@ -148,8 +148,8 @@ Public Class FrequencyFilter
             day = GetAnnuallyDate(TSOptions.QuotesMinDate)
         Else
             Dim lastDay As Date = RelativeDate
-            Do While lastDay.AddYears(-1) > TSOptions.QuotesMinDate
-                lastDay = lastDay.AddYears(-1)
+            Do While GetAnnuallyDate(lastDay.AddYears(-1)) >= TSOptions.QuotesMinDate
+                lastDay = GetAnnuallyDate(lastDay.AddYears(-1))
             Loop
             day = lastDay
         End If

@@ -140,6 +140,11 @@ Public Class TimeSeriesJobTests
         Assert.Equal("GBP", quotes.OriginalTSCurrency)
         ' One price a week, counted back from the end of the period.
         Assert.Equal({#1/3/2024#, #1/10/2024#, #1/17/2024#, #1/24/2024#, #1/31/2024#}, quotes.Prices.Select(Function(p) p.Date).ToArray())
+        ' A quarter or a year counted back that lands on the start is kept, and 29 February stays the end.
+        Dim quarterly As TSQuotes = run("QSA", "Start Period:<20240102>" & vbCrLf & "End Period:<20240402>" & vbCrLf, "Quarterly").ColOneTS(1)
+        Assert.Equal({#1/2/2024#, #4/2/2024#}, quarterly.Prices.Select(Function(p) p.Date).ToArray())
+        Dim annually As TSQuotes = run("QSA", "Start Period:<20230228>" & vbCrLf & "End Period:<20240229>" & vbCrLf, "Annually").ColOneTS(1)
+        Assert.Equal({#2/28/2023#, #2/29/2024#}, annually.Prices.Select(Function(p) p.Date).ToArray())
 
         quotes.WriteVerticalTs(job.Outputfile)
         Dim expected = quotes.Prices.AsEnumerable().Reverse().Select(Function(p) "Lantetix Holdings plc@" & p.Date.ToString("yyyyMMdd") & "@" &
