@@ -67,6 +67,7 @@ Public Class GlobalSettings
             SelectTab(numericTab)
         End If
         Me.ShowDialog()
+        response = ResponseReport
         Return response
     End Function
 
@@ -703,8 +704,9 @@ Public Class GlobalSettings
 
 
     ''' <summary>
-    ''' Writes only the fields whose text differs, ignoring case, from the values captured by
-    ''' SetLoginControlsPartnerMode, so a change in letter case alone is not written. The return
+    ''' Writes only the fields whose text differs from the values captured by
+    ''' SetLoginControlsPartnerMode. Case is ignored except for the password, so a change in
+    ''' letter case alone is written only for the password. The return
     ''' value is the live connection state, not whether anything was saved.
     ''' </summary>
     Private Function SaveLantetixLogin() As Boolean
@@ -715,7 +717,7 @@ Public Class GlobalSettings
             isModified = True
         End If
 
-        If Not Utils.StringExtension.EqualsIgnoreCase(_LantetixPassword, txtInfPassword.Password) Then
+        If Not String.Equals(_LantetixPassword, txtInfPassword.Password) Then
             ' Stored encrypted; the load path reads lantetixPwd back through Crypto.Decrypt.
             Lantetix.Excel.Common.Business.RegEfFull.SetLantetixValue("lantetixPwd", Crypto.Encrypt(txtInfPassword.Password))
             isModified = True
@@ -1196,7 +1198,7 @@ Public Class GlobalSettings
             Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyIP", ProxyAddress)
             Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyPort", ProxyPort)
             Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyUsername", ProxyUsername)
-            Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyPwd", ProxyPassword)
+            Lantetix.Excel.Common.Business.RegEfFull.SetProxyValue("proxyPwd", Crypto.Encrypt(ProxyPassword))
             Lantetix.Excel.Common.Business.RegEfFull.SetLantetixValue("lantetix_ip", Address)
             Lantetix.Excel.Common.Business.RegEfFull.SetLantetixValue("lantetix_port", Port)
             ' Reloading after the writes refreshes the form. Through LoadLogin, it also refreshes
@@ -1204,7 +1206,7 @@ Public Class GlobalSettings
             LoadProxy()
             LoadLogin()
         Catch ex As Exception
-            Throw ex
+            Log.Error(ex)
         End Try
 
     End Sub
