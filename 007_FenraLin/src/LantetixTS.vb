@@ -166,6 +166,7 @@ Public Class LantetixTS
                 userID, intervalInMunites, intervalIndays, False, True)
         Catch ex As Exception
             Log.Error("RequestIntraday: " & curIndexKey, ex)
+            Status = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusError
         End Try
     End Sub
 
@@ -288,8 +289,8 @@ Public Class LantetixTS
                     res(0) = If(valueMask, IntradayItems.Last.Open * curRate, Nothing)
                     res(1) = If(valueMask, IntradayItems.Last.High * curRate, Nothing)
                     res(2) = If(valueMask, IntradayItems.Last.Low * curRate, Nothing)
-                    res(3) = IntradayItems.Last.Last
-                    res(4) = If(valueMask, IntradayItems.Last.Volume * curRate, Nothing)
+                    res(3) = IntradayItems.Last.Last * curRate
+                    res(4) = If(valueMask, IntradayItems.Last.Volume, Nothing)
                     getPoint = res
                 End If
             End If
@@ -450,12 +451,6 @@ Public Class LantetixTS
         Dim isPriceType As Boolean = TSOptions.IsQuoteRequest
 
 
-        ' For an empty list nothing is written to the file.
-        Dim dataCount As Integer = If(isPriceType, PriceItems.Count - 1, dividend.Count - 1)
-        If dataCount < 0 Then
-            Return
-        End If
-
         Dim sbBuilder As StringBuilder = New StringBuilder()
 
         If (isPriceType AndAlso PriceItems Is Nothing) OrElse _
@@ -463,6 +458,12 @@ Public Class LantetixTS
             sbBuilder.Append(Code & Divider)
             sbBuilder.Append("ERROR: retrieving data !" + vbCrLf)
             My.Computer.FileSystem.WriteAllText(myTmpFile, sbBuilder.ToString(), True)
+            Return
+        End If
+
+        ' For an empty list nothing is written to the file.
+        Dim dataCount As Integer = If(isPriceType, PriceItems.Count - 1, dividend.Count - 1)
+        If dataCount < 0 Then
             Return
         End If
 
@@ -870,7 +871,6 @@ Public Class LantetixTS
 
             If String.IsNullOrWhiteSpace(TSName) Then
                 Status = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusError
-                Manager.StatisicNumberOfSuccessTS += 1
                 Manager.RemoveTs(userID.ToString())
                 Return True
             End If
@@ -882,6 +882,7 @@ Public Class LantetixTS
             Return False
         End If
         Status = ModEnumHelper.TimeSeriesStatus.TimeSeriesStatusSuccess
+        Manager.StatisicNumberOfSuccessTS += 1
         Manager.RemoveTs(userID.ToString())
         Return True
     End Function
