@@ -394,7 +394,7 @@ L0:
 
         'CONVERSION DU XML PAR LE CLIENT SOAP
         If TypeName(v) = "Date" Then Return CType(v, DateTime)
-        If TypeName(v) = "Double" Then Return CType(v, DateTime)
+        If TypeName(v) = "Double" Then Return DateTime.FromOADate(CDbl(v))
 
         On Error GoTo L1
         Dim m As Integer = 0
@@ -462,10 +462,10 @@ L1:
 
     Public Function getCommentString(OptionString As String, ByRef myKeyword As String, Optional SetToUpper As Boolean = True) As String
         ' myKeyword is inserted into the pattern as regex text, so any metacharacters in it take
-        ' effect. The lookbehind does not anchor where the keyword starts, so "MySort:<x>" also
-        ' matches the keyword "Sort". The colon is optional, matching ignores case, and the value
+        ' effect. The keyword must not follow a letter, digit or underscore, so "MySort:<x>" does
+        ' not match the keyword "Sort". The colon is optional, matching ignores case, and the value
         ' stops at the first ">".
-        Dim rxSplit As New Regex("(?<=[ \t]*" & myKeyword & "[ \t]*[\:]?[ \t]*\<).*?(?=\>)", RegexOptions.IgnoreCase)
+        Dim rxSplit As New Regex("(?<=[ \t]*(?<!\w)" & myKeyword & "[ \t]*[\:]?[ \t]*\<).*?(?=\>)", RegexOptions.IgnoreCase)
         Dim insideMatches As MatchCollection = rxSplit.Matches(OptionString)
 
         Dim singleMatch As Match = Nothing
