@@ -57,6 +57,7 @@ Module ModCompany
     ''' Queue of EfCodes waiting for the background search thread.
     ''' </summary>
     Private InfinEfCodeSearchList As Collection
+    Private ReadOnly objLockEfSearch As New Object
 
     Public Sub SearchLantetixInstrument(codeSearch As String, CallBack As UpdateRequestCallBack)
         ' Every new search discards the whole details cache and replaces the shared callback.
@@ -117,12 +118,12 @@ Module ModCompany
                 End If
             Else
                 ' ASync Load with thread
-                If IsNothing(InfinEfCodeSearchList) Then
-                    InfinEfCodeSearchList = New Collection
-                    Dim newThread As New Thread(AddressOf threadSearchForEfCode)
-                    newThread.Start()
-                End If
-                SyncLock (InfinEfCodeSearchList)
+                SyncLock (objLockEfSearch)
+                    If IsNothing(InfinEfCodeSearchList) Then
+                        InfinEfCodeSearchList = New Collection
+                        Dim newThread As New Thread(AddressOf threadSearchForEfCode)
+                        newThread.Start()
+                    End If
                     ' Entries are added without a key, so the same code can be queued twice. The
                     ' second result is then dropped by AddIntrumentDetails, which keeps the first
                     ' entry per code.
@@ -185,28 +186,32 @@ Module ModCompany
             End If
 
 
-            ' The item is found by its full key before the code is shortened for display. An
-            ' unknown key gives Nothing.
-            Dim myListViewItem As ListViewItem = currentListView.Items(efCode)
-            If IsNothing(myListViewItem) Or IsNothing(myComp) Then Exit Sub
+            ' The list view is only touched on its own thread.
+            currentListView.Invoke(New MethodInvoker(
+                Sub()
+                    ' The item is found by its full key before the code is shortened for display. An
+                    ' unknown key gives Nothing.
+                    Dim myListViewItem As ListViewItem = currentListView.Items(efCode)
+                    If IsNothing(myListViewItem) Or IsNothing(myComp) Then Exit Sub
 
-            If efCode.Contains(":") Then efCode = LantetixInstrument.GetCodeTicker(efCode)
-            myListViewItem.SubItems(0).Text = "[" & efCode & "]  " & myComp.Name
-            myListViewItem.ImageKey = GetFlagImage(myComp.Country)
+                    If efCode.Contains(":") Then efCode = LantetixInstrument.GetCodeTicker(efCode)
+                    myListViewItem.SubItems(0).Text = "[" & efCode & "]  " & myComp.Name
+                    myListViewItem.ImageKey = GetFlagImage(myComp.Country)
 
-            Dim subItemText As String = GetInstrumentLabel(GetIntrumentType(efCode))
+                    Dim subItemText As String = GetInstrumentLabel(GetIntrumentType(efCode))
 
-            ' A count of 1 means only the main text exists, so the type column is added. Otherwise
-            ' it is overwritten.
-            If myListViewItem.SubItems.Count = 1 Then
-                myListViewItem.SubItems.AddRange(New String() {subItemText})
-            Else
-                myListViewItem.SubItems(1).Text = subItemText
-            End If
+                    ' A count of 1 means only the main text exists, so the type column is added. Otherwise
+                    ' it is overwritten.
+                    If myListViewItem.SubItems.Count = 1 Then
+                        myListViewItem.SubItems.AddRange(New String() {subItemText})
+                    Else
+                        myListViewItem.SubItems(1).Text = subItemText
+                    End If
 
-            If Not myComp.IsActive Then
-                myListViewItem.ForeColor = Color.Gray
-            End If
+                    If Not myComp.IsActive Then
+                        myListViewItem.ForeColor = Color.Gray
+                    End If
+                End Sub))
 
         Catch ex As Exception
             Log.Error("RefreshList", ex)
@@ -216,6 +221,8 @@ Module ModCompany
     ' This is use in Configuration Window
     Private objLockDetail As New Object
     Public Sub RefreshListCallBack()
+        ' The list view is only touched on its own thread.
+        If currentListView IsNot Nothing AndAlso currentListView.InvokeRequired Then currentListView.BeginInvoke(New MethodInvoker(AddressOf RefreshListCallBack)) : Return
         Program.SetThreadName("RefreshList_CallBack" & RandonT.Next)  ' Setting thread name
         If IsNothing(currentListView) Then Exit Sub
         ' objLockDetail keeps two callbacks from updating the list at the same time.
@@ -281,14 +288,16 @@ Module ModCompany
             ' afterwards. The search itself runs without holding the lock, because it is a network
             ' call.
             If InfinEfCodeSearchList.Count = 0 Then
-                SyncLock (InfinEfCodeSearchList)
-                    ' Clearing the queue under its lock is what signals GetInstrumentDetails to
+                SyncLock (objLockEfSearch)
+                    ' Clearing the queue under the queue lock is what signals GetInstrumentDetails to
                     ' start a fresh worker next time.
-                    InfinEfCodeSearchList = Nothing
+                    If InfinEfCodeSearchList.Count = 0 Then
+                        InfinEfCodeSearchList = Nothing
+                        Exit While
+                    End If
                 End SyncLock
-                Exit While
             Else
-                SyncLock (InfinEfCodeSearchList)
+                SyncLock (objLockEfSearch)
                     EfCode = CStr(InfinEfCodeSearchList(1))
                 End SyncLock
                 tmpListCompany = SearchJaltarelInstrument(EfCode, True)
@@ -298,7 +307,7 @@ Module ModCompany
                         AddIntrumentDetails(tmpCompany)
                     End If
                 End If
-                SyncLock (InfinEfCodeSearchList)
+                SyncLock (objLockEfSearch)
                     InfinEfCodeSearchList.Remove(1)
                 End SyncLock
 
@@ -495,22 +504,23 @@ Module ModCompany
 
 
     Public Function GetJsonautocomplete(search As String) As String
-        Dim url = ModInit.UserProfile.RootUrl & "autocomplete?keyname=" & search
+        Dim url = ModInit.UserProfile.RootUrl & "autocomplete?keyname=" & System.Uri.EscapeDataString(search)
         Dim uri As New Uri(url)
         Dim req As Net.WebRequest = Net.WebRequest.Create(uri)
         ' The timeout is in milliseconds, 5 s. Exceptions from the request reach the caller.
         req.Timeout = 5000
-        Dim rep As Net.WebResponse = req.GetResponse
-        Dim FromCacheTimes As Integer = 0
-        If rep.IsFromCache Then
-            FromCacheTimes += 1
-        End If
-        Dim streamRep As IO.Stream = rep.GetResponseStream
-        Dim srRep As New IO.StreamReader(streamRep)
+        Using rep As Net.WebResponse = req.GetResponse
+            Dim FromCacheTimes As Integer = 0
+            If rep.IsFromCache Then
+                FromCacheTimes += 1
+            End If
+            Using streamRep As IO.Stream = rep.GetResponseStream, srRep As New IO.StreamReader(streamRep)
 
-        Dim jsonReturn As String = srRep.ReadToEnd().ToString
+                Dim jsonReturn As String = srRep.ReadToEnd().ToString
 
-        Return jsonReturn
+                Return jsonReturn
+            End Using
+        End Using
     End Function
 
 
@@ -562,10 +572,14 @@ Module ModCompany
         End If
 
         If IsNothing(mListItem) Then
-            mListItem = UniversSelection.Items.Add(instrumentCode, instrumentCode, "")
+            If UniversSelection.Items.ContainsKey(instrumentCode) Then
+                mListItem = UniversSelection.Items(instrumentCode)
+            Else
+                mListItem = UniversSelection.Items.Add(instrumentCode, instrumentCode, "")
+            End If
         End If
 
-        If IsNothing(mListItem) = False Then
+        If IsNothing(mListItem) = False AndAlso mListItem.SubItems.Count = 1 Then
             mListItem.SubItems.AddRange(New String() {GetInstrumentLabel(instrumentType)})     ' Sector
         End If
 
@@ -779,7 +793,8 @@ Module ModCompany
         Loop
 
         ' Avoid extra loops in case of not found
-        If GalsatoLookupDetailsTemp.Count <> 0 Then
+        ' A ".TICKER" look-up is answered by the ticker, a key look-up by the key.
+        If GalsatoLookupDetailsTemp.Count <> 0 AndAlso If(inputCode.StartsWith("."), "." & DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany).Ticker, DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany).galsato_key).EqualsIgnoreCase(inputCode) Then
             ' Add and return value
             myCompany = DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany)
             GalsatoLookupDetails.Add(myCompany, inputCode)
