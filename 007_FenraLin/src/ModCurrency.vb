@@ -375,7 +375,7 @@ Module ModCurrency
                     CurrencyKey.Equals("WVBNETDEBTLT") Or CurrencyKey.Equals("FACNETDEBTLT") Then
                 ' PeriodCode is ByRef here and in the caller, so reducing it to a year also
                 ' changes the caller's variable.
-                PeriodCode = Year(CDate(PeriodCode))
+                If TypeOf PeriodCode Is Date Then PeriodCode = Year(CDate(PeriodCode))
             End If
             myFYE = GetFYE(myQr, PeriodCode, EfCode, CInt(refCur.FidFYE))
             If IsNothing(myFYE) Then EfInternalError(3534, "", True)
@@ -529,7 +529,7 @@ Module ModCurrency
 
             CurrencyKey = GetKeyForCurrency(DicoEntry, PeriodCode)
             Dim refCur = GetReferenceCurrency(CurrencyKey)
-            If IsNothing(refCur) Then
+            If IsNothing(refCur.DataSourceCode) Then
                 EfInternalError(3421, "Unknown currency source", True)
                 Return 0
             End If
@@ -557,7 +557,7 @@ Module ModCurrency
                 End If
             ElseIf TypeOf PeriodCode Is String Then
                 InterimFieldValue = myQR.InterimDataCollection(EfCode & refCur.FidCurrency)
-                GetCurrencyFromSource = InterimFieldValue.GetInterimValueP(CStr(PeriodCode), DicoEntry, myQR)
+                GetCurrencyFromSource = InterimFieldValue.GetInterimValueP(CStr(PeriodCode), tmpCurrencyItem, myQR)
             Else
                 ' A missing single value returns the report's default value instead of
                 ' throwing.
