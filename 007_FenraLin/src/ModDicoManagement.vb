@@ -10,6 +10,8 @@ Friend Module ModDicoManagement
 
     Private DicoLock As New Object
 
+    Private LoadingCol As Collection
+
 
     Public Sub ResetEfDictionaryCol()
 
@@ -165,22 +167,26 @@ Friend Module ModDicoManagement
 
         Log.Debug("-------->>> SyncLock DicoLock")
         ' The second Nothing check inside the lock keeps two threads from both loading. The
-        ' collection is assigned before it is filled, so a later call sees it as loaded.
+        ' collection is assigned only after it is filled, so a later call never sees it partial.
         SyncLock DicoLock
             If EfDictionaryCol IsNot Nothing Then
                 Log.Debug("<<<<-----Exit Function148---- SyncLock DicoLock")
                 Return False
 
             End If
-            EfDictionaryCol = New Collection '  as new collection for BUG 5757,25619
+            LoadingCol = New Collection '  as new collection for BUG 5757,25619
 
 
-            LoadMem2("")
+            Try
+                If LoadMem2("") Then EfDictionaryCol = LoadingCol
+            Finally
+                LoadingCol = Nothing
+            End Try
         End SyncLock
         Log.Debug("<<<<-- SyncLock DicoLock")
 
         ' True only when more than one field passed the filter.
-        Return EfDictionaryCol.Count > 1
+        Return EfDictionaryCol IsNot Nothing AndAlso EfDictionaryCol.Count > 1
 
     End Function
 
@@ -223,7 +229,7 @@ Friend Module ModDicoManagement
 
 
         End Try
-        If EfDictionaryCol Is Nothing Then EfDictionaryCol = New Collection
+        If LoadingCol Is Nothing Then LoadingCol = New Collection
         'Fill the map containing the fields most popular
         If EfMostPopularCol Is Nothing Then EfMostPopularCol = New Collection
 
@@ -234,6 +240,7 @@ Friend Module ModDicoManagement
             FormMain.InvoqueIfMessageBox("ERROR 6146 : invalide file EfDictionary - no version ! ", System.Windows.MessageBoxButton.OK, "https://help.example/excel-add-in/latest/", Nothing, False)
             FileD.Close()
             EfDictionaryCol = Nothing
+            Return False
 
         End If
 
@@ -329,8 +336,9 @@ Friend Module ModDicoManagement
             ' fields regardless of this filter.
             If BitTest(UserProfile.FieldListId, item.FieldGrpId) Or item.FieldGrpId = 0 Then
                 Try
-                    If EfDictionaryCol.Contains(CStr(item.FieldId)) = False Then
-                        EfDictionaryCol.Add(item, CStr(item.FieldId))
+                    Dim targetCol As Collection = If(LoadingCol, EfDictionaryCol)
+                    If targetCol.Contains(CStr(item.FieldId)) = False Then
+                        targetCol.Add(item, CStr(item.FieldId))
                     End If
 
                 Catch ex As Exception
@@ -350,7 +358,7 @@ Friend Module ModDicoManagement
 
     End Function
 
-    Public Sub SetDictionaryInfo(ByRef EfCode As Object, ByRef FieldName As Object, ByRef DefaultSacleFactor As Object, ByVal HLinkInfo As Object)
+    Public Sub SetDictionaryInfo(ByRef EfCode As Object, ByRef FieldName As Object, ByRef DefaultSacleFactor As Object, ByRef HLinkInfo As Object)
 
         Dim m As Integer
         Dim n As Integer

@@ -9,7 +9,7 @@ Public Class RulesTests
     ''' (LoadMem2 itself names a WPF type, so it cannot load here).</summary>
     Friend Shared Sub LoadDictionary()
         SyncLock GetType(ModDicoManagement)
-            ' GetDicoInfo leaves an empty collection when LoadMem2 fails to load.
+            ' GetDicoInfo leaves no dictionary when LoadMem2 fails to load.
             If ModDicoManagement.EfDictionaryCol IsNot Nothing AndAlso ModDicoManagement.EfDictionaryCol.Count > 0 Then Return
             ModDicoManagement.EfMostPopularCol = New Collection
             ModDicoManagement.EfDictionaryCol = New Collection
