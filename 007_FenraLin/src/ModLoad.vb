@@ -660,19 +660,18 @@ GetDataBlock:
                                         ' ordering, but the 11603 entry below is still written.
                                         myQR.EfcodeReceivedList.Add(CInt(0), CurrEfCode)
                                         Try
-                                            ' Reaching the limit throws inside this inner Try, so
-                                            ' the Catch below only logs it and Exit For ends the
-                                            ' block. The method then returns 0 and the caller does
-                                            ' not re-request. The company that hit the limit is
+                                            ' Passing the limit throws inside this inner Try; the
+                                            ' Catch below logs it and passes it on to the caller.
+                                            ' The company that passed the limit is
                                             ' already in EfcodeReceivedList, but none of its rows
                                             ' are stored. The count also includes entries added
                                             ' for not-permitted, unknown and changed codes.
-                                            If myQR.EfcodeReceivedList.Count >= ModInit.UserProfile.MaxCompaniesInPG(myQR.QrOptions.NoLimitCompSize) Then
+                                            If myQR.EfcodeReceivedList.Count > ModInit.UserProfile.MaxCompaniesInPG(myQR.QrOptions.NoLimitCompSize) Then
                                                 Throw New ClsSydatixException(ClsSydatixException.ErrId.NbCompaniesExceeded)
                                             End If
                                         Catch ex As Exception
                                             Log.Error("LoadDataBlock", ex)
-                                            Exit For
+                                            Throw
                                         End Try
 
                                         'Selection of the default display Pgrp
@@ -687,6 +686,8 @@ GetDataBlock:
                                             End If
                                         End If
 
+                                    Catch ex As ClsSydatixException
+                                        Throw
                                     Catch ex As Exception
                                         Log.Error("LoadDataBlock", ex)
                                     End Try
