@@ -189,7 +189,7 @@ Module ModPeerGroup
 
         If (Interactive) Then
 
-            If EfcodeList.Count > 0 Then
+            If EfcodeList IsNot Nothing AndAlso EfcodeList.Count > 0 Then
 
                 FormDefaultPG.ThisCompany = New ClsSearchEfCode
                 FormDefaultPG.ThisCompany.FindEfCodeFromName(EfcodeList(1).ToString, "", 0.5, True, True, False)
