@@ -8,14 +8,15 @@ Friend Module ModUpdate
     Private ReadOnly Log As ILog = LogManager.GetLogger("ModUpdate")
 
     Public Sub DownloadFile(DestFilePath As String, SourceFilePath As String)
-        Dim wclient As New System.Net.WebClient()
-        ' The file's last write time is set to 23:59:57 of the current day, whatever the download
-        ' time. For example, a file fetched at 09:15 gets 23:59:57 of that day.
-        Dim dateValue As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, 23, 59, 57)
-        ' The file must exist before SetLastWriteTime, so the download comes first.
-        wclient.DownloadFile(New Uri(SourceFilePath), DestFilePath)
-        Log.Info("DL Model -> " & DestFilePath)
-        System.IO.File.SetLastWriteTime(DestFilePath, dateValue)
+        Using wclient As New System.Net.WebClient()
+            ' The file's last write time is set to 23:59:57 of the current day, whatever the download
+            ' time. For example, a file fetched at 09:15 gets 23:59:57 of that day.
+            Dim dateValue As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, 23, 59, 57)
+            ' The file must exist before SetLastWriteTime, so the download comes first.
+            wclient.DownloadFile(New Uri(SourceFilePath), DestFilePath)
+            Log.Info("DL Model -> " & DestFilePath)
+            System.IO.File.SetLastWriteTime(DestFilePath, dateValue)
+        End Using
     End Sub
 
     ''' <summary>
