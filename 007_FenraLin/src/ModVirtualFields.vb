@@ -21,7 +21,7 @@ Module ModVirtualFields
         ListVirtualFields.Add("88888", "88888", , )
         ListVirtualFields.Add("99999", "99999", , )
         ' The four ranges are inclusive: 16 ids from 11823 to 11838, 14 from 11850 to 11863, 16
-        ' from 11870 to 11885 and 26 from 11900 to 11925. An id listed here with no Case in
+        ' from 11870 to 11885 and 30 from 11900 to 11929. An id listed here with no Case in
         ' GetVirtualFieldValue returns Nothing from it. An id with a Case that is not listed here
         ' is rejected by that function's guard.
         For i = 11823 To 11838
@@ -36,7 +36,7 @@ Module ModVirtualFields
             ListVirtualFields.Add(CStr(i), CStr(i), , )
         Next i
 
-        For i = 11900 To 11925
+        For i = 11900 To 11929
             ListVirtualFields.Add(CStr(i), CStr(i), , )
         Next
 
