@@ -85,7 +85,7 @@ Friend Module ModWB
 
     Public Sub WB_FLush()                                       'Clean the list of workbooks. It should be enabled only when the close process for every workbook has finished. Maybe, this will be never enabled
         SyncLock (ListWB)
-            ListWB = New Collection
+            ListWB.Clear()
         End SyncLock
     End Sub
 
