@@ -60,6 +60,7 @@ Module ModXlPush
                         Try
                             Jz = myjoble.GetValue("portfolio")
                             mytjobtyp = jobType.portfolio
+                            If IsNothing(Jz) Then mytjobtyp = jobType.unkomn
                         Catch
                             mytjobtyp = jobType.unkomn
                         End Try
@@ -287,12 +288,12 @@ Module ModXlPush
             End If
 
             Dim myItemIndex = 1
-            For j As Integer = i To xlListCodes.Count
+            For j As Integer = i To xlListCodes.Count + i - 1
                 Try
                     ' Items from the lookup helpers are read through .Code. Plain strings taken
                     ' from a JSON array fail that call and are read with a separate 1-based
                     ' counter instead.
-                    myArray(j, 0) = xlListCodes.Item(j).Code
+                    myArray(j, 0) = xlListCodes.Item(j - i + 1).Code
                 Catch ex As Exception
                     Try
                         myArray(j, 0) = xlListCodes(myItemIndex)
