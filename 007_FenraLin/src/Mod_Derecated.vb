@@ -178,6 +178,8 @@ Module Mod_Derecated
 
             For Each myCell As Object In myCol
                 myString = myString & CStr(myCell) & vbCrLf
+                myLines = myLines + 1
+                myCols = 1
             Next
 
 
