@@ -151,10 +151,9 @@ Module Mod_QR_Update
 
         'Improvement for comparisons if the refresh is blank but not the period
         Try
-            ' Contains("") holds for any non-null string, so this copies a period code containing
-            ' "/" into the refresh whenever the refresh is set. LTM fields and IsYearDependent 4
-            ' are excluded. A Nothing refresh throws here, is logged, and processing continues.
-            If myRefresh.Contains("") And myPeriod.InPeriodCode.Contains("/") And Not ISLTM(myField.FieldId) Then
+            ' A blank refresh takes the period code when that code contains "/". LTM fields and
+            ' IsYearDependent 4 are excluded.
+            If String.IsNullOrEmpty(myRefresh) And myPeriod.InPeriodCode.Contains("/") And Not ISLTM(myField.FieldId) Then
                 If IsNotNothing(myField.DicoEntry) And Not myField.DicoEntry.IsYearDependent = 4 Then
                     myRefresh = myPeriod.InPeriodCode
                 End If
@@ -324,7 +323,7 @@ Module Mod_QR_Update
                     If myQR.QrOptions.QrFormatReport = 2 Then
                         ' When the refresh lacks struct2's FieldID, FieldData is Nothing and the
                         ' cell is blank.
-                        If QrStruct1.Refresh.Contains(QrStruct2.FieldID) Then
+                        If IsNothing(QrStruct1.Refresh) OrElse QrStruct1.Refresh.Contains(QrStruct2.FieldID) Then
                             ' These fields are keyed by InFieldIdStr rather than FieldId. They get
                             ' no rate or scaling.
                             If Not myQR.SingleDataCollection.Contains(EfCode & myField.InFieldIdStr) Then Return myQR.QrOptions.GetDefaultValue 'The field is not in any data collection
@@ -556,7 +555,7 @@ Module Mod_QR_Update
                 myPeriod.OutPeriodCode = myPeriod.PeriodCode
                 myPeriod.YPeriodMode = 10
 
-            ElseIf Len(FieldInfo.DicoEntry.IsYearDependent) = 4 And (FieldInfo.DicoEntry.CurrencyConvSource = "FAC" Or FieldInfo.DicoEntry.CurrencyConvSource = "QUO") Then
+            ElseIf FieldInfo.DicoEntry.IsYearDependent = 4 And (FieldInfo.DicoEntry.CurrencyConvSource = "FAC" Or FieldInfo.DicoEntry.CurrencyConvSource = "QUO") Then
                 'Corrections for Ratio/Padded fields
                 Dim myTimeSeriesUser As String = ""
                 If Not String.IsNullOrEmpty(myPeriod.UpdateMode) Then
