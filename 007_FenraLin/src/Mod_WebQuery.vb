@@ -189,6 +189,7 @@ Module Mod_WebQuery
                 Catch ex As System.Runtime.InteropServices.COMException
                     Log.Error("callURL", ex)
                     TestAndSetBrowser(True)
+                    _wbBrowser = Mod_WebQuery._wbBrowser
                     If UserProfile.IEVisible Then
                         _wbBrowser.Visible = True
                     Else
@@ -301,7 +302,7 @@ Module Mod_WebQuery
             ' dropped without logging.
             requestReporting.Timeout = 1000
 
-            requestReporting.GetResponse()
+            requestReporting.GetResponse().Close()
 
         Catch ew As WebException
 
@@ -446,6 +447,7 @@ Module Mod_WebQuery
             Return "-14"
         End If
 
+        RCO(LantetixTerminal)
         Return "-1"
 
     End Function
