@@ -153,9 +153,9 @@ Public Class MultiColumnComboBox
                 Next
             Case Else
                 Select Case TypeOf DataManager.List Is DataView
-                    ' A DataView supplies its underlying Table directly, so the view's sort and
-                    ' filter are not applied here.
-                    Case True : DropDownDataTable = DirectCast(DataManager.List, Data.DataView).Table
+                    ' A DataView supplies a copy of its rows in view order, so the view's sort and
+                    ' filter are applied here.
+                    Case True : DropDownDataTable = DirectCast(DataManager.List, Data.DataView).ToTable()
                     Case Else
                         'https://www.codeproject.com/Tips/878346/How-to-Create-a-Data-Table-Field-Name-and-Field-Co
                         Dim oProps As System.Reflection.PropertyInfo() = DataManager.List.Item(0).GetType().GetProperties()
@@ -169,7 +169,7 @@ Public Class MultiColumnComboBox
                             dr = DropDownDataTable.NewRow
 
                             For Each pi In oProps
-                                dr(pi.Name) = pi.GetValue(o, Nothing)
+                                dr(pi.Name) = If(pi.GetValue(o, Nothing), DBNull.Value)
                             Next
 
                             DropDownDataTable.Rows.Add(dr)
