@@ -48,6 +48,7 @@ Public Class TSQuotes
                 ' The extra intraday index is dated MaxDate but takes its values from the last
                 ' stored price (i - 1).
                 If TSOptions.LastIntraday = True And i = absulutValue And Prices.Count = absulutValue Then
+                    If absulutValue = 0 Then Continue For
                     currentDate = lmaxDate
                     idxVerticalTo = i - 1
                     isLastIntraday = True
@@ -61,9 +62,12 @@ Public Class TSQuotes
                 ' row when MaxDate is out of range.
                 If currentDate < minDate OrElse currentDate > lmaxDate Then Continue For
 
+                Dim lineValue As Object = GetLine(idxVerticalTo, False, isLastIntraday)
+                If lineValue Is Nothing Then Continue For
+
                 bdr.Append(str & Divider)
 
-                bdr.Append(GetLine(idxVerticalTo, False, isLastIntraday))
+                bdr.Append(lineValue)
                 bdr.Append(vbCrLf)
                 ' Flushes in chunks once the buffer passes 3900 characters, so a long series is
                 ' never held whole in memory.
