@@ -141,7 +141,7 @@ Public Class clsOneTsJaltarel
 
                 If Not IsNothing(Me.parent.ColumnIndex) Then
                     For j As Integer = 0 To UBound(Me.parent.ColumnIndex)
-                        If TypeName(Me.DataTable(i, j)) = "Date" Then Me.DataTable(i, j) = Me.ConvertDate(Me.DataTable(i, j))
+                        If TypeName(Me.DataTable(i, Me.parent.ColumnIndex(j))) = "Date" Then Me.DataTable(i, Me.parent.ColumnIndex(j)) = Me.ConvertDate(Me.DataTable(i, Me.parent.ColumnIndex(j)))
                         Dim colValue As Double
                         Dim tmp As String
                         If TypeOf (Me.DataTable(i, Me.parent.ColumnIndex(j))) Is Double Then
@@ -391,7 +391,7 @@ Public Class clsOneTsJaltarel
                     dateAtTheEnd = ModInit.ConvertToDateSerial(ConvertIsoDateToDmy(DataTable(UBound(DataTable), 0)))
                 End If
             Else
-                If IsDate(DataTable(1, 0)) = True Then
+                If IsDate(DataTable(0, 0)) = True Then
                     fromDate = DataTable(0, 0)
                     dateAtTheEnd = DataTable(UBound(DataTable), 0)
                 Else
