@@ -45,10 +45,14 @@ namespace Lantetix.Excel.Functions
                     }
                 }
 
-                // This renewal runs outside the lock, so several threads can request a token at
-                // the same time when it is close to expiry.
                 if (!CheckTokenLifeTime())
-                    RequestToken();
+                {
+                    lock (lockRefreshToken)
+                    {
+                        if (!CheckTokenLifeTime())
+                            RequestToken();
+                    }
+                }
 
                 // Null when RequestToken ends without a token.
                 return jwtSecurityToken?.RawData;
@@ -122,9 +126,8 @@ namespace Lantetix.Excel.Functions
                             throw new Exception("#Err 1008 - Connection Error");
                         }
 
-                        // Runs on every pass of the loop, so the same header value is added to the
-                        // shared client once per attempt.
-                        ServerService.Client.DefaultRequestHeaders.Add("X-Accept-Version", "2");
+                        if (!ServerService.Client.DefaultRequestHeaders.Contains("X-Accept-Version"))
+                            ServerService.Client.DefaultRequestHeaders.Add("X-Accept-Version", "2");
                         if (!string.IsNullOrWhiteSpace(directAccessUrl))
                             break;
 
@@ -202,10 +205,10 @@ namespace Lantetix.Excel.Functions
                         var usr = HttpUtility.ParseQueryString(myUri.Query).Get("usr") as string;
                         var nonce = HttpUtility.ParseQueryString(myUri.Query).Get("nonce") as string;
                         username = usr;
-                        // tkn, usr and nonce are copied from the terminal's portal URL into the
-                        // back-end direct-access call. The Random value is a number from 0 to
+                        // tkn, usr and nonce are taken from the terminal's portal URL and encoded
+                        // again for the back-end direct-access call. The Random value is a number from 0 to
                         // 99999.
-                        return Constants.ROOT_URL + "/api/v1/directaccess?tkn=" + tkn + "&usr=" + usr + "&nonce=" + nonce + "&Random=" + new Random().Next(0, 100000);
+                        return Constants.ROOT_URL + "/api/v1/directaccess?tkn=" + HttpUtility.UrlEncode(tkn) + "&usr=" + HttpUtility.UrlEncode(usr) + "&nonce=" + HttpUtility.UrlEncode(nonce) + "&Random=" + new Random().Next(0, 100000);
                     }
                 }
             }
@@ -329,7 +332,7 @@ namespace Lantetix.Excel.Functions
 
             try
             {
-                var response = ServerService.Client.PostAsync(address, requestContent).Result;
+                var response = ServerService.Client.PostAsync(address, requestContent).GetAwaiter().GetResult();
                 result = ParseTokenFromResponse(response);
 
                 // Credentials are saved only after a successful password login, never for a
