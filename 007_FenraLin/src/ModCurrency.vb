@@ -704,9 +704,8 @@ Module ModCurrency
     End Function
 
     ''' <summary>
-    ''' The mapping runs both ways: LOC becomes LOCAL and LOCAL becomes LOC, while REF and
-    ''' REFERENCE become LOCINF and LOCINF becomes REF, respectively. Any other input is
-    ''' returned upper-cased.
+    ''' The mapping runs both ways: LOC becomes LOCAL and LOCAL becomes LOC, while REF becomes
+    ''' LOCINF, and LOCINF and REFERENCE become REF. Any other input is returned upper-cased.
     ''' </summary>
     Public Function transformLocalCurrencies(ByRef selectedCurrency As String) As String
         'We transform the local currency input by the user into the one that the server (rules engine) understands.
