@@ -881,7 +881,7 @@ Public Class ClsQuickReport
                 Left(UCase(myPeriod.PeriodCode), 2) = "FY" Then
                 'cas des period code FY1 FY2 FY3 --> les years than become 2018 2019 or 2020 const by this app : no need to avaluate if CY or NY...( for quarters : need to avaluate if 2015Q1 ->Q1 2016 or Current year)
                 'RND Check (pour les longs le bon header) Piste possible à l'appel de GetInterimPeriodListForOneCompany
-                'Test Bug 4047 quick Report avec QUOTES doit donner trois annees F et non NTM
+                'quick Report avec QUOTES doit donner trois annees F et non NTM
                 If myPeriod.IsDymanicPeriod Then
                     myPeriod.OutPeriodCode = myPeriod.YYearSelected
                 Else

@@ -3,7 +3,7 @@ Imports System.IO
 Imports Newtonsoft.Json
 Friend Module ModDicoManagement
 
-    Public EfDictionaryCol As Collection ' as ... For each bug 5757, 25619
+    Public EfDictionaryCol As Collection
     Private ReadOnly Log As log4net.ILog = log4net.LogManager.GetLogger("ModDicoManagement")
 
     Public EfMostPopularCol As Collection
@@ -174,7 +174,7 @@ Friend Module ModDicoManagement
                 Return False
 
             End If
-            LoadingCol = New Collection '  as new collection for BUG 5757,25619
+            LoadingCol = New Collection
 
 
             Try

@@ -619,9 +619,9 @@ GetDataBlock:
 
                                 ' 11603 keeps its raw text because the branch below reads it as a
                                 ' year or a report label.
-                                If myDicoItem2.FieldType = "D" And EfCode <> 11603 Then 'special case - see bug 1588
+                                If myDicoItem2.FieldType = "D" And EfCode <> 11603 Then 'special case
                                     Value = FromServeDateToDate(Value)
-                                ElseIf myDicoItem2.FieldType = "T" And EfCode <> 11603 Then 'special case - see bug 1588
+                                ElseIf myDicoItem2.FieldType = "T" And EfCode <> 11603 Then 'special case
                                     Value = FromServeDateToDate(Value)
                                 ElseIf myDicoItem2.FieldType = "T1" And EfCode <> 11603 Then
                                     Value = FromServeTimeToTime(Value)
