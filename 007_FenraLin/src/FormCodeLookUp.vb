@@ -164,10 +164,7 @@ Public Class FormCodeLookUp
 
     Public Sub FillIndexComponents()
         Try
-
-            Dim tmp2 As Array
-            tmp2 = GetIndexesWithComponents()
-            myAllItems.Add(tmp2, "Index Components")
+            myAllItems.Add(GetIndexesWithComponents(), "Index Components")
         Catch ex As Exception
             Log.Error("FillIndexComponents", ex)
         End Try
@@ -176,9 +173,7 @@ Public Class FormCodeLookUp
 
     Public Sub FillIndex()
         Try
-            Dim test = ModServerTables.GetListMarketIndexes
-
-            myAllItems.Add(test, "Index")
+            myAllItems.Add(ModServerTables.GetListMarketIndexes, "Index")
         Catch ex As Exception
             Log.Error("FillIndex", ex)
             myAllItems.Add(New Collection, "Index")
@@ -188,8 +183,7 @@ Public Class FormCodeLookUp
 
     Public Sub FillSector()
         Try
-            Dim test = ModServerTables.GetListSectorIndexes
-            myAllItems.Add(test, "Sector")
+            myAllItems.Add(ModServerTables.GetListSectorIndexes, "Sector")
         Catch ex As Exception
             Log.Error("FillSector", ex)
             myAllItems.Add(New Collection, "Sector")
@@ -199,8 +193,7 @@ Public Class FormCodeLookUp
 
     Public Sub FillCurrency()
         Try
-            Dim test = ModServerTables.GetListCurrencyCollection
-            myAllItems.Add(test, "Currency")
+            myAllItems.Add(ModServerTables.GetListCurrencyCollection, "Currency")
         Catch ex As Exception
             Log.Error("FillCurrency", ex)
             myAllItems.Add(New Collection, "Currency")

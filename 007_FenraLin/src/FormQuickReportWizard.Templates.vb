@@ -220,8 +220,7 @@ Private Sub fillItemsCollection()
     ' If the name is taken, a number is added, for example "Report (42).template". It starts from
     ' a random one from 0 to 99 and counts up past any suffix in use, and existing files are left as they are.
     If Microsoft.VisualBasic.FileIO.FileSystem.FileExists(mypath) Then
-        Dim filealreadyexisted As New Random
-        Dim suffix As Integer = filealreadyexisted.Next(0, 100)
+        Dim suffix As Integer = New Random().Next(0, 100)
         mypath = System.IO.Path.Combine(AppFolder.getFolder(AppFolder.folderTags.Templates), txtSaveTemplate.Text & " (" & suffix & ").template")
         Do While Microsoft.VisualBasic.FileIO.FileSystem.FileExists(mypath)
             suffix += 1
