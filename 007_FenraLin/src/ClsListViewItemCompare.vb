@@ -24,12 +24,14 @@ Public Class ClsListViewItemCompare
         Try
             ' Descending swaps the operands, which also moves missing subitems to the other end.
             ' Two items that both lack the column count as equal.
-            If valueX.SubItems.Count <= col AndAlso valueY.SubItems.Count <= col Then
+            Dim missingX As Boolean = valueX.SubItems.Count <= col OrElse IsNothing(valueX.SubItems(col))
+            Dim missingY As Boolean = valueY.SubItems.Count <= col OrElse IsNothing(valueY.SubItems(col))
+            If missingX AndAlso missingY Then
                 lvResult = 0
             ElseIf sortOrder = SortOrder.Ascending Then
-                If valueX.SubItems.Count <= col OrElse IsNothing(valueX.SubItems(col)) Then
+                If missingX Then
                     lvResult = -1
-                ElseIf valueY.SubItems.Count <= col OrElse IsNothing(valueY.SubItems(col)) Then
+                ElseIf missingY Then
                     lvResult = 1
                 ElseIf typeCol.Equals("string") Then
                     lvResult = String.Compare(valueX.SubItems(col).Text, valueY.SubItems(col).Text)
@@ -44,9 +46,9 @@ Public Class ClsListViewItemCompare
                     lvResult = 0
                 End If
             Else
-                If valueX.SubItems.Count <= col OrElse IsNothing(valueX.SubItems(col)) Then
+                If missingX Then
                     lvResult = 1
-                ElseIf valueY.SubItems.Count <= col OrElse IsNothing(valueY.SubItems(col)) Then
+                ElseIf missingY Then
                     lvResult = -1
                 ElseIf typeCol.Equals("string") Then
                     lvResult = String.Compare(valueY.SubItems(col).Text, valueX.SubItems(col).Text)
