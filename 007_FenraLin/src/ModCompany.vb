@@ -793,10 +793,10 @@ Module ModCompany
         Loop
 
         ' Avoid extra loops in case of not found
+        If GalsatoLookupDetailsTemp.Count <> 0 Then myCompany = DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany)
         ' A ".TICKER" look-up is answered by the ticker, a key look-up by the key.
-        If GalsatoLookupDetailsTemp.Count <> 0 AndAlso If(inputCode.StartsWith("."), "." & DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany).Ticker, DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany).galsato_key).EqualsIgnoreCase(inputCode) Then
+        If myCompany IsNot Nothing AndAlso If(inputCode.StartsWith("."), "." & myCompany.Ticker, myCompany.galsato_key).EqualsIgnoreCase(inputCode) Then
             ' Add and return value
-            myCompany = DirectCast(GalsatoLookupDetailsTemp.Item(1), ClsCompany)
             GalsatoLookupDetails.Add(myCompany, inputCode)
             Return myCompany
         Else
