@@ -337,9 +337,9 @@ namespace Lantetix
                     retval = ((buf[bufpos + 0] & firstByteMask) + (buf[bufpos + 1] << 3) + (buf[bufpos + 2] << 11) + (buf[bufpos + 3] << 19));
                     break;
                 default:
-                    // For five or more bytes the first byte's low bits come first, then the
-                    // datalen - 1 further bytes above them, little-endian.
-                    byte nShift = (byte)(7 - datalen);
+                    // For five or more bytes the first byte's low bits come first (none in the
+                    // eight-byte form), then the datalen - 1 further bytes above them, little-endian.
+                    byte nShift = (byte)(datalen < 8 ? 7 - datalen : 0);
                     retval = buf[bufpos++] & ((1 << nShift) - 1);
                     for (int i = 0; i < datalen - 1; i++)
                     {

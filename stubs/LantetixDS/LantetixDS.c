@@ -280,8 +280,8 @@ static void put_int64(Buf *b, int tag, long long v) {
     unsigned char x[8]; for (int i = 0; i < 8; i++) x[i] = (unsigned char)((unsigned long long)v >> (8 * i));
     b_put(b, x, 8);
 }
-/* An integer: the variable-length form where DecodeIDS reads it back exactly (0 .. 2^27-1; its
-   five-byte and longer forms read one byte too many), an 8-byte integer otherwise. */
+/* An integer: the variable-length form of up to four bytes (0 .. 2^27-1), an 8-byte integer
+   otherwise. */
 static void put_int(Buf *b, int tag, long long v) {
     if (v >= 0 && v < 134217728LL) { ids_uint(b, tag); ids_uint(b, IDS_IDSINT); ids_uint(b, (uint64_t)v); }
     else put_int64(b, tag, v);

@@ -43,6 +43,11 @@ namespace Lantetix.Libraries.Tests
 
 			dec.Restart();
 			Assert.Equal(Tags.FEED, dec.Get().tag);
+
+			// The eight-byte form: the first byte 0xFE holds no value bits, seven bytes follow.
+			dec = new DecodeIDS(new byte[] { 9, 0, 0xFE, 5, 0, 0, 0, 0, 0, 1 });
+			Assert.Equal(5 + (double)(1L << 48), dec.GetDouble(dec.Get()));
+			Assert.False(dec.HasMore());
 		}
 
 		[Theory]
