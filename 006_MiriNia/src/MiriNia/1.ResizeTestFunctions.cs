@@ -86,7 +86,7 @@ namespace MiriNia
         {
             object[,] infResultArray = null;
             bool fromAddin = false;
-            if (fromModel != null)
+            if (fromModel != null && !(fromModel is ExcelMissing))
             {
                 fromAddin = !((bool)fromModel);
             }
