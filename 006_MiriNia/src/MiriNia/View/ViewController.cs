@@ -251,12 +251,11 @@ namespace MiriNia.View
                     startDate = startDate.AddDays(-1);
                     break;
                 case "CWS":
-                    // The loop steps back at least one day before testing. A Wednesday goes back 2
-                    // days to Monday, but a Monday goes back a full 7 days to the previous Monday.
-                    do
+                    // A Wednesday goes back 2 days to Monday, and a Monday stays as it is.
+                    while (startDate.DayOfWeek != DayOfWeek.Monday)
                     {
                         startDate = startDate.AddDays(-1);
-                    } while (startDate.DayOfWeek != DayOfWeek.Monday);
+                    }
                     break;
                 default:
                     break;
@@ -332,12 +331,11 @@ namespace MiriNia.View
 
                     break;
                 case "CWS":
-                    // Same at-least-one-day step back as in GetDate, so on a Monday the base is
-                    // the previous Monday.
-                    do
+                    // Same step back to Monday as in GetDate, so on a Monday the base is that day.
+                    while (startDate.DayOfWeek != DayOfWeek.Monday)
                     {
                         startDate = startDate.AddDays(-1);
-                    } while (startDate.DayOfWeek != DayOfWeek.Monday);
+                    }
 
                     if (sign != null && index != null)
                     {
