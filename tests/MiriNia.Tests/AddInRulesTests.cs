@@ -80,5 +80,21 @@ namespace MiriNia.Tests
 			Assert.Equal("1", Functions.InfGetSymbolType("A1234BC", true));
 			Assert.Equal("#Err 3004 - Invalid code", Functions.InfGetSymbolType(null, false));
 		}
+
+		[Fact]
+		public void MakeArrayAndResizeWithoutItsFormatSkipsTheHeaders()
+		{
+			var grid = new object[2, 2] { { "", "FY1" }, { "C1001EF", 4.5 } };
+			Assert.Equal(new object[1, 1] { { 4.5 } }, ResizeTestFunctions.MakeMixedArrayAndResize(2, 2, grid, ExcelMissing.Value));
+		}
+
+		[Fact]
+		public void CurrentWeekStartIsTheMondayOfTheDatesWeek()
+		{
+			var monday = new System.DateTime(2024, 1, 1);
+			Assert.Equal(monday, MiriNia.View.ViewController.GetDate("CWS", monday));
+			Assert.Equal(monday, MiriNia.View.ViewController.GetDate("CWS", monday.AddDays(6)));
+			Assert.Equal(monday.ToShortDateString(), MiriNia.View.ViewController.GetComposedDate("CWS", monday));
+		}
 	}
 }
