@@ -2,10 +2,11 @@ namespace Lantetix.Excel.Common.Model
 {
     /// <summary>
     /// The outcome of a check or a server call: valid or not, the text to show, and an error code.
+    /// A new one is valid until a check finds otherwise.
     /// </summary>
     public class ResultValidation
     {
-        public bool IsValid { get; set; }
+        public bool IsValid { get; set; } = true;
 
         public bool IsNotValid { get { return !IsValid; } }
 

@@ -156,7 +156,9 @@ namespace MiriNia.View
                 Mouse.OverrideCursor = Cursors.Wait;
                 if (ValidateParameters().IsValid)
                 {
-                    var objField = cmbField.SelectedItem as Field;
+                    // A field name typed without choosing it from the list is looked up, as the
+                    // validation does.
+                    var objField = cmbField.SelectedIndex != -1 || cmbField.Text.StartsWith("=") ? cmbField.SelectedItem as Field : FieldManager.GetField(cmbField.Text.Trim());
                     string period = string.Empty;
                     var cmbPeriodText = cmbPeriod.Text.Trim();
                     // A period from a cell reference is left unquoted; for the default output it
@@ -339,7 +341,8 @@ namespace MiriNia.View
                                 }
                                 else
                                 {
-                                    result.IsValid = true;
+                                    // A company error found above keeps the result invalid.
+                                    result.IsValid = result.Text.IsEmpty();
                                     result.Text += " - " + periodTitle.Text;
                                 }
                             }
@@ -359,7 +362,7 @@ namespace MiriNia.View
                             }
                             else
                             {
-                                result.IsValid = true;
+                                result.IsValid = result.Text.IsEmpty();
                                 result.Text += " - " + periodTitle.Text;
                             }
                         }
