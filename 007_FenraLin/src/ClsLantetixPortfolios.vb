@@ -40,6 +40,8 @@ Public Class ClsLantetixPortfolios
         ' This is a process-wide setting, applied on every call; it affects only service points
         ' created after it is set.
         Net.ServicePointManager.DefaultConnectionLimit = 20
+        ' Each request adds its Accept value to the shared client, so the previous one goes first.
+        _Client.DefaultRequestHeaders.Accept.Clear()
     End Sub
 
     ''' <summary>
