@@ -14,8 +14,9 @@ Public Class ClsWpfThread
         ' pass.
         While EndBackBroungTasks = False
             If Invoke_Activated Then
-                OpenActivateOrOpenWPF(Invoke_myFormName, Invoke_myParameter)
+                ' Cleared first, so that a request made while the window opens is kept for the next pass.
                 Invoke_Activated = False
+                OpenActivateOrOpenWPF(Invoke_myFormName, Invoke_myParameter)
             End If
             WD_ClsWpfThread = Now()
             Sleep(200)
@@ -26,7 +27,9 @@ Public Class ClsWpfThread
         If MapOpenWpfWindows.Count = 0 Then
             Return False
         Else
-            ' Brings the open WPF window forward on the WPF thread's next pass.
+            ' Brings the open WPF window forward on the WPF thread's next pass (an empty name), unless
+            ' a request is already waiting for it.
+            If Not Invoke_Activated Then Invoke_myFormName = ""
             Invoke_Activated = True
             Return True
         End If
