@@ -180,7 +180,7 @@ Public Class FormYearAndPeriod
                 MyPeriod.AnnualRefresh = Nothing
             ElseIf RBA2.Checked Then
                 MyPeriod.AnnualPeriod = "ANNUAL - Last " & cBLastNbYearsGlob.SelectedItem & " Years - GLOBAL"
-                MyPeriod.AnnualKeyPeriod = FromTo(2010, 2010 - CInt(cBLastNbYearsGlob.SelectedItem) + 1)
+                MyPeriod.AnnualKeyPeriod = FromTo(Year(Now), Year(Now) - CInt(cBLastNbYearsGlob.SelectedItem) + 1)
                 MyPeriod.AnnualRefresh = LastNbYearsPeriod(cBLastNbYearsGlob.SelectedItem, False)
             ElseIf RBA3.Checked Then
                 MyPeriod.AnnualPeriod = "ANNUAL - Last " & cBLastNbYears.SelectedItem & " Years - COMPANY"
