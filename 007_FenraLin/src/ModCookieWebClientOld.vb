@@ -237,6 +237,8 @@ Module ModCookieWebClientOld
 
     Public Function ParseResponse(resp As String, ByRef myOutput As Object) As Integer
         Try
+            ' GetSyncStringData's failure: no connection.
+            If resp = "-1" Then Return (-1)
             Dim s As String = Replace(resp, "&NBSP;", "")
             s = Replace(s, "&nbsp;", "")
 
