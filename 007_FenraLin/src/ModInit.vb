@@ -175,7 +175,11 @@ Module ModInit
         If dig = "" Then Return False
         For lCount = 1 To Len(dig)
             Select Case Mid(dig, lCount, 1)
-                Case "-", "+", "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
+                Case "-", "+"
+                    ' A sign may only lead the text or its exponent.
+                    If lCount > 1 AndAlso UCase(Mid(dig, lCount - 1, 1)) <> "E" Then Return False
+                    Res = Res & Mid(dig, lCount, 1)
+                Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
                     Res = Res & Mid(dig, lCount, 1)
                     HasDigit = True
                 Case "E", "e"
