@@ -328,8 +328,11 @@ Public Class ClsUserProfile
 
         ElseIf LastConnectionSatus = 0 Then
             If RegEfFull.isLantetixIPT() Then Return 0
+            ' The last success is older, or the background check failed: the connection is checked
+            ' now, and a lost one goes on to the sign-in below.
+            LastConnectionSatus = QueryServeurIaConnection()
             CurrentConnectionSatus = LastConnectionSatus
-            Return LastConnectionSatus
+            If LastConnectionSatus = 0 Then Return LastConnectionSatus
 
         End If
 
