@@ -282,6 +282,7 @@ Module ModExcelApp
         Dim item As ClsModelItem = GetModelLibraryCol()(myTemplate)
 
         Dim iFileNum As Integer
+        Dim templateSaved As Boolean = False
         Dim MyExcel As Microsoft.Office.Interop.Excel.Application = ExcelComExt.GetExcelFromhWnd(CInt(CLng(myJob.hWnd)), Nothing)
         If IsNothing(MyExcel) Then
             Return
@@ -302,6 +303,7 @@ Module ModExcelApp
                 ' even when Open or SaveAs fails.
                 MyExcel.DisplayAlerts = False
                 myWorkBook.SaveAs(iFileNum & "_" & item.ModelName)
+                templateSaved = True
             Catch ex As Exception
                 Log.Error("openTemplate", ex)
             Finally
@@ -310,9 +312,9 @@ Module ModExcelApp
 
             Try
 
-                ' The list is written only when the model has a sheet and a range and a list name
-                ' is given.
-                If Not IsNothing(item.ModelSheet) And Not IsNothing(item.ModelRange) Then
+                ' The list is written only when the copy was opened and saved, the model has a sheet
+                ' and a range and a list name is given.
+                If templateSaved AndAlso Not IsNothing(item.ModelSheet) And Not IsNothing(item.ModelRange) Then
 
                     ' Application.Worksheets refers to the active workbook, which is the copy just
                     ' opened and saved above.
