@@ -102,6 +102,8 @@ Public Class PortalJobsTests
         ' A non-breaking space of the answer, in either case, is dropped.
         Assert.Equal(0, ModCookieWebClientOld.ParseResponse("<table><tr><td>&NBSP;</td><td>de&nbsp;mo</td></tr></table>", profile))
         Assert.Equal({"", "demo"}, {profile(0, 0), profile(0, 1)})
+        ' A request that fails is no answer.
+        Assert.Equal(-1, ModCookieWebClientOld.WebGetHtml(portal.Root & "missing.jsp?x=1", profile))
 
         Dim first = New ClsSID().GetSID()
         Dim second = New ClsSID().GetSID()
@@ -117,6 +119,14 @@ Public Class PortalJobsTests
         Try
             profile.UserName = "demo"
             profile.Password = "wrong"
+            Assert.Equal(-2, profile.GetIaConnectionStatus(True))
+
+            ' Connected at the last check; three minutes on, the session is found lost.
+            profile.LastSuccessConnectedTime = Now
+            Assert.Equal(0, profile.GetIaConnectionStatus(True))
+            ModCookieWebClientOld.FlushCookie()
+            ModCookieWebClientOld.CreateHttpClient(True)
+            profile.LastSuccessConnectedTime = Now.AddMinutes(-4)
             Assert.Equal(-2, profile.GetIaConnectionStatus(True))
         Finally
             profile.UserName = user
@@ -200,6 +210,7 @@ Public Class PortalJobsTests
             Assert.NotNull(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
             Assert.True(ClsLantetixPortfolios.DeletePortfolio("R&D").IsSuccessStatusCode)
             Assert.Null(ClsLantetixPortfolios.Get1Portfolio(job, "R&D"))
+            Assert.Single(ClsLantetixPortfolios._Client.DefaultRequestHeaders.Accept)
 
             RegEfFull.SetLantetixValue("lantetixPwd", Lantetix.Crypto.Encrypt("wrong"))
             Assert.Null(ClsLantetixPortfolios.GetPortfolios())
