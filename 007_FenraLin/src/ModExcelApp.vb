@@ -314,7 +314,7 @@ Module ModExcelApp
 
                 ' The list is written only when the copy was opened and saved, the model has a sheet
                 ' and a range and a list name is given.
-                If templateSaved AndAlso Not IsNothing(item.ModelSheet) And Not IsNothing(item.ModelRange) Then
+                If templateSaved And Not IsNothing(item.ModelSheet) And Not IsNothing(item.ModelRange) Then
 
                     ' Application.Worksheets refers to the active workbook, which is the copy just
                     ' opened and saved above.
