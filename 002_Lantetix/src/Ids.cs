@@ -122,16 +122,16 @@ namespace Lantetix
 
                 switch (item.type)
                 {
-                    // Non-INT64 types pass through an int cast, so values beyond the 32-bit range
-                    // are truncated even here.
                     case IDS_DATA_IDSINT:
-                        return (int)GetIds(buf, item.datapos, ref datalen);
+                        return GetIds(buf, item.datapos, ref datalen);
+                    case IDS_DATA_INT:
+                        return ToInt32(buf, item.datapos);
                     case IDS_DATA_FLOAT:
-                        return (int)GetDouble(item);
+                        return (long)GetDouble(item);
                     case IDS_DATA_DOUBLE:
-                        return (int)GetDouble(item);
+                        return (long)GetDouble(item);
                     case IDS_DATA_BCD:
-                        return (int)GetBCD(item);
+                        return (long)GetBCD(item);
                     case IDS_DATA_INT64:
                         return ToInt64(buf, item.datapos);
                     case IDS_DATA_STRING:
@@ -152,6 +152,8 @@ namespace Lantetix
                 {
                     case IDS_DATA_IDSINT:
                         return Convert.ToString(GetIds(buf, item.datapos, ref datalen));
+                    case IDS_DATA_INT:
+                        return Convert.ToString(ToInt32(buf, item.datapos));
                     case IDS_DATA_FLOAT:
                         return Convert.ToString(GetDouble(item));
                     case IDS_DATA_DOUBLE:
@@ -181,6 +183,8 @@ namespace Lantetix
                 {
                     case IDS_DATA_IDSINT:
                         return GetIds(buf, item.datapos, ref datalen);
+                    case IDS_DATA_INT:
+                        return ToInt32(buf, item.datapos);
                     case IDS_DATA_FLOAT:
                         return BitConverter.ToSingle(buf, item.datapos);
                     case IDS_DATA_DOUBLE:
@@ -207,11 +211,12 @@ namespace Lantetix
             if (item.datapos < 0 || item.datapos >= buf.Length)
                 return 0;
             int nLen = buf[item.datapos] >> 4; //first nibble contains length
+            int pos = item.datapos;
             bool sign = false;
 
             for (int i = 1; i <= nLen; ++i)
             {
-                if (item.datapos >= buf.Length)
+                if (pos >= buf.Length)
                     break;
 
                 // After the decimal point nibble, each further nibble counts one more decimal
@@ -219,15 +224,13 @@ namespace Lantetix
                 if (nDec > 0)
                     ++nDec;
 
-                byte nibble = buf[item.datapos];
+                byte nibble = buf[pos];
 
                 // if odd use first nibble in byte, if even use second, and go to next character
                 if ((i & 1) == 1)
                 {
                     nibble &= 0xF;
-                    // datapos is advanced on the passed item itself, so calling GetBCD twice on
-                    // the same item reads from a different position.
-                    ++item.datapos;
+                    ++pos;
                 }
                 else
                     nibble >>= 4;

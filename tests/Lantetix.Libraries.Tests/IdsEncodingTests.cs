@@ -37,6 +37,7 @@ namespace Lantetix.Libraries.Tests
 			Assert.Equal((Tags.Last, 12.25), (it.tag, dec.GetDouble(it)));
 			it = dec.Get();
 			Assert.Equal((Tags.Date, 20240102), (it.tag, dec.GetInt32(it)));
+			Assert.Equal("20240102", dec.GetString(it));
 			it = dec.Get();
 			Assert.Equal((Tags.Volume, 1L << 40), (it.tag, dec.GetInt64(it)));
 			Assert.False(dec.HasMore());
@@ -48,6 +49,8 @@ namespace Lantetix.Libraries.Tests
 			dec = new DecodeIDS(new byte[] { 9, 0, 0xFE, 5, 0, 0, 0, 0, 0, 1 });
 			Assert.Equal(5 + (double)(1L << 48), dec.GetDouble(dec.Get()));
 			Assert.False(dec.HasMore());
+			dec.Restart();
+			Assert.Equal(5 + (1L << 48), dec.GetInt64(dec.Get()));
 		}
 
 		[Theory]
@@ -62,7 +65,9 @@ namespace Lantetix.Libraries.Tests
 			buf[1] = 4;
 			bcd.CopyTo(buf, 2);
 			var dec = new DecodeIDS(buf);
-			Assert.Equal(expected, dec.GetBCD(dec.Get()), 6);
+			IDSItem item = dec.Get();
+			Assert.Equal(expected, dec.GetBCD(item), 6);
+			Assert.Equal(expected, dec.GetBCD(item), 6);
 		}
 
 		[Fact]
