@@ -70,7 +70,8 @@ namespace Lantetix.Excel.Manager.IDP
                 {
                     elt = new ContribElement(myIntrumentCode);
                 }
-                elt.IdpQueryList.Add(myIdpQueryId);
+                lock (elt.IdpQueryList)
+                    elt.IdpQueryList.Add(myIdpQueryId);
             }
             return elt;
         }
@@ -87,9 +88,12 @@ namespace Lantetix.Excel.Manager.IDP
 
         public void AddData(string field, object DateElement)
         {
-            if (data == null)
-                data = new Dictionary<string, object>();
-            data[field] = DateElement;
+            lock (this)
+            {
+                if (data == null)
+                    data = new Dictionary<string, object>();
+                data[field] = DateElement;
+            }
         }
 
         public bool HasData()
@@ -101,11 +105,16 @@ namespace Lantetix.Excel.Manager.IDP
         public void SetNextUpdateTime()
         {
             NextUpdateTime = System.DateTime.Now.AddMilliseconds(Math.Max(throwttleInsterval, 100));
-            data = null;
         }
 
         public void Contribute()
         {
+            Dictionary<string, object> data;
+            lock (this)
+            {
+                data = this.data;
+                this.data = null;
+            }
             if (data == null)
                 return;
 
@@ -203,8 +212,8 @@ namespace Lantetix.Excel.Manager.IDP
                         Console.WriteLine("IdpRequest not found with id : " + IdpQueryId.ToString());
                     }
                 }
+                IdpQueryList.Clear();
             }
-            IdpQueryList.Clear();
         }
         public override string ToString()
         {
