@@ -96,5 +96,21 @@ namespace MiriNia.Tests
 			Assert.Equal(monday, MiriNia.View.ViewController.GetDate("CWS", monday.AddDays(6)));
 			Assert.Equal(monday.ToShortDateString(), MiriNia.View.ViewController.GetComposedDate("CWS", monday));
 		}
+
+		[Fact]
+		public void AQuickReportWithoutItsFormatIsSentInTheDefaultLayout()
+		{
+			// A QR21 report (options in the refresh cell's comment) whose options name no format:
+			// in the default layout its companies start three rows down, its fields one down and two right.
+			Excel.Worksheet sheet = FunctionsAddin.ActiveWorksheet;
+			sheet.Range["K2"].AddComment("Currency<EUR>");
+			sheet.Range["K5"].Value2 = "C1001EF";
+			sheet.Range["M3"].Value2 = "10021";
+			var args = new object[] { sheet.Range["K2"], "QuickReport", "", null, 0 };
+			var xml = (System.Xml.Linq.XElement)AddIn.Call(typeof(XmlCreator), null, "GetXml_QR", args);
+			Assert.True((bool)args[3]);
+			Assert.Contains("C1001EF", xml.ToString());
+			Assert.Contains("10021", xml.ToString());
+		}
 	}
 }

@@ -886,10 +886,8 @@ namespace MiriNia
 
 			//ByDefault Format Excel.
 			int? formatReport = CommentWrapper.GetInt32Value(otionsCData.Value, FORMAT_REPORT);
-			// When the options carry no Format Report value and the request is not QR20,
-			// formatReport stays null and .Value throws; the exception is caught and logged by the
-			// caller, so no file is written and the cell is not marked.
-			if (!formatReport.HasValue && requestFormat == TypeRequest.QR20)
+			// Options without a Format Report value take 100, as the engine reads them.
+			if (!formatReport.HasValue)
 				formatReport = 100;
 
 			XElement row = GetGeneralQRrows(refreshCell, formatReport.Value);
