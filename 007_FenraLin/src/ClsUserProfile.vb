@@ -425,7 +425,7 @@ Public Class ClsUserProfile
                 MyUrl = MyUrl + "&xl=true"
             End If
         Else
-            MyUrl = RootUrl & "xlconnection.jsp?username=" & UserName & "&password=" & Password & "&version=" & Engineversion & "_" & ConnectionMode
+            MyUrl = RootUrl & "xlconnection.jsp?username=" & Uri.EscapeDataString(UserName) & "&password=" & Uri.EscapeDataString(Password) & "&version=" & Engineversion & "_" & ConnectionMode
         End If
 
         If RegEfFull.isLantetixPartner Then

@@ -120,6 +120,9 @@ Public Class PortalJobsTests
             profile.UserName = "demo"
             profile.Password = "wrong"
             Assert.Equal(-2, profile.GetIaConnectionStatus(True))
+            ' A reserved character is sent as part of the password.
+            profile.Password = "demo123&x"
+            Assert.Equal(-2, profile.GetIaConnectionStatus(True))
 
             ' Connected at the last check; three minutes on, the session is found lost.
             profile.LastSuccessConnectedTime = Now
