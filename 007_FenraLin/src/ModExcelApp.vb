@@ -113,9 +113,8 @@ Module ModExcelApp
                 End If
             End If
             If myJob.PostTreatmantXlMacro <> "" Then
-                ' Here the name is always qualified with the job's file, even when it already
-                ' contains "!".
-                TriggerMacro(myJob, "'" + myJob.File + "'!" + myJob.PostTreatmantXlMacro)
+                ' As in GetNewCsv, a name without "!" is qualified with the job's file.
+                TriggerMacro(myJob, If(myJob.PostTreatmantXlMacro.Contains("!"), myJob.PostTreatmantXlMacro, "'" + myJob.File + "'!" + myJob.PostTreatmantXlMacro))
             End If
         End If
     End Sub
