@@ -621,28 +621,32 @@ Module ModMain
 
     Private Sub DownloadListEndProcess(myJob As ClsJob, typeList As String, listName As String)
         ModCircleBar.StartProgressBar(myJob)
-        ' The layout is chosen only when none is set: row-based for code-only downloads,
-        ' column-based otherwise.
-        If (myJob.WideCompanyFmt = ClsJob.OutputLayout.None) Then
-            myJob.WideCompanyFmt = If(myJob.EfCodeDldOnly, ClsJob.OutputLayout.RowBased, ClsJob.OutputLayout.ColBased)
-        End If
-        ' Code-only downloads are written without a title.
-        If (myJob.EfCodeDldOnly = True) Then   ' Fix 2626
-            myJob.SetTitle = False
-        End If
-        Dim myTable As Object = ModPeerGroup.fillInstrumentsOutputTable(myJob, myJob.EfCodeList, typeList, listName)
+        Try
+            ' The layout is chosen only when none is set: row-based for code-only downloads,
+            ' column-based otherwise.
+            If (myJob.WideCompanyFmt = ClsJob.OutputLayout.None) Then
+                myJob.WideCompanyFmt = If(myJob.EfCodeDldOnly, ClsJob.OutputLayout.RowBased, ClsJob.OutputLayout.ColBased)
+            End If
+            ' Code-only downloads are written without a title.
+            If (myJob.EfCodeDldOnly = True) Then   ' Fix 2626
+                myJob.SetTitle = False
+            End If
+            Dim myTable As Object = ModPeerGroup.fillInstrumentsOutputTable(myJob, myJob.EfCodeList, typeList, listName)
 
-        ' Cells are updated directly, or an output file is written and the post macro
-        ' launched.
-        If (myJob.DirectExcelUpdate) Then
-            ModXlUpdateCells.ExcelUpdateCell(myJob, myTable)
-        Else
-            ModPeerGroup.OutputWritePG2(myJob, myTable, "")
-            ModExcelApp.LaunchPostMarco(myJob)
-        End If
+            ' Cells are updated directly, or an output file is written and the post macro
+            ' launched.
+            If (myJob.DirectExcelUpdate) Then
+                ModXlUpdateCells.ExcelUpdateCell(myJob, myTable)
+            Else
+                ModPeerGroup.OutputWritePG2(myJob, myTable, "")
+                ModExcelApp.LaunchPostMarco(myJob)
+            End If
 
-        ' Keeps the progress bar up for 2000 ms after output before stopping it.
-        ModInit.Sleep(2000)
+            ' Keeps the progress bar up for 2000 ms after output before stopping it.
+            ModInit.Sleep(2000)
+        Catch ex As Exception
+            Log.Error("DownloadListEndProcess", ex)
+        End Try
         ModCircleBar.StopProgressBar(Nothing)
     End Sub
 
