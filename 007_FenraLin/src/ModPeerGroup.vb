@@ -537,7 +537,7 @@ Module ModPeerGroup
 
             Dim sidId As String
             sidId = mySID.GetSID()
-            myResource = UserProfile.RootUrl & "magic?id=peergroupwvb2&nb=2&p0=" & UserProfile.UserName & "&p1=" & ListName
+            myResource = UserProfile.RootUrl & "magic?id=peergroupwvb2&nb=2&p0=" & Uri.EscapeDataString(UserProfile.UserName) & "&p1=" & ListName
             myResource = myResource & "&sid=" & sidId
         End If
 
@@ -796,7 +796,7 @@ Module ModPeerGroup
                 Return Nothing
             End If
 
-            myResource = UserProfile.RootUrl & "magic?id=peergroupwvb2&nb=2&p0=" & UserProfile.UserName & "&p1=" & myListName & "&sid=" & sidId
+            myResource = UserProfile.RootUrl & "magic?id=peergroupwvb2&nb=2&p0=" & Uri.EscapeDataString(UserProfile.UserName) & "&p1=" & myListName & "&sid=" & sidId
 
         Else
 
